@@ -1,0 +1,6 @@
+public struct OutdoorTrapResult
+{
+    public int zsKilled;
+    public int zsWounded;
+    public int usesLeft;
+}

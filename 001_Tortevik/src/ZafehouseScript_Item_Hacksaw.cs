@@ -1,0 +1,50 @@
+public class ZafehouseScript_Item_Hacksaw
+{
+	public static void AddItemsToGame(ref Tortevik.ItemManager.ItemCollection items)
+	{
+		Tortevik.ItemManager.Item item = new Tortevik.ItemManager.Item(
+			"Hacksaw", //singluar name
+			"Hacksaws" //plural
+			);
+		item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.High;
+		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Light;
+		item.Durability = 100;
+		item.MaxDurability = 100;
+		item.NoiseOnUse = Tortevik.MapManager.Loudness.Loud;
+
+		Tortevik.ItemManager.Item.ToolProperties tP = item.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
+		tP.BuildingBonus = new Tortevik.ItemManager.VariableInteger(10, 20);
+		tP.DemolitionBonus = new Tortevik.ItemManager.VariableInteger(5, 15);
+		tP.BarricadingBonus = new Tortevik.ItemManager.VariableInteger(20, 30);
+
+	
+		Tortevik.ItemManager.Item.WeaponProperties wP = item.CreateProperty<Tortevik.ItemManager.Item.WeaponProperties>();
+		wP.AccuracyFar = 0;
+		wP.AccuracyNear = 25;
+		wP.AccuracyClose = 50;
+		wP.DamageFar = 0;
+		wP.DamageNear = 10;
+		wP.DamageClose = 15;
+		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slash;
+		wP.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.One;
+	
+
+
+		//set up how often the item appears in different places
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Rural, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 1,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Medical, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 1,
+		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+
+		//finally add the item to the item collection
+		items.Add(item);
+	}
+}

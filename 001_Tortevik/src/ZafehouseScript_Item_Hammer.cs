@@ -1,0 +1,95 @@
+using Tortevik;
+using Tortevik.ItemManager;
+using Tortevik.FormManager;
+using Tortevik.EventManager;
+using Tortevik.LocationManager;
+using Tortevik.ShopManager;
+using Tortevik.ScriptManager;
+using Tortevik.DebugManager;
+using Tortevik.MapManager;
+using Tortevik.RescueItemManager;
+
+using System.Windows.Forms;
+
+public class ZafehouseScript_Item_Hammer
+    {
+    public static void AddItemsToGame
+        (
+        ref ItemCollection items
+        )
+        {
+        var x = new Item
+        (
+            name: "Hammer",
+            pluralName: "Hammers"
+        );
+
+        x.ItemValue = Item.GameItemValues.Low;
+        x.Weight = Item.GameItemWeights.VeryHeavy;
+
+        x.Durability = 100;
+        x.MaxDurability = 100;
+
+        // ----------------------
+
+        var t = x.CreateProperty<Item.ToolProperties>();
+
+        t.BuildingBonus = new VariableInteger(20, 30);
+        t.DemolitionBonus = new VariableInteger(15, 25);
+        t.BarricadingBonus = new VariableInteger(25, 35);
+
+        x.NoiseOnUse = Loudness.Pow;
+
+        // ----------------------
+
+        var w = x.CreateProperty<Item.WeaponProperties>();
+
+        x.InternalTextureName = "item_hammer.jpg";
+
+        w.AccuracyFar = 0;
+        w.AccuracyNear = 50;
+        w.AccuracyClose = 75;
+
+        w.DamageFar = 0;
+        w.DamageNear = 15;
+        w.DamageClose = 20;
+
+        w.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
+        w.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Impact;
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Rural,
+            Location.Room.Purposes.Misc,
+            Item.ItemDistributionRule.Rarity.Medium,
+            1, 1,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Industrial,
+            Location.Room.Purposes.Misc,
+            Item.ItemDistributionRule.Rarity.Medium,
+            1, 1,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Industrial,
+            Location.Room.Purposes.Laundry,
+            Item.ItemDistributionRule.Rarity.Common,
+            1, 1,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        items.Add(x);
+        }
+    }

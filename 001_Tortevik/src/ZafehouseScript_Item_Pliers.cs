@@ -1,0 +1,36 @@
+using Tortevik.ItemManager;
+using Tortevik.LocationManager;
+using Tortevik.MapManager;
+using ToolProperties = Tortevik.ItemManager.Item.ToolProperties;
+using WeaponProperties = Tortevik.ItemManager.Item.WeaponProperties;
+
+public class ZafehouseScript_Item_Pliers
+{
+    public static void AddItemsToGame(ref ItemCollection items)
+    {
+        Item pliers = new Item("Pair of pliers", "Pairs of pliers");
+        pliers.ItemValue = Item.GameItemValues.Low;
+        pliers.Weight = Item.GameItemWeights.VeryLight;
+        pliers.Durability = 100;
+        pliers.MaxDurability = 100;
+        pliers.NoiseOnUse = Loudness.None;
+        ToolProperties toolProperties = pliers.CreateProperty<ToolProperties>();
+        toolProperties.BuildingBonus = new VariableInteger(10, 20);
+        WeaponProperties weaponProperties = pliers.CreateProperty<WeaponProperties>();
+        weaponProperties.AccuracyFar = 0;
+        weaponProperties.AccuracyNear = 25;
+        weaponProperties.AccuracyClose = 75;
+        weaponProperties.DamageFar = 0;
+        weaponProperties.DamageNear = 5;
+        weaponProperties.DamageClose = 5;
+		weaponProperties.WieldRating = WeaponProperties.WieldRatings.OneHand;
+        weaponProperties.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Pierce;
+
+        pliers.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
+        pliers.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
+        pliers.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.Toolshed, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
+
+		items.Add(pliers);
+		
+	}
+}

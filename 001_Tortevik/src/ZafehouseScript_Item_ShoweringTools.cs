@@ -1,0 +1,33 @@
+//#################################################################
+// ADD A SHOWER TOOLS, REDUCES STRESS FROM BITEN WHEN TAKING SHOWERS
+//#################################################################
+
+
+public class ZafehouseScript_Item_ShoweringTools
+{
+public static void AddItemsToGame(ref Tortevik.ItemManager.ItemCollection items)
+{
+		
+	Tortevik.ItemManager.Item item = new Tortevik.ItemManager.Item
+        ("Bar of soap", "Bars of soap");
+	item.NoiseOnUse = Tortevik.MapManager.Loudness.Quiet;
+	item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Small;
+    item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Trivial;
+    item.Durability = 100;
+    item.MaxDurability = 100;
+    
+	var tool = item.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
+	tool.ShowerBonus = new Tortevik.ItemManager.VariableInteger(20,40);
+
+    
+    item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential ,
+                                Tortevik.LocationManager.Location.Room.Purposes.Infrastructure,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Common,
+                                1,1,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Rare,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Standard,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Common);
+	
+    items.Add(item);
+}
+}

@@ -1,0 +1,70 @@
+using System.Collections.Generic;
+using Tortevik;
+using Tortevik.ZombieManager;
+using Tortevik.ItemManager;
+using Tortevik.ItemManager.DataStructures;
+using Tortevik.LocationManager;
+using Tortevik.SurvivorManager;
+using Tortevik.MapManager;
+using Tortevik.InterfaceManager;
+using Tortevik.AudioManager;
+using Tortevik.ScriptManager;
+
+// This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here
+
+/* -----------------------------------------------------------------------------
+ * Item: Gasoline
+ * -----------------------------------------------------------------------------
+ */
+
+public class ZafehouseScript_Item_Tools_Gasoline 
+{
+	public static void AddItemsToGame(ref ItemCollection items)
+	{
+		List<Item.ItemProperty> props = new List<Item.ItemProperty>();
+		List<Item.ItemDistributionRule> rules = new List<Item.ItemDistributionRule>();
+
+		Item.ToolProperties tool = new Item.ToolProperties();
+		props.Add(tool);
+
+		Item.ItemDistributionRule.GameItemVisibilityWeight[] vizRatings = new Item.ItemDistributionRule.GameItemVisibilityWeight[] {
+			Item.ItemDistributionRule.GameItemVisibilityWeight.Rare, Item.ItemDistributionRule.GameItemVisibilityWeight.Absent, Item.ItemDistributionRule.GameItemVisibilityWeight.Common};
+		
+		Item.ItemDistributionRule r = new Item.ItemDistributionRule(Location.ZoningTypes.ZoneHouse,
+			Location.Room.PrivacyLevels.Public, Location.Room.Purposes.Garage,	
+			Item.ItemDistributionRule.Rarity.Common,
+			1, 1, vizRatings);
+		rules.Add(r);
+		
+	   Item gasoline = new Item("Can of gasoline", "Cans of gasoline", props, rules);
+
+		gasoline.InternalTextureName = "item_gasoline.jpg";
+
+		gasoline.CannotBeJunked = true;
+
+		gasoline.SpecialUse = "Start a bonfire to attract zombies from all over town";
+		
+		gasoline.Durability = 10;
+		gasoline.MaxDurability = 10;
+		gasoline.ItemValue = Item.GameItemValues.Expensive;
+		gasoline.Weight = Item.GameItemWeights.Heavy;
+
+
+		gasoline.AddNewDistributionRule(Location.ZoningTypes.ZoneIndustrial,
+				Location.Room.Purposes.Workshop,
+				Item.ItemDistributionRule.Rarity.Uncommon, 1, 3,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon);
+
+		gasoline.AddNewDistributionRule(Location.ZoningTypes.ZoneLight,
+				Location.Room.Purposes.Storage,
+				Item.ItemDistributionRule.Rarity.Rare, 0, 1,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Common,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon);
+
+		items.Add(gasoline);
+
+	}
+}

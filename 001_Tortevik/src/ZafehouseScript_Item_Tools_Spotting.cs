@@ -1,0 +1,81 @@
+using System.Collections.Generic;
+
+using Tortevik;
+using Tortevik.ItemManager;
+using Tortevik.FormManager;
+using Tortevik.EventManager;
+using Tortevik.LocationManager;
+using Tortevik.ShopManager;
+using Tortevik.ScriptManager;
+using Tortevik.DebugManager;
+using Tortevik.MapManager;
+using Tortevik.RescueItemManager;
+
+using System.Windows.Forms;
+
+public class ZafehouseScript_Item_Tools_Spotting
+    {
+    public static void AddItemsToGame
+        (
+        ref ItemCollection items
+        )
+        {
+        List<Item.ItemProperty> props = new List<Item.ItemProperty>();
+        List<Item.ItemDistributionRule> rules = new List<Item.ItemDistributionRule>();
+
+        Item.ToolProperties props0 = new Item.ToolProperties();
+        props0.SpotBonus = new VariableInteger(25, 35);
+        props.Add(props0);
+
+        var x = new Item
+        (
+            name: "Pair of binoculars",
+            pluralName: "Pairs of binoculars",
+            properties: props,
+            distributionRules: rules
+        );
+
+        x.InternalTextureName = "item_binoculars.jpg";
+
+        x.Durability = 5;
+        x.MaxDurability = 5;
+
+        x.ItemValue = Item.GameItemValues.VeryLow;
+        x.Weight = Item.GameItemWeights.VeryHeavy;
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Rural,
+            Location.Room.Purposes.Misc,
+            Item.ItemDistributionRule.Rarity.Rare,
+            1, 1,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Commercial,
+            Location.Room.Purposes.Misc,
+            Item.ItemDistributionRule.Rarity.Common,
+            1, 2,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        x.AddNewDistributionRule
+        (
+            Location.ZoningTypes.Residential,
+            Location.Room.Purposes.Exterior,
+            Item.ItemDistributionRule.Rarity.Medium,
+            1, 1,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+        );
+
+        items.Add(x);
+        }
+    }

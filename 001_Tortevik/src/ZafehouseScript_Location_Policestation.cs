@@ -1,0 +1,155 @@
+using System;
+using Tortevik;
+ 
+ public class ZafehouseScript_Location_Policestation
+ {
+	 #region external variables
+ 	 //add variable declarations for use outside of this file here
+	 //these are specific to _this_ script, and shouldn't be used outside of these
+	 //unless you want to risk breaking stuff
+	 #endregion
+	 
+	 #region initialisation
+     public static void AddLocationBuilder(ref LocationManager.Builder _lb)
+     {
+		_lb.SetName("Police Station");	
+		_lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.SingleStoryStores);
+		_lb.SetZombies(25, 35);
+		_lb.SetIcon("icon_policestation");
+
+		_lb.SetEntrances(2, 3, Tortevik.LocationManager.Location.Entry.EntrySizes.CouldBeFoot, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.Could4WD, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.CouldTruck, 
+
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Unlocked, 
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Locked,
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Barred);
+
+		_lb.SetRoom("Lobby",
+				// room size
+				Tortevik.LocationManager.Location.Room.RoomSizes.Big,
+
+				// room access
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Barred,
+
+				// % chance of this room being zombie free
+				100,
+
+				// min rooms of this type
+				2,
+
+				// max rooms of this type
+				4,
+
+				// rooms per car (this is copied by road up or down if bigger or smaller but always occurs once)
+				// leave this to 2 unless the room is uber uber common
+				2,
+
+				// max windows
+				8,
+
+				// windows like this
+				0,
+
+				// privacy level
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+
+				// purpose of the room
+				Tortevik.LocationManager.Location.Room.Purposes.FrivolousLiving,
+
+				// internal weight - set this to 1 for recursion loops of the set
+				 1);
+
+		_lb.SetRoom("Interview room",
+				// room size
+				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
+
+				// room access
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Locked,
+
+				// % chance of this room being zombie free
+				100,
+
+				// min rooms of this type
+				2,
+
+				// max rooms of this type
+				4,
+
+				// rooms per car (this is copied by road up or down if bigger or smaller but always occurs once)
+				// leave this to 2 unless the room is uber uber common
+				2,
+
+				// max windows
+				8,
+
+				// windows like this
+				0,
+
+				// privacy level
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+
+				// purpose of the room
+				Tortevik.LocationManager.Location.Room.Purposes.Work,
+
+				// internal weight - set this to 1 for recursion loops of the set
+				 GameManager.Random.Next(2,4));
+
+		_lb.SetRoom("Office",
+				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Barred,
+				100,
+				1,
+				2,
+				0,
+				0,
+				1,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
+				Tortevik.LocationManager.Location.Room.Purposes.FrivolousLiving,
+				GameManager.Random.Next(1,3));
+
+		_lb.SetRoom("Holding cell",
+				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				100,
+				1,
+				1,
+				0,
+				0,
+				0,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
+				Tortevik.LocationManager.Location.Room.Purposes.Storage,
+				Tortevik.GameManager.Random.Next(2,4));
+
+		_lb.SetRoom("Armory",
+				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				100,
+				1,
+				1,
+				0,
+				0,
+				0,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
+				Tortevik.LocationManager.Location.Room.Purposes.Industrial,
+				1);
+
+		_lb.SetRoom("Garage",
+				Tortevik.LocationManager.Location.Room.RoomSizes.Large,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Locked,
+				50,
+				1,
+				2,
+				0,
+				2,
+				1,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
+				Tortevik.LocationManager.Location.Room.Purposes.Industrial,
+				1);
+
+     }
+	 #endregion
+	 
+	 #region global callers
+	 #endregion
+ }

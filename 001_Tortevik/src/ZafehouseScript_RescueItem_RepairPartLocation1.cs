@@ -1,0 +1,41 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using Tortevik;
+using Tortevik.AudioManager;
+using Tortevik.InterfaceManager;
+using Tortevik.LocationManager;
+using Tortevik.MapManager;
+using Tortevik.ItemManager;
+using Tortevik.RescueItemManager;
+using Tortevik.SurvivorManager;
+
+// This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here
+
+/* -----------------------------------------------------------------------------
+ * Rescue Item: Part1
+ * -----------------------------------------------------------------------------
+ */
+
+public class ZafehouseScript_RescueItem_RepairPartLocation1
+{
+
+    public static void RescueItem_RepairPartLocation1_Initialise(ref string name, ref RescueItemTypes rescueItemType, ref string text, ref Padding padding, ref string textureReference, ref GameFonts font, ref string rescueGroup)
+    {
+        name = "PartLocation1";
+        rescueItemType = RescueItemTypes.InterfaceNotification;
+        text = "PartLocation1";
+        padding = new Padding(28, 28, 28, 28);
+        textureReference = "tinynote2";
+        font = GameFonts.SmallCaps;
+        rescueGroup = "repair";
+    }
+
+    public static void RescueItem_RepairPartLocation1_OnAddToCurrentGame(ref RescueItem ri)
+    {
+        string part = ((List<string>)GameState.Globals["VehiclePartsAllInGame"])[0];
+        Dictionary<string, Location> locs = (Dictionary<string, Location>)GameState.Globals["VehiclePartsLocations"];
+        Location l = locs[part];
+        ri.Text = "... we left " + HelperFunctions.AorAnWithString(part).ToLower() + " at the " + l.GetNameAndAddress(true) + ". ";
+    }
+}
