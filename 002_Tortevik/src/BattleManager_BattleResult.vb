@@ -188,7 +188,7 @@ Partial Public Class BattleManager
 
                 ' Stats and personality are built as new objects from the original's values,
                 ' so changing them in the sandbox does not alter the original's objects.
-                nS.Statistics = New SurvivorManager.Survivor.SurvivorStatistics(s.Statistics.Vigour.Full, s.Statistics.Acumen.Full, s.Statistics.Wits.Full, s.Statistics.Grit.Full, Nothing)
+                nS.Statistics = New SurvivorManager.Survivor.SurvivorStatistics(s.Statistics.Vigour.Full, s.Statistics.Acumen.Full, s.Statistics.Wits.Full, s.Statistics.Grit.Full, CType(Nothing, SurvivorManager.Survivor))
                 nS.Personality = New SurvivorManager.SurvivorPersonality(s.Personality.Realistic, s.Personality.Investigative, s.Personality.Artistic, s.Personality.Social, s.Personality.Enterprising, s.Personality.Conventional)
 
                 For Each dI In s.Injuries

@@ -10,7 +10,7 @@ Public Class CMWC
     Public Property LastResult As Integer
 
     Sub New()
-        Dim r As New Random(CInt((Date.Now().Ticks)))
+        Dim r As New Random(CInt((Date.Now().Ticks And Integer.MaxValue)))
         x = r.Next
         y = r.Next
         z = r.Next

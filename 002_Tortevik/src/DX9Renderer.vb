@@ -33,6 +33,7 @@ Partial Public Class DX9Renderer
         Redtint
         Test
         Recolour
+        Smudge
     End Enum
 
 #End Region
@@ -282,6 +283,8 @@ Partial Public Class DX9Renderer
                     ShaderCache.Add(ShaderEffect.Redtint, SlimDX.Direct3D9.Effect.FromString(m_Device, DataManager.GetString(Item), Direct3D9.ShaderFlags.None))
                 Case "recolour"
                     ShaderCache.Add(ShaderEffect.Recolour, SlimDX.Direct3D9.Effect.FromString(m_Device, DataManager.GetString(Item), Direct3D9.ShaderFlags.None))
+                Case "smudge"
+                    ShaderCache.Add(ShaderEffect.Smudge, SlimDX.Direct3D9.Effect.FromString(m_Device, DataManager.GetString(Item), Direct3D9.ShaderFlags.None))
             End Select
         Next
 

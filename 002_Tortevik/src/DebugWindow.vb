@@ -14,7 +14,7 @@ Partial Public Class DebugWindow
             Dim testSurvivor As New SurvivorManager.Survivor
             ' All four stats are fixed at 5, so star counts differ only by occupation and
             ' personality.
-            testSurvivor.Statistics = New SurvivorManager.Survivor.SurvivorStatistics(5, 5, 5, 5, Nothing)
+            testSurvivor.Statistics = New SurvivorManager.Survivor.SurvivorStatistics(5, 5, 5, 5, CType(Nothing, SurvivorManager.Survivor))
 
             ' Idle and rest tasks are skipped. Each remaining task adds one entry.
             For Each task In TaskManager.TaskDatabase.Values
@@ -150,7 +150,7 @@ Partial Public Class DebugWindow
             BattleManager.ImpromptuBattleSimulationMode = True
 
             For x = 1 To 10
-                Dim b = BattleManager.DoImpromptuBattleSimulation(GameState.Survivors.AllSurvivors, 5, 5, BattleManager.EnemyWeaponQualities.Poor, , GameState.Locations.StartingLocation, 30, 1.0F)
+                Dim b = BattleManager.DoImpromptuBattleSimulation(GameState.Survivors.AllSurvivors, 5, 5, BattleManager.EnemyWeaponQualities.Poor, False, GameState.Locations.StartingLocation, 30, 1.0F)
                 Dim percentKilled As Single = (CSng(b.SurvivorsKilled.Count) / CSng(b.SurvivorsKilled.Count + b.SurvivorsAlive.Count)) * 100.0F
                 Dim percentEnemyKilled As Single = (CSng(b.EnemySurvivorsKilled.Count) / CSng(b.EnemySurvivorsAlive.Count + b.EnemySurvivorsKilled.Count)) * 100.0F
                 Dim v As Boolean = If(b.SurvivorsAlive.Count > 0, True, False)
@@ -190,7 +190,7 @@ Partial Public Class DebugWindow
         End Sub
 
         Public Shared Sub MarkRandomLocationsAsEntered()
-            For Each loc In GameState.Locations.AllLocations
+            For Each loc As LocationManager.Location In GameState.Locations.AllLocations
                 ' RND.Next(100) gives 0 to 99 and the test is <= 25, so 26 of the 100 values pass.
                 ' Each location has a 26% chance of being marked.
                 If RND.Next(100) <= 25 Then
@@ -213,14 +213,14 @@ Partial Public Class DebugWindow
         Public Shared Sub ShowNewSurvivorView()
             ' The survivor pool must hold at least one survivor.
             Dim s As SurvivorManager.Survivor = GameState.Survivors.SurvivorPool(0)
-            QueuePoolSurvivorDiscovery(s)
+            SurvivorManager.QueuePoolSurvivorDiscovery(s)
         End Sub
         Public Shared Sub CreateNewSurvivor()
             ' Survivors are added only while fewer than five exist, so this command never grows
             ' the party past five.
             If GameState.Survivors.AllSurvivors.Count < 5 Then
-                Dim s As SurvivorManager.Survivor = CreateNewSurvivorToAddToGame()
-                AddSurvivorToGame(s, GameState.Locations.StartingLocation)
+                Dim s As SurvivorManager.Survivor = SurvivorManager.CreateNewSurvivorToAddToGame()
+                SurvivorManager.AddSurvivorToGame(s, GameState.Locations.StartingLocation)
             End If
         End Sub
 

@@ -454,7 +454,7 @@ Partial Public Class GameManager
             'Check if longestStayBoard has data - if it does, attempt to match the address with a location
             If longestStayBoard.Count > 0 Then
                 'Try to find a value in the custom value board it is valid for
-                For Each loc In GameState.Locations.AllLocations
+                For Each loc As LocationManager.Location In GameState.Locations.AllLocations
                     If longestStayBoard(0).Contains(loc.Address) Then
                         ' A location whose address appears earlier in AllLocations wins when
                         ' several match.

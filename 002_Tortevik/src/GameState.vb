@@ -172,7 +172,7 @@ Public Class GameState
         ''' </summary>
         Public Shared Function GetLocationsBy(Optional filter As LocationFilter = LocationFilter.All) As List(Of LocationManager.Location)
             Dim locs As List(Of LocationManager.Location) = New List(Of LocationManager.Location)
-            For Each Loc In LocationManager.Locations
+            For Each Loc As LocationManager.Location In LocationManager.Locations
                 Select Case filter
                     Case LocationFilter.All : locs.Add(Loc)
                     Case LocationFilter.Inaccessible : If Loc.Inaccessible = True Then locs.Add(Loc)

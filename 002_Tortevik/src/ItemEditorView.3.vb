@@ -285,17 +285,17 @@ Partial Public Class ItemEditorView
             ' The chosen visibility gets a High weight and the other two get Low.
             Select Case Visibility
                 Case ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
                 Case ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
                 Case ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
-                    .VisibilityWeights(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Concealed) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+                    .ItemVisibilities(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden) = ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High
             End Select
 
             .ItemRarity = rarity

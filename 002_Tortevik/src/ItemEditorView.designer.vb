@@ -1026,4 +1026,6 @@ Partial Class ItemEditorView
         Me.PerformLayout()
 
     End Sub
+    Private components As System.ComponentModel.IContainer
+
 End Class

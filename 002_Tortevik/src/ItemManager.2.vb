@@ -11,21 +11,9 @@ Imports Tortevik.DevelopmentOptions
 
 Partial Public Class ItemManager
 
-    ''' <summary>
-    ''' Base step for custom medicine star ratings. ReducesInjuryDuration must equal 1 to 5 times
-    ''' this value exactly to earn any stars.
-    ''' </summary>
-    Friend Shared CustomMedicineEffectiveness As Single
-    ''' <summary>
-    ''' Keyed by the property name passed to GetStarRatingForProperty. It must be filled before any
-    ''' tooltip for a tool or food is built.
-    ''' </summary>
-    Private Shared MaximumItemPropertyRating As Dictionary(Of String, Single)
 
     <System.ComponentModel.DefaultProperty("Value")>
     Partial Public Class VariableInteger
-        Private _value, _min, _max As Integer
-        Private _created As Boolean
 
         Public ReadOnly Property Value As Integer
             Get

@@ -61,7 +61,7 @@ Partial Public Class ItemManager
             ''' </summary>
             Public Function ComputeScore(ByVal gameItem As Item)
                 Dim ret As Integer = 0
-                If gameItem.PrimaryItemType = Item.GameItemTypes.Scrap Then
+                If gameItem.PrimaryItemType = ItemManager.Item.GameItemTypes.Scrap Then
                     'Scrap is never wanted when a specific property is desired.
                     ret = -1
                 Else
@@ -69,7 +69,7 @@ Partial Public Class ItemManager
                     ' For "AMMO" the flag is set when the score is 0 or more, while the general
                     ' case below needs more than 0.
                     If propName = "AMMO" Then
-                        ret = If(gameItem.PrimaryItemType = Item.GameItemTypes.Ammunition, 0, -1)
+                        ret = If(gameItem.PrimaryItemType = ItemManager.Item.GameItemTypes.Ammunition, 0, -1)
                         gameItem.PositiveSortedItem = ret >= 0
                         Return ret
                     End If
@@ -80,7 +80,7 @@ Partial Public Class ItemManager
                     ' object.
                     For Each subProp As String In propName.Split(",")
                         Dim splitProperty As String() = subProp.Split(".")
-                        Dim keyProperty As Item.GameItemTypes = Item.GameItemTypes.None
+                        Dim keyProperty As ItemManager.Item.GameItemTypes = ItemManager.Item.GameItemTypes.None
                         Try
                             ' A cache miss throws KeyNotFoundException, which leads into the parse
                             ' below.
@@ -161,7 +161,7 @@ Partial Public Class ItemManager
         Public Function GetAmmunitionOfType(ByVal ammoType As Item.WeaponProperties.AmmunitionTypes) As ItemCollection
             Dim col As New ItemCollection
             For Each i As Item In _internalList
-                Dim prop As Item.AmmunitionProperties = i.GetProperty(Item.GameItemTypes.AMMUNITION)
+                Dim prop As ItemManager.Item.AmmunitionProperties = i.GetProperty(ItemManager.Item.GameItemTypes.AMMUNITION)
                 If prop IsNot Nothing Then
                     If prop.WeaponType = ammoType Then col.Add(i)
                 End If
@@ -229,7 +229,7 @@ Partial Public Class ItemManager
         End Function
 
         Public Sub RemoveCollection(ByVal array As List(Of Item))
-            For Each item In array
+            For Each item As ItemManager.Item In array
                 ' List.Remove drops only the first occurrence and ignores items that are not in
                 ' the list.
                 _internalList.Remove(item)
@@ -252,7 +252,7 @@ Partial Public Class ItemManager
         Public Sub RemoveTaskItems()
             ' Iterates a copy because matching items are removed from _internalList inside the
             ' loop. Unlike RemoveTaskItem, items that don't qualify stay.
-            For Each item In New List(Of Item)(_internalList)
+            For Each item As ItemManager.Item In New List(Of Item)(_internalList)
                 If item.OriginalLocation IsNot Nothing And item.IsTaskItem Then
                     item.IsTaskItem = False
                     item.OriginalLocation.AddItem(item)
@@ -305,7 +305,7 @@ Partial Public Class ItemManager
             For Each itm As Item In _internalList
                 ' Without sortProperties, scrap is kept out of the name sort. With sortProperties,
                 ' all items are sorted together.
-                If itm.PrimaryItemType = Item.GameItemTypes.SCRAP And sortProperties.Count = 0 Then
+                If itm.PrimaryItemType = ItemManager.Item.GameItemTypes.SCRAP And sortProperties.Count = 0 Then
                     nonTool.Add(itm)
                 Else
                     cra.Add(itm)
@@ -317,10 +317,10 @@ Partial Public Class ItemManager
                 If cra.Count = 1 Then
                     ' List.Sort never calls the comparer for a single element, so the score is
                     ' computed directly to set PositiveSortedItem.
-                    Dim cc As New ItemCollection.ItemFilterSorterByPropertyName(sortProperties(Item.GameItemTypes.TOOL))
+                    Dim cc As New ItemCollection.ItemFilterSorterByPropertyName(sortProperties(ItemManager.Item.GameItemTypes.TOOL))
                     cc.ComputeScore(cra(0))
                 Else
-                    cra.SortBy(ItemFilters.PropertyValue, sortProperties(Item.GameItemTypes.TOOL))
+                    cra.SortBy(ItemFilters.PropertyValue, sortProperties(ItemManager.Item.GameItemTypes.TOOL))
                 End If
             Else
                 cra.SortBy(ItemFilters.Name)
@@ -374,7 +374,7 @@ Partial Public Class ItemManager
                 If highLights IsNot Nothing Then
                     ' For tools and weapons, the highlight points at the first item GetBestOfItem
                     ' returns, when it returns any, instead of at the group's first item.
-                    If obj.Properties.ContainsKey(Item.GameItemTypes.TOOL) Or obj.Properties.ContainsKey(Item.GameItemTypes.WEAPON) Then
+                    If obj.Properties.ContainsKey(ItemManager.Item.GameItemTypes.TOOL) Or obj.Properties.ContainsKey(ItemManager.Item.GameItemTypes.WEAPON) Then
                         Dim bestInv As ItemCollection = ItemManager.GetBestOfItem(obj, Me, worstFirst)
                         If bestInv.Count > 0 Then obj = bestInv(0)
                     End If

@@ -55,6 +55,10 @@ Partial Public Class ItemManager
     End Property
 
     Public Shared EquipmentLoadouts As New Dictionary(Of LocationManager.RaidActions, ItemCollection)
+    ''' <summary>
+    ''' Base step for custom medicine star ratings. ReducesInjuryDuration must equal 1 to 5 times
+    ''' this value exactly to earn any stars.
+    ''' </summary>
     Friend Shared CustomMedicineEffectiveness As Single = 0.2F
     Public Shared CurrentItemPhotoDiaryEntries As New Dictionary(Of LocationManager.Location, List(Of String))
 
@@ -137,6 +141,10 @@ Partial Public Class ItemManager
         Next
     End Sub
 
+    ''' <summary>
+    ''' Keyed by the property name passed to GetStarRatingForProperty. It must be filled before any
+    ''' tooltip for a tool or food is built.
+    ''' </summary>
     Private Shared MaximumItemPropertyRating As New Dictionary(Of String, Single)
     Private Shared CachedMaximumItemPropertyRating As New Dictionary(Of String, Single)
     Public Shared Sub ClearItemRatings()
@@ -303,7 +311,7 @@ Partial Public Class ItemManager
             ' values must be 0, 1 and 2 and must line up with the visibility slots of the rule.
             For xVis As Int32 = 0 To 2 'high, med, low
                 Dim visWeight As Int32 = 0
-                Select Case rRule.Visibility(CType(xVis, Item.ItemDistributionRule.GameItemVisibility))
+                Select Case rRule.ItemVisibilities(CType(xVis, Item.ItemDistributionRule.GameItemVisibility))
                     Case Item.ItemDistributionRule.GameItemVisibilityWeight.High
                         visWeight = 3
                     Case Item.ItemDistributionRule.GameItemVisibilityWeight.Medium

@@ -230,7 +230,7 @@ Partial Public Class SurvivorManager
         For Each i In _Injuries
             For Each e In i.InjuryEffects
                 If e.Enabled = True And e.Inflicted = True Then
-                    If e.EffectTypes = Injury.InjuryEffect.InjuryEffectTypes.MovementModifier Then
+                    If e.InjuryEffect = Injury.InjuryEffect.InjuryEffectTypes.MovementModifier Then
                         Dim m As Single = e.GetModifier()
                         If PainSuppressedTime > 0 Then m *= PainSuppressedMagnitude
                         tempMoveModifier -= m

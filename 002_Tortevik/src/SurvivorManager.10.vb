@@ -517,13 +517,13 @@ Partial Public Class SurvivorManager
                                     ' The id strings must match the lowercase ids given to the
                                     ' Stat fields in SurvivorStatistics exactly, or that stat
                                     ' silently takes no injury penalty.
-                                    If i_e.EffectType = Injury.InjuryEffect.InjuryEffectTypes.VigourModifier And _id = "vigour" Then
+                                    If i_e.InjuryEffect = Injury.InjuryEffect.InjuryEffectTypes.VigourModifier And _id = "vigour" Then
                                         conditionModifiers -= (i_e.GetModifier * painMod)
-                                    ElseIf i_e.EffectType = Injury.InjuryEffect.InjuryEffectTypes.AcumenModifier And _id = "acumen" Then
+                                    ElseIf i_e.InjuryEffect = Injury.InjuryEffect.InjuryEffectTypes.AcumenModifier And _id = "acumen" Then
                                         conditionModifiers -= (i_e.GetModifier * painMod)
-                                    ElseIf i_e.EffectType = Injury.InjuryEffect.InjuryEffectTypes.WitsModifier And _id = "wits" Then
+                                    ElseIf i_e.InjuryEffect = Injury.InjuryEffect.InjuryEffectTypes.WitsModifier And _id = "wits" Then
                                         conditionModifiers -= (i_e.GetModifier * painMod)
-                                    ElseIf i_e.EffectType = Injury.InjuryEffect.InjuryEffectTypes.GritModifier And _id = "grit" Then
+                                    ElseIf i_e.InjuryEffect = Injury.InjuryEffect.InjuryEffectTypes.GritModifier And _id = "grit" Then
                                         conditionModifiers -= (i_e.GetModifier * painMod)
                                     End If
                                 End If

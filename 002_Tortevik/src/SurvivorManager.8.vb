@@ -47,7 +47,7 @@ Partial Public Class SurvivorManager
                 ' assignees.
                 Dim handled As Boolean = False
 
-                For Each loc In LocationManager.Locations
+                For Each loc As LocationManager.Location In LocationManager.Locations
                     For Each t In loc.ActiveTasks
                         If t.AssignedSurvivors.Contains(Me) Then
                             t.AssignedSurvivors.Remove(Me)
@@ -235,7 +235,7 @@ Partial Public Class SurvivorManager
 
         Public Function GetCurrentSurvivorLocation() As LocationManager.Location
 
-            For Each loc In GameState.Locations.AllLocations
+            For Each loc As LocationManager.Location In GameState.Locations.AllLocations
                 If loc.Survivors.Contains(Me) Then
                     Return loc
                 End If
@@ -807,7 +807,7 @@ Partial Public Class SurvivorManager
 
             For Each inj In _Injuries
                 For Each ieff In inj.InjuryEffects
-                    If ieff.EffectType = effectType Then
+                    If ieff.InjuryEffect = effectType Then
                         Dim m As Single = ieff.GetModifier
                         If Me.PainSuppressedTime > 0 Then m *= PainSuppressedMagnitude
                         value -= m

@@ -536,10 +536,6 @@ Partial Public Class SurvivorManager
             Return Nothing
         End Function
 
-        Private _dead As Boolean
-
-        Private _internalZombieInfectionProgression As Single
-
         ''' <summary>
         ''' The Single is rounded to Integer with halves going to the even number, so 2.5 gives 2.
         ''' </summary>

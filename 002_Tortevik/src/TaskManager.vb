@@ -97,7 +97,7 @@ Public Class TaskManager
 
             newTask.PersonalityRequirements = New SurvivorManager.SurvivorPersonality(_personality.Realistic, _personality.Investigative, _personality.Artistic, _personality.Social, _personality.Enterprising, _personality.Conventional)
             ' Copies only the base value of each stat and passes Nothing as the last argument.
-            newTask.StatisticsRequirements = New SurvivorManager.Survivor.SurvivorStatistics(_stats.Vigour.BaseValue, _stats.Acumen.BaseValue, _stats.Wits.BaseValue, _stats.Grit.BaseValue, Nothing)
+            newTask.StatisticsRequirements = New SurvivorManager.Survivor.SurvivorStatistics(_stats.Vigour.BaseValue, _stats.Acumen.BaseValue, _stats.Wits.BaseValue, _stats.Grit.BaseValue, CType(Nothing, SurvivorManager.Survivor))
 
             newTask.TickInterval = _tickInterval
             newTask.IsIdleTask = _idleTask
@@ -294,6 +294,7 @@ Public Class TaskManager
         ''' You can use this to put in various indicators for what should occur in the task. Replace names with tokens and assign a delegate that formats it nicely.
         ''' </summary>
         Public Delegate Function StatusDelegate(ByRef _t As Task) As String
+        Private _statusDelegate As StatusDelegate
 
         ''' <summary>
         ''' The output description of formatted tokens. If there are some tokens in the output parts, warnings will be reported by the error manager.
@@ -378,7 +379,7 @@ Public Class TaskManager
         ''' <summary>
         ''' The statistics a survivor needs to perform the task.
         ''' </summary>
-        Private _stats As New SurvivorManager.Survivor.SurvivorStatistics(5, 5, 5, 5, Nothing)
+        Private _stats As New SurvivorManager.Survivor.SurvivorStatistics(5, 5, 5, 5, CType(Nothing, SurvivorManager.Survivor))
 
         ''' <summary>
         ''' SUGGESTED PRACTICE: Default constants should be used to establish the "normal" conditions of the event. 
@@ -1178,7 +1179,7 @@ Public Class TaskManager
     ''' <remarks></remarks>
     Public Shared Function GetTotalWorkRateForTaskList(ByVal taskList As EventsManager.GameEvent) As Single
         Dim output As Single = 0
-        If taskList.EventType = EventsManager.GameEvents.AssignTasklist Then
+        If taskList.EventType = EventsManager.GameEventTypes.TaskList Then
             Dim survivors As List(Of SurvivorManager.Survivor) = CType(taskList.GetEventData(EventsManager.TokenTypes.AssignedSurvivors, False), List(Of SurvivorManager.Survivor))
             For Each s As SurvivorManager.Survivor In survivors
             Next

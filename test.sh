@@ -1,0 +1,6 @@
+#!/usr/bin/env bash
+# Builds the game, its stand-ins and the tests, then runs the tests under mono in a virtual X display.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build 002_Tortevik/tests/Tortevik.Tests.vbproj -c Release -nologo -v q
+xvfb-run -a mono bin/xunit.console.exe bin/Tortevik.Tests.dll -noappdomain
