@@ -762,7 +762,7 @@ Partial Public Class InterfaceManager
             AnimationWaitHandle.Set()
         End Sub
         Public Shared Sub AddNewAnimation(key As String, animation As AnimationTaskDelegate)
-            Dim newAnim = New Animation(key, InterfaceManager.Animation.AnimationTypes.Foreground, animation, Nothing, Nothing)
+            Dim newAnim = New Animation(key, InterfaceManager.Animator.Animation.AnimationTypes.Foreground, animation, Nothing, Nothing)
             AddAnimation(newAnim)
         End Sub
         Public Shared Function IsAnimationPlaying(key As String)
