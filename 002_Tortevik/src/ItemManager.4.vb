@@ -35,7 +35,7 @@ Partial Public Class ItemManager
             End Get
         End Property
 
-        Private Property _properties() As Dictionary(Of GameItemTypes, ItemProperty)
+        Private Property _properties() As New Dictionary(Of GameItemTypes, ItemProperty)
 
         Public ReadOnly Property Properties() As Dictionary(Of GameItemTypes, ItemProperty)
             Get

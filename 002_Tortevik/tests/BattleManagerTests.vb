@@ -1,0 +1,149 @@
+''' <summary>
+''' Battles: zombies striking survivors, who picks whom, traps, and a location's battle tick.
+''' </summary>
+Public Class BattleManagerTests
+
+    ''' <summary>A zombie that never fails its speed roll, killed without touching the town.</summary>
+    Private Shared Function FastZombie() As ZombieManager.Zombie
+        Return New ZombieManager.Zombie(1, 1, 1, 2) With {.Simulated = True}
+    End Function
+
+    Private Shared Function NewSurvivor(ByVal position As Integer) As SurvivorManager.Survivor
+        Dim s As New SurvivorManager.Survivor With {.Occupation = New SurvivorManager.Occupation}
+        s.BattleProperties.BattlePosition = position
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub ZombieStrikesUntilTheSurvivorDiesAndTheDeathIsRecorded()
+        For Each n In {"Contusions", "Lacerations", "Concussion", "Broken left hand", "Broken right hand", "Broken left arm", "Broken right arm"}
+            SurvivorManager.InjuryDatabase(n) = New SurvivorManager.Injury With {.Name = n}
+        Next
+        Dim s = NewSurvivor(0)
+        ' Injuries this deep make the death roll certain on the next hit.
+        For i = 1 To 4
+            s.Injuries.Add(New SurvivorManager.Injury With {.Name = "Old wound", .InjuryMagnitude = SurvivorManager.Injury.InjuryMagnitudes.Fatal})
+        Next
+        Dim r As New LocationManager.Location.Room
+        Dim br As New BattleManager.BattleResult
+        br.SurvivorBattleResults.Add(s, New BattleManager.SurvivorBattleResult With {.Survivor = s})
+        br.SurvivorsAlive.Add(s)
+        Dim z = FastZombie()
+        BattleManager.ImpromptuBattleSimulationMode = True
+        Try
+            For i = 1 To 500
+                BattleManager.ZombieAttacksSurvivor(z, s, br, Nothing, r, 1.0F)
+            Next
+            Assert.True(s.Dead)
+        Finally
+            BattleManager.ImpromptuBattleSimulationMode = False
+        End Try
+        Dim attacks = br.SurvivorBattleResults(s).AttacksFromZombiesResults
+        Assert.True(attacks.Last.SurvivorKilled)
+        Assert.True(attacks.Take(attacks.Count - 1).All(Function(a) a.Missed))
+        Assert.Same(s, Assert.Single(br.SurvivorsKilled))
+        Assert.Empty(br.SurvivorsAlive)
+        Assert.Same(r, br.SurvivorDeathRoom(s))
+        Assert.Same(z, Assert.Single(br.ZombiesInvolved))
+        Assert.Equal({r}, br.GetRoomsSurvivorsDiedIn())
+    End Sub
+
+    <Fact>
+    Public Sub ImpromptuFightEndsWithEveryZombieInvolvedAndItsAttacksRecorded()
+        Dim s = NewSurvivor(0)
+        Dim zombies As New ZombieManager.ZombieCollection
+        For i = 1 To 2
+            ' Zombies that never hit, so the survivor lives whoever wins.
+            zombies.Add(New ZombieManager.Zombie(True) With {.Simulated = True, .AccuracyPenalty = 1})
+        Next
+        Dim br = BattleManager.DoImpromptuBattleSimulation(New SurvivorManager.SurvivorCollection({s}), zombies, Nothing, 5)
+        Assert.True(br.SurvivorsWon Or br.MaxDurationReached)
+        Assert.Equal(zombies.ToArray, br.ZombiesInvolved.ToArray)
+        Assert.InRange(br.SurvivorBattleResults(s).AttacksFromZombiesResults.Count, 2, 10)
+        Assert.Empty(br.SurvivorsKilled)
+    End Sub
+
+    <Fact>
+    Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
+        Dim far = NewSurvivor(3), near = NewSurvivor(1)
+        Dim both As New SurvivorManager.SurvivorCollection({far, near})
+        Dim z = FastZombie(), holder = FastZombie()
+        Assert.Same(near, BattleManager.GetBestTargetForZombieFromList(z, both))
+        Assert.Null(BattleManager.GetBestTargetForZombieFromList(z, New SurvivorManager.SurvivorCollection))
+
+        holder.BattleProperties.GrabbedSurvivor = far
+        Assert.Same(far, BattleManager.GetBestTargetForZombieFromList(holder, both))
+        Dim zombies As New ZombieManager.ZombieCollection
+        zombies.Add(z)
+        zombies.Add(holder)
+        Assert.Same(holder, BattleManager.SurvivorPickTargetsFromZombies(far, zombies)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TrapsStrikeUpToTheirTargetsSlowAndWearOut()
+        Dim r As New LocationManager.Location.Room
+        Dim zs = {FastZombie(), FastZombie(), FastZombie()}
+        For Each z In zs
+            r.Zombies.Add(z)
+        Next
+        r.ActiveTraps.Add(LocationManager.Location.Room.Trap.FromGlobal("Spikes|High|None|2|1"))
+        Dim net = LocationManager.Location.Room.Trap.FromGlobal("Net|None|Immobile|1|2")
+        r.ActiveTraps.Add(net)
+        Dim speed As Integer = zs(2).Speed
+        Dim br As New BattleManager.BattleResult
+
+        BattleManager.DoTraps(Nothing, r, zs(2), br, True)
+
+        ' The net only springs when the spikes left their first target alive.
+        Assert.Equal(zs(2).IsDead, br.FiredTraps.Count = 1)
+        Dim spikes = br.FiredTraps(0)
+        Assert.Equal({zs(2), zs(0)}, spikes.TargetsHit.ToArray)
+        Assert.Equal(2, spikes.ZombieDamageResults.Count)
+        Assert.Equal(0, spikes.UsesLeft)
+        Assert.Equal({net}, r.ActiveTraps.ToArray)
+        If zs(2).IsDead = False Then
+            Assert.Equal(1, net.Uses)
+            Assert.True(zs(2).Speed < speed)
+            Assert.All(br.FiredTraps(1).ZombieDamageResults(0).AffectedLimbs, Sub(a) Assert.True(a.Destroyed))
+        End If
+    End Sub
+
+    <Fact>
+    Public Sub TickBringsZombiesThroughTheDoorAsWideAsItIsAndStartsTheBattle()
+        Dim l As New LocationManager.Location
+        Dim held As New LocationManager.Location.Room With {.RoomSize = LocationManager.Location.Room.RoomSizes.Large}
+        Dim hall As New LocationManager.Location.Room With {.RoomSize = LocationManager.Location.Room.RoomSizes.Large}
+        Dim door As New LocationManager.Location.Entry With {.Size = LocationManager.Location.Entry.EntrySizes.Small}
+        held.Doors.Add(door)
+        l.Rooms.Add(held)
+        l.Rooms.Add(hall)
+        Dim s = NewSurvivor(0)
+        l.Survivors.Add(s)
+        held.Survivors.Add(s)
+        For i = 1 To 4
+            Dim z = FastZombie()
+            z.AccuracyPenalty = 1
+            hall.Zombies.Add(z)
+        Next
+        EventsManager.ExternalDelegates.SetPreBattleSetupProcessor(Sub(loc, res) res.InformationStrings("set up") = "")
+        BattleManager.Reset()
+
+        BattleManager.DoBattleSimulationTickForLocation(l)
+        BattleManager.DoBattleSimulationTickForLocation(l)
+
+        Assert.Equal(2, held.Zombies.Count)
+        Assert.Equal(2, door.ZombiesAttackedThrough)
+        Dim br = BattleManager.CumulativeBattleResults(l)
+        Assert.True(br.BattleStarted)
+        Assert.True(br.InformationStrings.ContainsKey("set up"))
+        Assert.Equal(held.Zombies.ToArray, br.ZombiesInvolved.ToArray)
+        Assert.Equal({hall, held}, held.Zombies(0).BattleProperties.Movements(0).ToArray)
+        Assert.Contains(l, BattleManager.LocationsWhereBattlesOccurred)
+
+        BattleManager.CheckForOverwhelmedDilemma(l)
+        Assert.Equal(24, l.OverwhelmedDilemmaCooldown)
+        BattleManager.Reset()
+        Assert.False(BattleManager.IsBattleOngoing)
+    End Sub
+
+End Class
