@@ -200,7 +200,7 @@ Public Class MapManager
 
     ''' <summary>
     ''' The house number comes from the door's cell along the street: odd on the side above or
-    ''' left of it, even on the other, so "14 Elm Street" and "15 Elm Street" face each other.
+    ''' left of it, even on the other, so "13 Elm Street" and "14 Elm Street" face each other.
     ''' </summary>
     Public Shared Function CalculateStreetAddressForBuilding(ByVal b As Building) As String
         Dim box As Rectangle = b.BoundingBox
