@@ -175,7 +175,7 @@ Public Class DataManager
     ''' loaded before them; the rest waits in GameObjectsWaitingPostLoad.
     ''' </summary>
     Public Shared Sub LoadGame()
-        Dim document As New Xml.XmlDocument
+        Dim document As New Xml.XmlDocument With {.PreserveWhitespace = True}
         document.Load(SavedGamePath)
         SavedGame = New SavedGameFile
         Dim game As New ObjectLoader(Of GameManager.StateInformation)(document.DocumentElement)
@@ -227,7 +227,7 @@ Public Class DataManager
     ''' Reads only the mode of the saved game, so that the load can set it before anything else.
     ''' </summary>
     Public Shared Function GetGameModeFromSavedGame() As GameManager.GameModes
-        Dim document As New Xml.XmlDocument
+        Dim document As New Xml.XmlDocument With {.PreserveWhitespace = True}
         document.Load(SavedGamePath)
         Return Decode(document.DocumentElement.SelectSingleNode("v[@n='CurrentGameMode']"), GetType(GameManager.GameModes), Nothing)
     End Function
@@ -447,7 +447,7 @@ Public Class DataManager
         Private _list As Xml.XmlElement
 
         Public Sub New(obj As Object)
-            Me.New(obj, New Xml.XmlDocument)
+            Me.New(obj, New Xml.XmlDocument With {.PreserveWhitespace = True})
             _node.OwnerDocument.AppendChild(_node)
         End Sub
 
