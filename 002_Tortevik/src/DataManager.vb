@@ -17,8 +17,8 @@ Public Class DataManager
     Public Shared DataFilePath As String = IO.Path.Combine(Application.StartupPath, "data")
 
     ''' <summary>
-    ''' True from the start of a load until the game ends. LoadingGame asks the load worker to read
-    ''' the saved game instead of starting a new one.
+    ''' LoadingGame asks the load worker to read the saved game instead of starting a new one; the
+    ''' worker then sets IsPlayingSavedGame. ResultsSent marks the game's results as submitted.
     ''' </summary>
     Public Shared IsPlayingSavedGame As Boolean
     Public Shared LoadingGame As Boolean
