@@ -870,6 +870,15 @@ Partial Public Class DX9Renderer
     Private Shared cachedWidget As List(Of Widget)
     Private Shared cachedCentre As List(Of Point)
 
+    ''' <summary>
+    ''' The destination points queued since StartDrawing, one per queued draw.
+    ''' </summary>
+    Public Shared ReadOnly Property DrawCoordinates As List(Of Point)
+        Get
+            Return cacheddstPoint
+        End Get
+    End Property
+
     ' Copies text onto the graphics layer to be rendered by markFinishedDrawing().
     Public Shared Sub WriteToGraphics(text As String, textfont As Drawing.Font, textrect As Rectangle, fontsize As Integer, colour As Color)
         If KillingRenderer Then Exit Sub
@@ -891,7 +900,7 @@ Partial Public Class DX9Renderer
     End Sub
 
     ' Copies an image (as in, one of our TexturePlus classes) onto the graphics layer to rendered by markFinishedDrawing().
-    Public Shared Sub DrawToGraphics(image As TexturePlus, srcRect As Rectangle, dstPoint As Point, Optional rotation As Single = 0, Optional alpha As Integer = 255, Optional scaling As Single = 1, Optional customCentrePoint As Point = Nothing)
+    Public Shared Sub DrawToGraphics(image As TexturePlus, srcRect As Rectangle, Optional dstPoint As Point = Nothing, Optional rotation As Single = 0, Optional alpha As Integer = 255, Optional scaling As Single = 1, Optional customCentrePoint As Point = Nothing)
         If KillingRenderer Then Exit Sub
 
         cachedTextures.Add(image)
@@ -1193,6 +1202,37 @@ Partial Public Class DX9Renderer
 
         Public Sub New()
 
+        End Sub
+
+        ''' <summary>
+        ''' Loads the image in the stream, from its position on, as a texture of the image's own size.
+        ''' </summary>
+        Public Sub New(source As Stream, format As Format, pool As Pool, usage As Usage)
+            Dim info As ImageInformation
+            _textureData = SlimDX.Direct3D9.Texture.FromStream(m_Device, source, 0, 0, 1, usage, format, pool, Filter.None, Filter.None, 0, info)
+            SetBounds(New Rectangle(0, 0, info.Width, info.Height))
+        End Sub
+
+        ''' <summary>
+        ''' Wraps a texture already made, such as a render result, whose drawn area is bounds.
+        ''' </summary>
+        Public Sub New(texture As Texture, bounds As Rectangle)
+            _textureData = texture
+            SetBounds(bounds)
+        End Sub
+
+        ''' <summary>
+        ''' Sets the size from the bounds and lists the texture in LoadedTextures, which CleanUp frees.
+        ''' </summary>
+        Private Sub SetBounds(bounds As Rectangle)
+            _bounds = bounds
+            _size = bounds.Size
+            _center = New Point(bounds.Width \ 2, bounds.Height \ 2)
+            _info.Width = bounds.Width
+            _info.Height = bounds.Height
+            SyncLock LoadedTextures
+                LoadedTextures.Add(Me)
+            End SyncLock
         End Sub
 
         Public ForceFullDisposal As Boolean = False

@@ -57,6 +57,10 @@ Partial Public Class ItemManager
         Public Shared Operator /(ByVal vi As VariableInteger, ByVal i As Integer) As Integer
             Return vi.Value / i
         End Operator
+        ''' <summary>Whole division, dropping the remainder: 7 \ 2 gives 3.</summary>
+        Public Shared Operator \(ByVal vi As VariableInteger, ByVal i As Integer) As Integer
+            Return vi.Value \ i
+        End Operator
         Public Shared Operator *(ByVal vi As VariableInteger, ByVal i As Integer) As Integer
             Return vi.Value * i
         End Operator

@@ -249,6 +249,70 @@ Public Class PathFinder
     End Function
 
     ''' <summary>
+    ''' A* search from start to finish, both in world units, over the cells of CollisionGrid that
+    ''' hold a non-zero value; a cell holding 0 is blocked. Steps go to the eight neighbouring cells.
+    ''' Returns the corners of the cells walked, start first and finish last, or an empty list when
+    ''' no way through exists. Each search needs a new PathFinder.
+    ''' </summary>
+    Public Function FindPath(ByVal start As Point, ByVal finish As Point) As List(Of Point)
+        SourceNode = CreateNode(CInt(start.X / GridDivider), CInt(start.Y / GridDivider))
+        DestinationNode = CreateNode(CInt(finish.X / GridDivider), CInt(finish.Y / GridDivider))
+        SourceNode.h = CalculateHeuristicScore(SourceNode, DestinationNode)
+        SourceNode.f = SourceNode.h
+        OpenNodes.Push(SourceNode, SourceNode.f)
+        OpenNodesTracker.Add(GenerateNodeKey(SourceNode), SourceNode)
+
+        While OpenNodes.Count > 0
+            CurrentNode = OpenNodes.Pop()
+            Dim key As String = GenerateNodeKey(CurrentNode)
+            ' A node pushed again with a better score leaves its older entry in the heap; that
+            ' entry comes out after the node has been closed and is skipped.
+            If ClosedNodes.ContainsKey(key) Then Continue While
+            If CurrentNode.GridLocation = DestinationNode.GridLocation Then
+                Dim path As List(Of Point) = ReconstructPath(CurrentNode, NodeList)
+                path.Reverse()
+                Return path
+            End If
+            OpenNodesTracker.Remove(key)
+            ClosedNodes.Add(key, CurrentNode)
+
+            For Each n As PathNode In RemoveFromList(GetNeighbours(CurrentNode), ClosedNodes)
+                Dim g As Integer = CurrentNode.g + CalculateGScore(CurrentNode, n)
+                Dim openNode As PathNode = DoesNotHave(OpenNodesTracker, n)
+                If openNode Is Nothing Then
+                    n.h = CalculateHeuristicScore(n, DestinationNode)
+                    openNode = n
+                    OpenNodesTracker.Add(GenerateNodeKey(n), n)
+                ElseIf g >= openNode.g Then
+                    Continue For
+                End If
+                openNode.Parent = CurrentNode
+                openNode.g = g
+                openNode.f = g + openNode.h
+                OpenNodes.Push(openNode, openNode.f)
+            Next
+        End While
+        Return NodeList
+    End Function
+
+    Private Function CreateNode(ByVal x As Integer, ByVal y As Integer) As PathNode
+        Return New PathNode With {.GridLocation = New Point(x, y), .Location = New Point(x * GridDivider, y * GridDivider)}
+    End Function
+
+    ''' <summary>
+    ''' The cells around the node that lie inside the grid and are not blocked.
+    ''' </summary>
+    Private Function GetNeighbours(ByVal node As PathNode) As List(Of PathNode)
+        Dim res As New List(Of PathNode)
+        For x = Math.Max(node.GridLocation.X - 1, 0) To Math.Min(node.GridLocation.X + 1, CollisionGrid.GetUpperBound(0))
+            For y = Math.Max(node.GridLocation.Y - 1, 0) To Math.Min(node.GridLocation.Y + 1, CollisionGrid.GetUpperBound(1))
+                If CollisionGrid(x, y) <> 0 And (x <> node.GridLocation.X Or y <> node.GridLocation.Y) Then res.Add(CreateNode(x, y))
+            Next
+        Next
+        Return res
+    End Function
+
+    ''' <summary>
     ''' The rect is in world units. The range starts one cell before it and is clamped to the grid.
     ''' "/" is floating division, and the Integer conversion rounds half to even: with GridDivider
     ''' 10, X 25 gives 1.5 → 2 and Right 45 gives 4.5 → 4.

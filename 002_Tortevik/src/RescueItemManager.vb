@@ -1,0 +1,119 @@
+''' <summary>
+''' The rescue items: notes, photos, the radio and the map that lead the survivors out of town.
+''' The scripts define them (RescueItem_&lt;Name&gt;_Initialise and _OnAddToCurrentGame, loaded by
+''' EventsManager); a game adds them, and the survivors discover them one by one.
+''' </summary>
+Public Class RescueItemManager
+
+    ''' <summary>Every rescue item loaded from the scripts, by the name in its method names.</summary>
+    Public Shared RescueItemDatabase As New Dictionary(Of String, RescueItem)
+
+    ''' <summary>The items discovered in the current game, in the order they were found.</summary>
+    Public Shared DiscoveredRescueItems As New List(Of RescueItem)
+
+    Public Enum RescueItemTypes
+        ''' <summary>Written on paper; the text is the note.</summary>
+        Note
+        ''' <summary>A photograph; its texture is a jpg unless named as a png.</summary>
+        Photo
+        ''' <summary>The radio; the text is what it shows.</summary>
+        Radio
+        Map
+    End Enum
+
+    Public Class RescueItem
+
+        ''' <summary>Runs when the item is added to a game, so the script can fill in its text.</summary>
+        Public Delegate Sub OnGameAddDelegate(ByRef item As RescueItem)
+
+        ''' <summary>Where the item sits beside the diary.</summary>
+        Public Enum RescueItemDockings
+            None
+            Inside
+            Right
+        End Enum
+
+        ''' <summary>The name in the script's method names, the item's key in RescueItemDatabase.</summary>
+        Public InternalTokenName As String
+        Public Name As String
+        Public RescueItemType As RescueItemTypes
+        ''' <summary>The text written on the item.</summary>
+        Public Text As String
+        ''' <summary>The margins of the text on the texture.</summary>
+        Public Offset As Padding
+        Public Texture As DX9Renderer.TexturePlus
+        Public Font As InterfaceManager.GameFonts
+        ''' <summary>The game the item belongs to: "rescue" or "repair".</summary>
+        Public RescueItemGroup As String
+        Public Dock As RescueItemDockings
+        ''' <summary>The widget that shows the item once discovered, made by the game window.</summary>
+        Public UIWidget As Widget
+
+        Private _sourceModule As String
+        Private _onGameAdd As OnGameAddDelegate
+        Private _isInGame As Boolean
+
+        Public Sub New(sourceModule As String, name As String, type As RescueItemTypes, text As String, offset As Padding,
+                       texture As DX9Renderer.TexturePlus, onGameAdd As [Delegate], font As InterfaceManager.GameFonts, group As String)
+            _sourceModule = sourceModule
+            _onGameAdd = onGameAdd
+            Me.Name = name
+            RescueItemType = type
+            Me.Text = text
+            Me.Offset = offset
+            Me.Texture = texture
+            Me.Font = font
+            RescueItemGroup = group
+        End Sub
+
+        ''' <summary>The script library the item was loaded from.</summary>
+        Public Function GetSourceModule() As String
+            Return _sourceModule
+        End Function
+
+        Public ReadOnly Property IsInGame As Boolean
+            Get
+                Return _isInGame
+            End Get
+        End Property
+
+        Public ReadOnly Property IsDiscovered As Boolean
+            Get
+                Return DiscoveredRescueItems.Contains(Me)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Puts the item in the current game and runs its script, which fills in the text. With
+        ''' discover it is discovered at once.
+        ''' </summary>
+        Public Sub AddToCurrentGame(Optional discover As Boolean = False)
+            _isInGame = True
+            _onGameAdd.Invoke(Me)
+            If discover Then Me.Discover()
+        End Sub
+
+        ''' <summary>
+        ''' Lists the item as discovered and shows its widget, animating it in when animate is set.
+        ''' An item already discovered is left as it is.
+        ''' </summary>
+        Public Sub Discover(Optional animate As Boolean = True)
+            If IsDiscovered Then Exit Sub
+            DiscoveredRescueItems.Add(Me)
+            If UIWidget Is Nothing Then Exit Sub
+            UIWidget.Show()
+            If animate Then InterfaceManager.Animator.AnimateWidget(UIWidget)
+        End Sub
+
+        ''' <summary>
+        ''' The item is no longer discovered and its widget is hidden. It stays in the game, to be
+        ''' discovered again.
+        ''' </summary>
+        Public Sub Lose()
+            DiscoveredRescueItems.Remove(Me)
+            If UIWidget IsNot Nothing Then UIWidget.Hide()
+        End Sub
+
+    End Class
+
+End Class
