@@ -65,13 +65,13 @@ Partial Public Class InterfaceManager
     Private Shared _takingSnapshot As Boolean
 
     '* === TURNING OFF OR CREATING NEW ASSETS >> MESSES UP THE ANIMATOR UNLESS ========================================================================================================================
-    Private Shared AvailableSurvivorTokenTextureNames As Generic.List(Of String)
+    Private Shared AvailableSurvivorTokenTextureNames As New Generic.List(Of String)
 
     ''' <summary>
     ''' Portraits already handed out by GetValidSurvivorPortrait. Nothing is ever removed in this
     ''' class.
     ''' </summary>
-    Private Shared usedPortraits As Generic.List(Of DX9Renderer.TexturePlus)
+    Private Shared usedPortraits As New Generic.List(Of DX9Renderer.TexturePlus)
 
     '* GRAYSCALE, LIGH9TNING AND SCREEN SHAKE, CANDLE GLOW, AND OUTLINE VARIABLES ==================================================================================================================
     Private Shared LightningInitialised As Boolean
@@ -112,12 +112,12 @@ Partial Public Class InterfaceManager
     ''' One image per view, stored when the view is left going forwards. AnimationWatcher puts the
     ''' town map image back as GameView after a backwards change into the town map.
     ''' </summary>
-    Private Shared GameViewStateSnapshots As Dictionary(Of GameViewStates, DX9Renderer.TexturePlus)
+    Private Shared GameViewStateSnapshots As New Dictionary(Of GameViewStates, DX9Renderer.TexturePlus)
     ''' <summary>
     ''' Textures made by GenerateGameViewSnapshot. SetGameViewState disposes those that are neither
     ''' the current view nor a stored snapshot.
     ''' </summary>
-    Private Shared GeneratedTextures As Generic.List(Of DX9Renderer.TexturePlus)
+    Private Shared GeneratedTextures As New Generic.List(Of DX9Renderer.TexturePlus)
     Private Shared OriginalTownMapSnapshot As DX9Renderer.TexturePlus
     Public Shared StateChangeDirection As StateChangeDirections
     Public Shared OldSnapshot As DX9Renderer.TexturePlus
@@ -133,7 +133,7 @@ Partial Public Class InterfaceManager
     Private Shared _MainWindow As Main
     Private Shared CentredStringFormat As StringFormat
     Private Shared NoteStringFormat As StringFormat
-    Private Shared PhotoTextBrush As SolidBrush
+    Private Shared PhotoTextBrush As New SolidBrush(Color.Black)
 
 
     Private Shared _bookBloodSplatTexture As DX9Renderer.TexturePlus
@@ -143,8 +143,8 @@ Partial Public Class InterfaceManager
     Public Shared QueuedBloodSplat As Boolean
     Public Shared QueuedSplatIsOilStain As Boolean
 
-    Private Shared AvailableSplats As Generic.List(Of String)
-    Private Shared AvailableStains As Generic.List(Of String)
+    Private Shared AvailableSplats As New Generic.List(Of String)
+    Private Shared AvailableStains As New Generic.List(Of String)
 
     Private Shared _FortificationPhotos As Dictionary(Of Integer, DX9Renderer.TexturePlus)
     Private Shared _SurviveResourcePhotos As Dictionary(Of String, DX9Renderer.TexturePlus)
@@ -157,7 +157,7 @@ Partial Public Class InterfaceManager
     Private Shared _movingControl As Control
 
     Public Shared SharedFontCollection As PrivateFontCollection
-    Private Shared SharedFontHandles As Dictionary(Of String, IntPtr)
+    Private Shared SharedFontHandles As New Dictionary(Of String, IntPtr)
 
     Public Shared Event StateChangeCompleted(newState As GameViewStates, oldState As GameViewStates)
 
@@ -2355,8 +2355,12 @@ Partial Public Class InterfaceManager
         Dim nFonts As Int32 = 0
 
         ' Registers the same data with GDI as well as GDI+. Text drawn through GDI can then use
-        ' the font. The returned handle is kept by family name in SharedFontHandles.
-        _hFont = AddFontMemResourceEx(ptr, fontData.Length, IntPtr.Zero, nFonts)
+        ' the font. The returned handle is kept by family name in SharedFontHandles. Without GDI
+        ' (mono outside Windows has no Gdi32.dll) GDI+ alone holds the font.
+        Try
+            _hFont = AddFontMemResourceEx(ptr, fontData.Length, IntPtr.Zero, nFonts)
+        Catch ex As DllNotFoundException
+        End Try
 
         Marshal.FreeHGlobal(ptr)
 
