@@ -681,14 +681,15 @@ Partial Public Class DX9Renderer
 
                 End If
 
-                ' Set the render target as the back buffer
-                m_Device.SetRenderTarget(0, BackBufferSurface)
+                ' Set the render target as the back buffer, or on the alternate path the surface
+                ' that is copied to it
+                m_Device.SetRenderTarget(0, If(UseAlternateRenderingPath, renderSurface, BackBufferSurface))
 
                 ' Create a new sprite class instance
                 Dim winDraw As New Sprite(m_Device)
 
-                ' The off-screen EndDrawing leaves its own surface bound, so the back buffer
-                ' captured at initialisation is rebound just above before clearing.
+                ' The off-screen EndDrawing leaves its own surface bound, so the target is
+                ' rebound just above before clearing.
                 m_Device.Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.FromArgb(0, 0, 0, 0), 1, 0)
                 ' Begin the scene...
                 m_Device.BeginScene()

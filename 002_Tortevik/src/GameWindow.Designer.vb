@@ -31,6 +31,7 @@ Partial Class GameWindow
         Me.pn_Game.Location = New System.Drawing.Point(0, 0)
         Me.pn_Game.Name = "pn_Game"
         Me.pn_Game.Size = New System.Drawing.Size(1024, 768)
+        Me.pn_Game.SuppressPainting = True
         Me.pn_Game.TabIndex = 0
         '
         'GameWindow

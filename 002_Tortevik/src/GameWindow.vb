@@ -25,6 +25,7 @@ Public Class GameWindow
     Private Watch As Widget
     ''' <summary>The darkness over the view while FadeView lightens it, 255 to 0.</summary>
     Private _fade As Integer
+    Private LastFrame As Integer
 
     Public Class SurvivorWidgetGroup
         Public Survivor As SurvivorManager.Survivor
@@ -64,6 +65,7 @@ Public Class GameWindow
         Next
         Watch = New Widget("Watch", pn_Game, New Point(904, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
         Watch.EnableGlowOnHover()
+        AddHandler InterfaceManager.Animator.CompletedAnimations, AddressOf AnimationsReported
     End Sub
 
     ''' <summary>
@@ -85,12 +87,17 @@ Public Class GameWindow
     End Sub
 
 #Region "Frame"
-    Private Sub pn_Game_Paint(sender As Object, e As PaintEventArgs) Handles pn_Game.Paint
-        DrawFrame()
+    ''' <summary>
+    ''' The renderer owns pn_Game, which paints nothing itself: a frame is drawn on each report of
+    ''' the animator, at most one every 15 ms.
+    ''' </summary>
+    Private Sub AnimationsReported(animations As List(Of String))
+        If Visible AndAlso Environment.TickCount - LastFrame >= 15 Then DrawFrame()
     End Sub
 
     Private Sub DrawFrame()
         If Not DX9Renderer.CanRender Then Exit Sub
+        LastFrame = Environment.TickCount
         DX9Renderer.StartDrawing()
         If GameView IsNot Nothing Then DX9Renderer.DrawToGraphics(GameView, GameView.GetBounds, Point.Empty)
         If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary Then InterfaceManager.DrawCandleGlow()
@@ -164,7 +171,7 @@ Public Class GameWindow
         If Watch Is Nothing Then Exit Sub
         Dim t As Date = If(EventsManager.IsSimulationRunning, EventsManager.GetBufferedSimulationTime, GameState.Time.Now)
         Watch.Text = t.ToString(If(GameManager.GameOptions.MilitaryTimeFormat, "HH:mm", "h:mm tt"), InterfaceManager.DefaultCultureInfo)
-        If force Then pn_Game.Invalidate()
+        If force Then ForceRedraw()
     End Sub
 
     ''' <summary>The watch glows when the mouse comes over it, inviting the end of the turn.</summary>

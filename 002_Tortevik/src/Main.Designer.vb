@@ -36,6 +36,7 @@ Partial Class Main
         Me.pn_Menu.Location = New System.Drawing.Point(0, 0)
         Me.pn_Menu.Name = "pn_Menu"
         Me.pn_Menu.Size = New System.Drawing.Size(1024, 768)
+        Me.pn_Menu.SuppressPainting = True
         Me.pn_Menu.TabIndex = 0
         '
         'lbl_Version

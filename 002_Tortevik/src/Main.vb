@@ -13,6 +13,8 @@ Public Class Main
     Private SelectedMode As GameManager.GameModes = GameManager.GameModes.Rescue
     Private Clouds As Widget
     Private CloudSteps As Integer
+    Private Redraw As Boolean
+    Private LastFrame As Integer
 
     Private Sub Main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         If Not StartUp() Then
@@ -131,7 +133,7 @@ Public Class Main
             HoverTextures(greenlight) = {"greenlight_off.png", "greenlight_on.png"}
             AddHandler greenlight.Click, Sub() Call New PromoWindow().ShowDialog(Me)
         End If
-        pn_Menu.Invalidate()
+        Redraw = True
     End Sub
 
     ''' <summary>Classic, repair or survive, the chosen one marked; then start game or return to menu.</summary>
@@ -153,7 +155,7 @@ Public Class Main
         y = AddMenuItem("gamemodemenu_startgame.png", y + 16, Sub() StartGame(False))
         AddMenuItem("gamemodemenu_returntomenu.png", y, AddressOf ShowMenuItems)
         UpdateHoverTextures()
-        pn_Menu.Invalidate()
+        Redraw = True
     End Sub
 
     Private Function AddMenuWidget(textureName As String, location As Point) As Widget
@@ -206,25 +208,30 @@ Public Class Main
             Dim x As Integer = Clouds.Location.X + 1
             If x > FrameArea.Width Then x = -Clouds.Bounds.Width
             Clouds.Location = New Point(x, 0)
+            Redraw = True
         End If
         Return False
     End Function
 
+    ''' <summary>
+    ''' The renderer owns pn_Menu, which paints nothing itself: a frame is drawn on the animator's
+    ''' report when the menu has changed or a glow is running, at most one every 15 ms.
+    ''' </summary>
     Private Sub AnimationsReported(animations As List(Of String))
-        If Visible AndAlso InterfaceManager.Animator.GetRunningAnimations.Count > 0 Then pn_Menu.Invalidate()
-    End Sub
-
-    Private Sub pn_Menu_Paint(sender As Object, e As PaintEventArgs) Handles pn_Menu.Paint
-        If Not DX9Renderer.CanRender Then Exit Sub
-        DX9Renderer.StartDrawing()
-        WidgetManager.QueueWidgets(pn_Menu)
-        DX9Renderer.EndDrawing(Nothing, FrameArea, FrameArea)
+        If Not Visible OrElse Environment.TickCount - LastFrame < 15 Then Exit Sub
+        If Redraw OrElse InterfaceManager.Animator.GetRunningAnimations.Exists(Function(a) a <> "MainMenuClouds") Then
+            Redraw = False
+            LastFrame = Environment.TickCount
+            DX9Renderer.StartDrawing()
+            WidgetManager.QueueWidgets(pn_Menu)
+            DX9Renderer.EndDrawing(Nothing, FrameArea, FrameArea)
+        End If
     End Sub
 
     Private Sub pn_Menu_MouseMove(sender As Object, e As MouseEventArgs) Handles pn_Menu.MouseMove
         WidgetManager.MouseMove(e.Location)
         UpdateHoverTextures()
-        pn_Menu.Invalidate()
+        Redraw = True
     End Sub
 
     Private Sub pn_Menu_MouseUp(sender As Object, e As MouseEventArgs) Handles pn_Menu.MouseUp
