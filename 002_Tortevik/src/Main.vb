@@ -99,7 +99,7 @@ Public Class Main
         GameManager.GameOptions.LastShownBackgrounds = String.Join(",", shown)
         GameManager.GameOptions.Save()
 
-        AddMenuWidget("main_background" & background & ".jpg", Point.Empty)
+        AddMenuWidget("main_background" & background & ".jpg", Point.Empty).Size = FrameArea.Size
         Clouds = AddMenuWidget("clouds.png", Point.Empty)
         AddMenuWidget("logo.png", New Point(48, 40))
         Dim rating As Widget = AddMenuWidget("rating.png", Point.Empty)
@@ -218,7 +218,7 @@ Public Class Main
     ''' report when the menu has changed or a glow is running, at most one every 15 ms.
     ''' </summary>
     Private Sub AnimationsReported(animations As List(Of String))
-        If Not Visible OrElse Environment.TickCount - LastFrame < 15 Then Exit Sub
+        If Not Visible OrElse lbl_Progress.Visible OrElse Environment.TickCount - LastFrame < 15 Then Exit Sub
         If Redraw OrElse InterfaceManager.Animator.GetRunningAnimations.Exists(Function(a) a <> "MainMenuClouds") Then
             Redraw = False
             LastFrame = Environment.TickCount
@@ -241,8 +241,9 @@ Public Class Main
 #End Region
 
 #Region "Items"
+    ''' <summary>The single saved game, which DataManager keeps in the player's folder.</summary>
     Private Function SavedGameExists() As Boolean
-        Return DataManager.SavedGame IsNot Nothing
+        Return IO.File.Exists(IO.Path.Combine(DataManager.GameUserDataPath, "savegame.xml"))
     End Function
 
     ''' <summary>A new game in the chosen mode, or the saved game; the game window opens when it is made.</summary>

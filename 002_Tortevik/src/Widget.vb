@@ -11,7 +11,7 @@ Public Class Widget
     Public Parent As Control
     ''' <summary>Top left corner on the surface it is drawn on.</summary>
     Public Location As Point
-    ''' <summary>The area of the text. A widget with a texture takes the texture's size.</summary>
+    ''' <summary>The widget's size; left empty, a widget with a texture takes the texture's.</summary>
     Public Size As Size
     Public Text As String = ""
     Public Font As Font
@@ -74,7 +74,7 @@ Public Class Widget
 
     Public ReadOnly Property Bounds As Rectangle
         Get
-            If Texture IsNot Nothing Then Return New Rectangle(Location, New Size(Texture.Width, Texture.Height))
+            If Size.IsEmpty AndAlso Texture IsNot Nothing Then Return New Rectangle(Location, New Size(Texture.Width, Texture.Height))
             Return New Rectangle(Location, Size)
         End Get
     End Property

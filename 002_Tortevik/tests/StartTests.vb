@@ -1,0 +1,80 @@
+''' <summary>
+''' The start's pieces as the game joins them: widgets found by name and by the mouse, highlights,
+''' the game window's keys, and the options dialog.
+''' </summary>
+Public Class StartTests
+
+    <Fact>
+    Public Sub TheMouseFindsTheTopmostWidgetOfTheLastFrame()
+        Dim owner As New Windows.Forms.Panel
+        Dim low As New Widget("StartTests_low", owner, New Point(0, 0)) With {.Size = New Size(50, 50)}
+        Dim high As New Widget("StartTests_high", owner, New Point(25, 25)) With {.Size = New Size(50, 50)}
+        Assert.Same(high, WidgetManager.GetWidget("StartTests_high"))
+        Using bmp As New Bitmap(100, 100), g As Graphics = Graphics.FromImage(bmp)
+            low.Draw(g, False)
+            high.Draw(g, False)
+        End Using
+        WidgetManager.ResetDrawOrder()
+        Assert.Same(high, WidgetManager.GetWidgetAt(New Point(30, 30)))
+        Assert.Same(low, WidgetManager.GetWidgetAt(New Point(10, 10)))
+        Assert.Null(WidgetManager.GetWidgetAt(New Point(90, 10)))
+    End Sub
+
+    <Fact>
+    Public Sub TheHighlightUnderTheMouseIsSelectedAndItsCallbackRunsOnClick()
+        Dim clicked As Widget.Highlight = Nothing
+        Dim w As New Widget("StartTests_text", New Windows.Forms.Panel, Point.Empty) With {.Size = New Size(400, 40), .Font = New Font(FontFamily.GenericSansSerif, 20, GraphicsUnit.Pixel), .Text = "pick this one"}
+        Dim h As New Widget.Highlight(5, 4, Color.Maroon, Color.Red, "this", Sub(x) clicked = x)
+        w.Highlights.Add(h)
+        Dim inside As Point
+        Using bmp As New Bitmap(400, 40), g As Graphics = Graphics.FromImage(bmp)
+            w.Draw(g, False)
+            Dim r As RectangleF = h.Area.GetBounds(g)
+            inside = New Point(CInt(r.X + r.Width / 2), CInt(r.Y + r.Height / 2))
+        End Using
+        WidgetManager.ResetDrawOrder()
+
+        WidgetManager.MouseMove(inside)
+        Assert.Same(h, w.GetSelectedHighlight())
+        w.PerformClick()
+        Assert.Same(h, clicked)
+        WidgetManager.MouseMove(New Point(3, inside.Y))
+        Assert.Null(w.GetSelectedHighlight())
+    End Sub
+
+    <Fact>
+    Public Sub TheGameWindowTellsTheScriptsEveryKeyAndWhichAreHeld()
+        Dim seen As Dictionary(Of Windows.Forms.Keys, Boolean) = Nothing
+        Dim handler As InterfaceManager.OnInterfaceKeyDownEventHandler = Sub(k) seen = New Dictionary(Of Windows.Forms.Keys, Boolean)(k)
+        AddHandler InterfaceManager.OnInterfaceKeyDown, handler
+        Try
+            Using gw As New GameWindow
+                Dim raise = Sub(name As String, e As EventArgs) GetType(Windows.Forms.Form).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType}, Nothing).Invoke(gw, {e})
+                raise("OnLoad", EventArgs.Empty)
+                raise("OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.K Or Windows.Forms.Keys.Shift))
+            End Using
+        Finally
+            RemoveHandler InterfaceManager.OnInterfaceKeyDown, handler
+        End Try
+        Assert.True(seen(Windows.Forms.Keys.Shift))
+        Assert.True(seen(Windows.Forms.Keys.K))
+        Assert.False(seen(Windows.Forms.Keys.A))
+    End Sub
+
+    <Fact>
+    Public Sub OptionsChangedInTheDialogAreReadBackFromTheirFile()
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "StartTests")).FullName
+        Dim before As Boolean = GameManager.GameOptions.MilitaryTimeFormat
+        Using d As New OptionsDialog
+            Dim list As Windows.Forms.CheckedListBox = d.Controls.OfType(Of Windows.Forms.CheckedListBox).First
+            list.SetItemChecked(list.Items.IndexOf("Military Time Format"), Not before)
+            d.Show()
+            d.Controls.OfType(Of Windows.Forms.Button).First.PerformClick()
+        End Using
+        GameManager.GameOptions.MilitaryTimeFormat = before
+        GameManager.GameOptions.Load()
+        Assert.Equal(Not before, GameManager.GameOptions.MilitaryTimeFormat)
+        GameManager.GameOptions.MilitaryTimeFormat = before
+    End Sub
+
+End Class
