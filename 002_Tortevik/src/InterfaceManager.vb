@@ -2374,6 +2374,9 @@ Partial Public Class InterfaceManager
         Next
         ' A second family with the same name throws here, because dictionary keys must be unique.
         SharedFontHandles.Add(fontFamily.Name, _hFont)
+        ' Under mono, libgdiplus draws a font from a private collection as empty boxes; the same
+        ' family installed on the system draws.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso New InstalledFontCollection().Families.Any(Function(f) f.Name = fontFamily.Name) Then Return New FontFamily(fontFamily.Name)
         Return fontFamily
     End Function
 
