@@ -651,6 +651,8 @@ Namespace SlimDX.Direct3D9
                 Dim bmp As Bitmap = texture.Bitmap
                 Dim src As Rectangle = If(sourceRectangle.Width > 0 AndAlso sourceRectangle.Height > 0, sourceRectangle, New Rectangle(Point.Empty, bmp.Size))
                 Dim m As Matrix = Matrix.Multiply2D(Matrix.Affine(1, 0, 0, 1, position.X - center.X, position.Y - center.Y), Transform)
+                ' A transform that scales to nothing draws nothing, as on a real device.
+                If m.M11 * m.M22 - m.M12 * m.M21 = 0 Then Return
                 Using gm As New Drawing2D.Matrix(m.M11, m.M12, m.M21, m.M22, m.M41, m.M42)
                     g.Transform = gm
                 End Using
