@@ -139,7 +139,7 @@ public class CombatHelpers
 
         var patrol_s = active_patrol_task.AssignedSurvivors;
         var location = active_patrol_task.Location;
-        var z_s_obvious = (int)System.Math.Ceiling(location.GetAdjacentZombies(Location.ZombieFilters.Obvious).Count / 10.0f);  //1 free kill per 10 obvious zombies tops
+        var z_s_obvious = (int)System.Math.Ceiling(location.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count / 10.0f);  //1 free kill per 10 obvious zombies tops
 
         int total_hits = 0;
         int misses = 0;
@@ -148,9 +148,9 @@ public class CombatHelpers
         {
             if (!patroller.Dead)
             {
-                BattleManager.EquipBestWeaponForSurvivor(patroller, location, null, SurvivorBattleResult.CombatDistances.Near, true, location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible));
+                BattleManager.EquipBestWeaponForSurvivor(patroller, location, null, SurvivorBattleResult.CombatDistances.Near, true, location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
-                for (int j = 0; j < location.GetAdjacentZombies(Location.ZombieFilters.Obvious).Count; j++)
+                for (int j = 0; j < location.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count; j++)
                 {
                     var calculator = new TaskCalculator(active_patrol_task, 100, 95);
                     calculator.AddSurvivorToolBonus(patroller, "AccuracyNear");
@@ -178,7 +178,7 @@ public class CombatHelpers
         dh.Add("Actual patrol takedowns", System.Math.Min(z_s_obvious, total_hits));
         for (int i = 0; i < min_effective; i++)
         {
-            location.GetAdjacentZombies(Location.ZombieFilters.Obvious)[i].Kill();
+            location.GetAdjacentZombies(Location.ZombieFilters.Spotted)[i].Kill();
         }
 
         dh.Add("Misses", misses);
@@ -199,7 +199,7 @@ public class CombatHelpers
     public static void PlaySnipingWeaponSound(ref Task _t, Item weapon)
     {
         var wepAudioTag = GetSurvivorStrikeAudio(weapon);
-        var volume = GameState.Locations.SelectedLocation == _t.Location ? AudioManager.VolumeLevels.Layered : AudioManager.VolumeLevels.Ambient;
+        var volume = GameState.Locations.SelectedLocation == _t.Location ? AudioManager.VolumeLevels.Full : AudioManager.VolumeLevels.Low;
 
         if (wepAudioTag != null)
             AudioManager.Play(wepAudioTag, volume, false);
@@ -218,8 +218,8 @@ public class CombatHelpers
         {
             foreach (var inj in att.Injuries)
             {
-                if (inj.InjuryMagnitude == InjuryMagnitudes.Extensive
-                    || inj.InjuryMagnitude == InjuryMagnitudes.Massive || inj.InjuryMagnitude == InjuryMagnitudes.Tearing)
+                if (inj.InjuryMagnitude == InjuryMagnitudes.Serious
+                    || inj.InjuryMagnitude == InjuryMagnitudes.Critical || inj.InjuryMagnitude == InjuryMagnitudes.Fatal)
                 {
                     if (!blow_ins.Contains(inj.Name))
                     {
@@ -261,7 +261,7 @@ public class CombatHelpers
                 }
 
             },
-            {LocationTypes.PlaceOfWorship,
+            {LocationTypes.Church,
                 new List<string>{
                     "Priest"
                 }
@@ -352,11 +352,11 @@ public class CombatHelpers
         {
             var track = pair[0];
             var delay = Convert.ToInt32(pair[1]);
-            var tune_level = AudioManager.VolumeLevels.Layered;
+            var tune_level = AudioManager.VolumeLevels.Full;
 
             if (GameState.Locations.SelectedLocation != loc)
             {
-                tune_level = AudioManager.VolumeLevels.Global;
+                tune_level = AudioManager.VolumeLevels.Low;
             }
 
             AudioManager.QueuePlay(track, delay, tune_level);
@@ -519,11 +519,11 @@ public class CombatHelpers
         {
             var track = pair[0];
             var delay = Convert.ToInt32(pair[1]);
-            var tune_level = AudioManager.VolumeLevels.Layered;
+            var tune_level = AudioManager.VolumeLevels.Full;
 
             if (GameState.Locations.SelectedLocation != loc)
             {
-                tune_level = AudioManager.VolumeLevels.Global;
+                tune_level = AudioManager.VolumeLevels.Low;
             }
 
             AudioManager.QueuePlay(track, delay, tune_level);
@@ -582,7 +582,7 @@ public class CombatHelpers
             {
                 {
 
-                    WeaponProperties.MeleeDamageTypes.Blunt,
+                    WeaponProperties.MeleeDamageTypes.Crushing,
                 new[]
                 {
                     "com_4_blunt_weapon",
@@ -593,7 +593,7 @@ public class CombatHelpers
                 },
 
                 {
-                    WeaponProperties.MeleeDamageTypes.Blade,
+                    WeaponProperties.MeleeDamageTypes.Slashing,
                 new[]
                 {
                     "com_5_sharp_weapon",
@@ -601,7 +601,7 @@ public class CombatHelpers
                 }
                 },
                 {
-                    WeaponProperties.MeleeDamageTypes.Pointed,
+                    WeaponProperties.MeleeDamageTypes.Piercing,
                 new[]
                 {
                     "com_5_sharp_weapon"
@@ -612,7 +612,7 @@ public class CombatHelpers
         Dictionary<WeaponProperties.AmmunitionTypes, string[]> ammo_mapping = new Dictionary<WeaponProperties.AmmunitionTypes, string[]>
             {
                 {
-                    WeaponProperties.AmmunitionTypes.Arrow,
+                    WeaponProperties.AmmunitionTypes.Crossbow,
                 new[]
                 {
                     "crossbow"
@@ -659,7 +659,7 @@ public class CombatHelpers
         {
             sound = melee_mapping[weapon_props.MeleeDamageType][GameManager.Random.Next(melee_mapping[weapon_props.MeleeDamageType].Length - 1)];
         }
-        else if (weapon.PrimaryItemType == Item.GameItemTypes.Thrower
+        else if (weapon.PrimaryItemType == Item.GameItemTypes.Weapon
             && melee_mapping.ContainsKey(weapon_props.MeleeDamageType))
         {
             sound = melee_mapping[weapon_props.MeleeDamageType][GameManager.Random.Next(melee_mapping[weapon_props.MeleeDamageType].Length - 1)];
@@ -1394,15 +1394,15 @@ public class CombatHelpers
         {
             adverb = "firearm";
         }
-        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Pointed)
+        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Piercing)
         {
             adverb = "stabber";
         }
-        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Blade)
+        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Slashing)
         {
             adverb = "blade";
         }
-        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Laser)
+        else if (weapon_props.MeleeDamageType == WeaponProperties.MeleeDamageTypes.Burning)
         {
             adverb = "burner";
         }
@@ -1696,8 +1696,8 @@ public class CombatHelpers
         {
             foreach (var inj in att.Injuries)
             {
-                if (inj.InjuryMagnitude == InjuryMagnitudes.Extensive
-                    || inj.InjuryMagnitude == InjuryMagnitudes.Massive || inj.InjuryMagnitude == InjuryMagnitudes.Tearing)
+                if (inj.InjuryMagnitude == InjuryMagnitudes.Serious
+                    || inj.InjuryMagnitude == InjuryMagnitudes.Critical || inj.InjuryMagnitude == InjuryMagnitudes.Fatal)
                 {
                     var inj_desc = inj.Description.TrimEnd('.');
                     if (!blow_ins.Contains(inj_desc))

@@ -1,15 +1,15 @@
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.ItemManager;
-using Tortevik.ZombieManager;
-using Tortevik.SurvivorManager;
-using Tortevik.BattleManager;
-using Tortevik.DiaryManager;
-using Tortevik.MapManager;
-using Tortevik.AudioManager;
-using Tortevik.TaskManager;
+using static Tortevik.LocationManager;
+using static Tortevik.GameManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.ItemManager;
+using static Tortevik.ZombieManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.BattleManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.MapManager;
+using static Tortevik.AudioManager;
+using static Tortevik.TaskManager;
 
 using System;
 using System.Windows.Forms;
@@ -173,12 +173,12 @@ public partial class CoreFunctions
                     newLocation = LocationManager.FindValidClosestAndSafestLocation(destination, arrivingSurvivors);
 
                     noMoveString += ("Instead, " + arrivingSurvivors.HeSheThey().ToLower() + " decided to take " + arrivingSurvivors.HisHerTheir().ToLower() + " chances with the " + newLocation.Name.ToLower() + " at " + newLocation.Address + ". ");
-                    if (LocationManager.ValidAndSafeLocationDistance == LocationManager.LocationSearchDistance.Nearby)
+                    if (LocationManager.ValidAndSafeLocationDistance == LocationManager.LocationSearchDistance.Neighbour)
                     {
                         noMoveString += "It's close by so " + arrivingSurvivors.ToString() + " should get there within the hour. ";
 
                     }
-                    else if (LocationManager.ValidAndSafeLocationDistance == LocationManager.LocationSearchDistance.Moderate)
+                    else if (LocationManager.ValidAndSafeLocationDistance == LocationManager.LocationSearchDistance.Near)
                     {
                         noMoveString += "Getting there should take an hour or two. ";
 
@@ -229,7 +229,7 @@ public partial class CoreFunctions
                     }
                     int totalScoutingRolls = 0;
                     int failedScoutingRolls = 0;
-                    foreach (Zombie z in destination.GetAdjacentZombies(Location.ZombieFilters.NotSpotted))
+                    foreach (Zombie z in destination.GetAdjacentZombies(Location.ZombieFilters.Unspotted))
                     {
                         foreach (Survivor s in arrivingSurvivors)
                         {
@@ -421,7 +421,7 @@ public partial class CoreFunctions
                     // if there are other survivors at the destination, just return to the first room and come in
                     if (destination.Survivors.Count > 0)
                     {
-                        if (destination.GetZombieCount() > 0 || destination.GetAdjacentZombies(Location.ZombieFilters.None).Count > 0)
+                        if (destination.GetZombieCount() > 0 || destination.GetAdjacentZombies(Location.ZombieFilters.All).Count > 0)
                         {
                             DiaryManager.AddEntry(destination, destination.Survivors.ToString(), " waited for the right moment and let " + arrivingSurvivors.ToString() + " inside.");
                         }
@@ -460,7 +460,7 @@ public partial class CoreFunctions
                     string breachIntro = arrivingSurvivors.ToString() + " approached the " + destination.Name.ToLower() + " with the intention of breaking in. ";
                     Location.Entrance breachEntrance = null;
                     ScoreCollection<Location.Entrance> unguardedEntrances = new ScoreCollection<Location.Entrance>();
-                    unguardedEntrances.SortMode = GameManager.Collections.SortModes.Score;
+                    unguardedEntrances.SortMode = GameManager.Collections.SortModes.Descending;
 
                     foreach (Location.Entrance e in destination.Entrances)
                     {
@@ -555,7 +555,7 @@ public partial class CoreFunctions
                             BattleManager.GrabAmmunition(ammoSurvivor, itemPool, ref ammoSurvivorsEquipped);
                         }
                     } while (ammoSurvivorsEquipped != 0);
-                    BattleManager.CalculateDefenseBonuses(sOrderedByCombat, itemPool, DefensePreferenceWeights.MostDefense, null);
+                    BattleManager.CalculateDefenseBonuses(sOrderedByCombat, itemPool, DefensePreferenceWeights.Melee, null);
                     string[] breachingActionStrings = { "proved extremely difficult", "proved tricky", "required some effort", "proved simple", "proved very easy" };
                     string[] breachingEntrances = { "to a maintenance hatch on the roof", "to a balcony on the first floor", "to a side door", "to a side door", "straight through the front door" };
                     string[] spawningBitActionStrings = { "to a tiny window on the roof", "to a small, second-storey window", "to a ground-floor window", "to a ground-floor window", "to a set of large bay windows" };
@@ -566,10 +566,10 @@ public partial class CoreFunctions
                         string breachAudio = "";
                         switch (breachEntrance.Accessibility)
                         {
-                            case Location.Entry.EntryAccessibilities.Terrible:
+                            case Location.Entry.EntryAccessibilities.VeryHard:
                                 breachAudio = breachEntrance.IsWindow ? "breach_glass" : "breach_wood";
                                 break;
-                            case Location.Entry.EntryAccessibilities.Poor:
+                            case Location.Entry.EntryAccessibilities.Hard:
                                 breachAudio = breachEntrance.IsWindow ? "breach_glass" : "breach_wood";
                                 break;
                             default:
@@ -730,7 +730,7 @@ public partial class CoreFunctions
                         destination.DisableCombatAtLocationForTurn = true;
 
                         string clearingString = "";
-                        BattleManager.CalculateDefenseBonuses(survivingSurvivors, itemPool, DefensePreferenceWeights.MostDefense, null);
+                        BattleManager.CalculateDefenseBonuses(survivingSurvivors, itemPool, DefensePreferenceWeights.Melee, null);
                         if (bitToMoveInto.Zombies.Count > 0)
                         {
                             int bitZombiesBeforeFight = bitToMoveInto.Zombies.Count;
@@ -792,7 +792,7 @@ public partial class CoreFunctions
                             clearingString += "The whole location is silent. ";
                         }
 
-                        int outsideZombiesCount = destination.GetAdjacentZombies(Location.ZombieFilters.None).Count;
+                        int outsideZombiesCount = destination.GetAdjacentZombies(Location.ZombieFilters.All).Count;
                         if (outsideZombiesCount <= 1)
                         {
                             clearingString += "\n\nIt doesn't look like there are any zombies outside the " + destination.Name.ToLower() + ". ";
@@ -836,7 +836,7 @@ public partial class CoreFunctions
 
                     eb_breach.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Low);
 
-                    if (GameState.GameMode == GameManager.GameModes.HoldCaravan)
+                    if (GameState.GameMode == GameManager.GameModes.Survive)
                     {
                         ZafehouseScript_PoolEvents.TriggerStealResult(destination);
                         ZafehouseScript_PoolEvents.TriggerTrapResult(destination, arrivingSurvivors.Where(s => !s.Dead).ToList());
@@ -871,7 +871,7 @@ public partial class CoreFunctions
                     }
 
                     ZombieCollection killedZombies = new ZombieCollection();
-                    ZombieCollection targetZombies = destination.GetAdjacentZombies(Location.ZombieFilters.None);
+                    ZombieCollection targetZombies = destination.GetAdjacentZombies(Location.ZombieFilters.All);
                     int targetsDetected = targetZombies.Count;
 
                     string sniping = arrivingSurvivors.ToString() + " assaulted the location. ";
@@ -960,7 +960,7 @@ public partial class CoreFunctions
                         }
                     } while (assaultAmmoEquipped != 0);
                     bool didCloseCombat = false;
-                    ZombieCollection adjacentZombiesAfterSnipe = destination.GetAdjacentZombies(Location.ZombieFilters.None);
+                    ZombieCollection adjacentZombiesAfterSnipe = destination.GetAdjacentZombies(Location.ZombieFilters.All);
                     int adjacentZombieCount = adjacentZombiesAfterSnipe.Count;
                     int totalZombsKilledCC = 0;
                     if (adjacentZombieCount > 0)
@@ -980,7 +980,7 @@ public partial class CoreFunctions
                             {
                                 continue;
                             }
-                            BattleManager.CalculateDefenseBonuses(arrivingSurvivors, itemPool, DefensePreferenceWeights.MostDefense, null);
+                            BattleManager.CalculateDefenseBonuses(arrivingSurvivors, itemPool, DefensePreferenceWeights.Melee, null);
                             BattleManager.ImpromptuBattleCauseOfDeath = "Assault | Fighting zombies while assaulting " + destination.Name;
                             BattleResult closeCombatResult = BattleManager.DoImpromptuBattleSimulation(arrivingSurvivors, zombieGroup, null, -1, false, BattleManager.SurvivorBattleResult.CombatDistances.Near);
                             BattleNarrativeParser parser = new BattleNarrativeParser(closeCombatResult, destination);
@@ -1178,7 +1178,7 @@ public partial class CoreFunctions
                         }
                         shootingWeaponEquipper.Finish();
 
-                        if (destination.GetZombieCount() > 0 || destination.GetAdjacentZombies(Location.ZombieFilters.None).Count > 0)
+                        if (destination.GetZombieCount() > 0 || destination.GetAdjacentZombies(Location.ZombieFilters.All).Count > 0)
                         {
                             sniping += "\n\nThere are still zombies inside the " + destination.Name.ToLower() + " so " + (arrivingSurvivors.Count == 1 ? arrivingSurvivors[0].Name : "the team") + " retreated back to the " + origin.Name.ToLower() + ". ";
                         }
@@ -1216,7 +1216,7 @@ public partial class CoreFunctions
                                                 e.LeadsToRoom.Zombies.Remove(zombie);
                                                 zombie.CurrentTownBit = zombieTargetBit;
                                                 zombieTargetBit.Zombies.Add(zombie);
-                                                zombieTargetBit.MakeNoise(Loudness.Normal, false, 0);
+                                                zombieTargetBit.MakeNoise(Loudness.Medium, false, 0);
                                                 totalZombiesRemoved++;
                                                 zombiesLeavingDoor++;
                                             }
@@ -1283,7 +1283,7 @@ public partial class CoreFunctions
                             foreach (string n in toolsEquipped.GetRange(0, numWeaponSoundsToPlay))
                             {
                                 string audioString = HelperFunctions.GetWeaponSound(n);
-                                VolumeLevels vol = VolumeLevels.Max;
+                                VolumeLevels vol = VolumeLevels.Full;
                                 if (GameState.Locations.SelectedLocation != destination)
                                 {
                                     vol = VolumeLevels.Low;

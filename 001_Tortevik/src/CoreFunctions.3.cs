@@ -436,7 +436,7 @@ public partial class CoreFunctions
 
 		foreach (var part in descriptionParts)
 		{
-			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(part, loc, DiaryManager.DiaryEntry.DiaryEntryPriorities.critical));
+			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(part, loc, DiaryManager.DiaryEntry.DiaryEntryPriorities.High));
 		}
 
 		// filter out absent relationship events and convert the strings to lines worth printing
@@ -445,7 +445,7 @@ public partial class CoreFunctions
 		// add the relationship changes as their own diary entry
 		if (relationshipLine != "" && relationshipLine != null)
 		{
-			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(relationshipLine, loc, DiaryManager.DiaryEntry.DiaryEntryPriorities.critical));
+			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(relationshipLine, loc, DiaryManager.DiaryEntry.DiaryEntryPriorities.High));
 		}
 
 		// check for notes from scavengers in corpses of zombies that died
@@ -489,7 +489,7 @@ public partial class CoreFunctions
 			}
 		}
 
-		var chanceOfPreparation = ((float)loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.spotted).Count) / ((float)loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.all).Count);
+		var chanceOfPreparation = ((float)loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.Spotted).Count) / ((float)loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.All).Count);
 
 		var preparedness = preparations.none;
 		if (br.AreSurvivorsBreaching == true)
@@ -513,7 +513,7 @@ public partial class CoreFunctions
 		if (preparedness == preparations.breaching)
 		{
 			// describe why survivors are there still
-			var numZombiesAttackingOutside = loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.all).Count;
+			var numZombiesAttackingOutside = loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.All).Count;
 			var numZombiesInside = loc.GetZombieCount();
 			var survivorsBreaching = new SurvivorManager.SurvivorCollection();
 			survivorsBreaching.AddRange(loc.Survivors);
@@ -577,7 +577,7 @@ public partial class CoreFunctions
 			}
 
 			// shore up entrances from furniture, remove furniture and barricades
-			var furnitureInLoc = loc.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.furniture);
+			var furnitureInLoc = loc.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Furniture);
 			furnitureInLoc.RemoveNonFurniture();
 			var largestFurnitureItemRoom = new Tortevik.LocationManager.Location.Room();
 			var largestFurnitureItemRoomEntrance = (Tortevik.LocationManager.Location.Entrance)null;
@@ -601,11 +601,11 @@ public partial class CoreFunctions
 					foreach (var item in furnitureInLoc)
 					{
 						var fp = item.GetProperty<ItemManager.Item.FurnitureProperties>();
-						if (fp.Size == ItemManager.Item.FurnitureProperties.FurnitureSize.large)
+						if (fp.Size == ItemManager.Item.FurnitureProperties.FurnitureSize.Large)
 						{
 							theFurniture = item;
 							var fr = item.GetContainingRoom();
-							largestFurnitureItemRoomEntrance.AddBarricadeModifier("Temp furniture barricade", 50, Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.solid, 59);
+							largestFurnitureItemRoomEntrance.AddBarricadeModifier("Temp furniture barricade", 50, Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.Moderate, 59);
 							furnitureInLoc.Remove(theFurniture);
 							theFurniture.Destroy();
 							break;

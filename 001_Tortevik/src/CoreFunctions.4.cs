@@ -5,12 +5,11 @@ using System.Linq.Expressions;
 using System.Windows.Forms;
 using System.Text.RegularExpressions;
 
-using Tortevik.BattleManager;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ZombieManager;
+using static Tortevik.BattleManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ZombieManager;
 
 public partial class CoreFunctions
 {
@@ -80,7 +79,7 @@ public partial class CoreFunctions
         //
         // Let's check the external threat level
         //
-        int zombie_proximity = loc.GetAdjacentZombies(Location.ZombieFilters.NotOutsideHorde).Count;
+        int zombie_proximity = loc.GetAdjacentZombies(Location.ZombieFilters.All).Count;
 
         SurvivorCollection all_survivors = new SurvivorCollection();
         all_survivors.AddRange(br.SurvivorsAlive);

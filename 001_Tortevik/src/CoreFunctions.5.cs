@@ -15,7 +15,7 @@ using SurvivorCollection = Tortevik.SurvivorManager.SurvivorCollection;
 using Location = Tortevik.LocationManager.Location;
 using Item = Tortevik.ItemManager.Item;
 using ItemCollection = Tortevik.ItemManager.ItemCollection;
-using ItemDatabase = Tortevik.ItemManager.ItemDatabase;
+using static Tortevik.ItemManager;
 using TownBuilder = Tortevik.MapManager.TownBuilder;
 
 public partial class CoreFunctions
@@ -100,7 +100,7 @@ public partial class CoreFunctions
 		}
 		else
 		{
-			if (gameItemTypes == Item.GameItemTypes.Medical)
+			if (gameItemTypes == Item.GameItemTypes.Medicine)
 			{
 				text2 = "medical supplies";
 			}
@@ -211,7 +211,7 @@ public partial class CoreFunctions
 		}
 		else
 		{
-			if (gameItemTypes == Item.GameItemTypes.Medical)
+			if (gameItemTypes == Item.GameItemTypes.Medicine)
 			{
 				text2 = "medical supplies";
 			}
@@ -346,7 +346,7 @@ public partial class CoreFunctions
 	{
 		Survivor survivor = newSurvivor;
 		Survivor survivor2 = otherSurvivor;
-		if (SurvivorManager.PrejudicesExists(survivor, survivor2) && SurvivorManager.GetPrejudiceDirection(survivor, survivor2) == SurvivorManager.PrejudiceDirection.AtoB)
+		if (SurvivorManager.PrejudicesExists(survivor, survivor2) && SurvivorManager.GetPrejudiceDirection(survivor, survivor2) == SurvivorManager.PrejudiceDirection.FirstToSecond)
 		{
 			startingScore = (float)GameManager.Random.Next(2, 3);
 			return;
@@ -510,7 +510,7 @@ public partial class CoreFunctions
 		ItemCollection itemCollection = new ItemCollection();
 		switch (GameManager.CurrentGameMode)
 		{
-		case GameManager.GameModes.Standard:
+		case GameManager.GameModes.Rescue:
 		{
 			Item item = ItemDatabase.GetItemWithName("Handgun");
 			item = item.Clone(true);
@@ -523,7 +523,7 @@ public partial class CoreFunctions
 			itemCollection.Add(item2);
 			break;
 		}
-		case GameManager.GameModes.Campaign:
+		case GameManager.GameModes.Repair:
 		{
 			Item item3 = ItemDatabase.GetItemWithName("Handgun");
 			item3 = item3.Clone(true);
@@ -536,7 +536,7 @@ public partial class CoreFunctions
 			itemCollection.Add(item4);
 			break;
 		}
-		case GameManager.GameModes.Tutorial:
+		case GameManager.GameModes.Survive:
 		{
 			Item item5 = ItemDatabase.GetItemWithName("Handgun");
 			item5 = item5.Clone(true);
@@ -568,7 +568,7 @@ public partial class CoreFunctions
 			}
 			foreach (Item current in itemCollection)
 			{
-				if (current.PrimaryItemType == Item.GameItemTypes.Ammo)
+				if (current.PrimaryItemType == Item.GameItemTypes.Ammunition)
 				{
 					current.Quantity = (int)System.Math.Ceiling((double)((float)current.Quantity * num));
 				}

@@ -1,14 +1,10 @@
 using System.Collections.Generic;
-using Tortevik.DebugManager;
-using Tortevik.GameManager;
+using static Tortevik.DebugManager;
 using System.Windows.Forms;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager.DatabaseEntries;
-using Tortevik.ItemManager.DatabaseEntryParents;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
 using Tortevik;
-using Tortevik.GraphicsManager;
 
 /*
  * This class stores, formats, and outputs a 

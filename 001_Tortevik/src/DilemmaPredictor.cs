@@ -1,4 +1,4 @@
-using Tortevik.BattleManager;
+using static Tortevik.BattleManager;
 
 /*
  * Rates the odds of a battle from the results of the last simulated battle.

@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
 
-using Tortevik.SurvivorManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.DataManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.DataManager;
 
 public class EventTracker {
 	private string event_name;
@@ -135,7 +135,7 @@ public class EventTracker {
 		Dictionary<string, string> columnData = new Dictionary<string, string>();
 		foreach(KeyValuePair<string, ScoreCollection<string>> kvp 
 		        in survivor_event_variables){
-			kvp.Value.Sort(SortModes.HighestToLowest);
+			kvp.Value.Sort(SortModes.Descending);
 
 			columnData.Add(kvp.Key, kvp.Value[0]);
 		}
@@ -151,7 +151,7 @@ public class EventTracker {
 		foreach(KeyValuePair<string, ScoreCollection<string>> kvp
 		        in survivor_event_variables){
 			dh.Add(kvp.Key, "");
-			kvp.Value.Sort(SortModes.HighestToLowest);
+			kvp.Value.Sort(SortModes.Descending);
 			foreach(string s in kvp.Value){
 				dh.Add("  " + s, 
 				       kvp.Value[s].ToString());

@@ -68,16 +68,16 @@ public class FactoryManager
         {
             { ResourceTypes.FOOD, new List<LocationManager.LocationTypes>() 
             { 
-                LocationManager.LocationTypes.AGRICULTURE,
-                LocationManager.LocationTypes.FARM,
+                LocationManager.LocationTypes.Farm,
+                LocationManager.LocationTypes.Farm,
             } },
             { ResourceTypes.MEDICINE, new List<LocationManager.LocationTypes>() 
             { 
-                LocationManager.LocationTypes.MEDICAL_SUPPLIES,
+                LocationManager.LocationTypes.Hospital,
             } },
             { ResourceTypes.AMMO, new List<LocationManager.LocationTypes>() 
             { 
-                LocationManager.LocationTypes.FIREARM_SUPPLIES,
+                LocationManager.LocationTypes.PoliceStation,
             } },
         };
 
@@ -254,7 +254,7 @@ public class FactoryManager
     //This function is a massive kludge.
     public static void tryToDiscoverFactoryAtLocation(LocationManager.Location loc, Tortevik.SurvivorManager.SurvivorCollection reporters, bool outputToDiary = true, string discoveryString = null)
     {
-        if (GameManager.CurrentGameMode == GameManager.GameModes.STANDARD && !isDiscovered(loc))
+        if (GameManager.CurrentGameMode == GameManager.GameModes.Survive && !isDiscovered(loc))
         {
             foreach (KeyValuePair<ResourceTypes, List<LocationManager.Location>> kvp in getFactoryLocations())
             {

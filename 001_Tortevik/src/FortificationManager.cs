@@ -2,8 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.MapManager;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class FortificationManager {
 

@@ -13,13 +13,13 @@ public class GameStartHelpers
 	{
 		switch (GameState.GameMode)
 		{
-			case GameManager.GameModes.RescueMe:
+			case GameManager.GameModes.Rescue:
 				RescueSetup();
 				break;
-			case GameManager.GameModes.RepairMe:
+			case GameManager.GameModes.Repair:
 				RepairSetup();
 				break;
-			case GameManager.GameModes.SurviveMe:
+			case GameManager.GameModes.Survive:
 				SurviveSetup();
 				break;
 		}
@@ -175,9 +175,9 @@ public class GameStartHelpers
 
 		PoolHelper.Initialise();
 
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Raw, 2.0f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Canned, 1.25f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.SoftPrepared, 2.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Ingredient, 2.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Meal, 1.25f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Snack, 2.0f);
 		LocationCustomiser.BoostAmmo(2.0f);
         LocationCustomiser.BoostMed(1.0f);
 
@@ -185,7 +185,7 @@ public class GameStartHelpers
 		Location specialLocation = GetSurviveLocationHint();
 		if (specialLocation != null)
 		{
-			specialLocation.SetMapSymbolState(Location.MapSymbolStates.Ticked);
+			specialLocation.SetMapSymbolState(Location.MapSymbolStates.Solid);
 			specialLocation.SetQuestionMarkState(true);
 			specialLocation.ShowTooltip = true;
 			specialLocation.TooltipText = "Possible survivor location?" + Environment.NewLine + "(Add your own symbols and notes to locations by right-clicking on them.)";
@@ -226,9 +226,9 @@ public class GameStartHelpers
 		}
 		RescueItemDatabase["Note"].Discover();
 
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Raw, 1.0f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Canned, 1.0f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.SoftPrepared, 1.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Ingredient, 1.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Meal, 1.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Snack, 1.0f);
 		LocationCustomiser.BoostAmmo(1.0f);
         LocationCustomiser.BoostMed(1.0f);
 
@@ -236,7 +236,7 @@ public class GameStartHelpers
 			Location hintLocation = GetClassicLocationHint();
 			if (hintLocation != null)
 			{
-				hintLocation.SetMapSymbolState(Location.MapSymbolStates.Ticked);
+				hintLocation.SetMapSymbolState(Location.MapSymbolStates.Solid);
 				hintLocation.SetQuestionMarkState(true);
 				hintLocation.ShowTooltip = true;
 				hintLocation.TooltipText = "Possible rescue clue?" + Environment.NewLine + "(Add your own symbols and notes to locations by right-clicking on them.)";
@@ -269,9 +269,9 @@ public class GameStartHelpers
 	{
 		LocationCustomiser.CustomiseLocations(null);
 
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Raw, 1.25f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Canned, 1.0f);
-        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.SoftPrepared, 1.25f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Ingredient, 1.25f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Meal, 1.0f);
+        LocationCustomiser.BoostFood(global::Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Snack, 1.25f);
 		LocationCustomiser.BoostAmmo(1.5f);
         LocationCustomiser.BoostMed(1.0f);
 
@@ -312,7 +312,7 @@ public class GameStartHelpers
 			Location hintLocation = GetRoadKillLocationHint();
 			if (hintLocation != null)
 			{
-				hintLocation.SetMapSymbolState(Location.MapSymbolStates.Ticked);
+				hintLocation.SetMapSymbolState(Location.MapSymbolStates.Solid);
 				hintLocation.SetQuestionMarkState(true);
 				hintLocation.ShowTooltip = true;
 				hintLocation.TooltipText = "Possible vehicle or part?" + Environment.NewLine + "(Add your own symbols and notes to locations by right-clicking on them.)";

@@ -2,9 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
 public class GearHelper {
 	private static string survivor_gear_key = "SurvivorGearDictionary";
@@ -52,7 +52,7 @@ public class GearHelper {
 		dh.Add("Survivors", ss.ToString());
 		dh.Add("Prot gear", items_used.ToGroupedString());
 		
-		foreach( Item.BodyLocations body_location in new List<Item.BodyLocations>(){Item.BodyLocations.BODY_CHEST_UPPER,Item.BodyLocations.BODY_HEAD,Item.BodyLocations.BODY_HANDS_AND_FOREARMS} ) {
+		foreach( Item.BodyLocations body_location in new List<Item.BodyLocations>(){Item.BodyLocations.Chest,Item.BodyLocations.Head,Item.BodyLocations.Arms} ) {
 			ss = new SurvivorCollection(ss.ToList().Shuffled());
 			foreach( Survivor s in ss ) {
 				FitSurvivor( s, loc, body_location, favour_melee );
@@ -88,20 +88,20 @@ public class GearHelper {
 		
 		combined_gear.AddRange( new List<Item>(){f.arms, f.head, f.chest}.Where( gear => gear != null ) );
 		
-		Item best = combined_gear.Where( item => item.WornOnBody == body_location && item.PrimaryItemType == Item.GameItemTypes.Melee ).OrderByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value) ).ThenByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value) ).ToList().FirstOrDefault();
+		Item best = combined_gear.Where( item => item.WornOnBody == body_location && item.PrimaryItemType == Item.GameItemTypes.Tool ).OrderByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value) ).ThenByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value) ).ToList().FirstOrDefault();
 		
 		switch( body_location ) {
-			case Item.BodyLocations.BODY_HEAD:
+			case Item.BodyLocations.Head:
 				if( BetterGear(f.head, best, favour_melee) ) {
 					f.head = best;
 				}
 				break;
-			case Item.BodyLocations.BODY_CHEST_UPPER:
+			case Item.BodyLocations.Chest:
 				if( BetterGear(f.chest, best, favour_melee) ) {
 					f.chest = best;
 				}
 				break;
-			case Item.BodyLocations.BODY_HANDS_AND_FOREARMS:
+			case Item.BodyLocations.Arms:
 				if( BetterGear(f.arms, best, favour_melee) ) {
 					f.arms = best;
 				}
@@ -203,7 +203,7 @@ public class GearHelper {
 		(from loc in GameState.Locations.AllLocations
 		from item in loc.GetAllItems()
 		select new{loc, item})
-		where c.item.ItemTypes.Contains(Item.GameItemTypes.Melee) && c.item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value + c.item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
+		where c.item.ItemTypes.Contains(Item.GameItemTypes.Tool) && c.item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value + c.item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
 		group c.item by c.loc into items_by_locs
 		select new {Loc = items_by_locs.Key, GroupedItems = items_by_locs};
 

@@ -75,7 +75,7 @@ public class HelperFunctions
 			reported_locations.Add(loc);
 			GameState.Globals["LocationShowerReports"] = reported_locations;
 			int shower_count;
-			shower_count = loc.GetAllItems().Where(furniture => furniture.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Findable).Where(furniture => furniture.ItemTypes.Contains(Item.GameItemTypes.main_miscellaneous)).Where(furniture => furniture.Name == "Shower").ToList().Count;
+			shower_count = loc.GetAllItems().Where(furniture => furniture.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious).Where(furniture => furniture.ItemTypes.Contains(Item.GameItemTypes.Furniture)).Where(furniture => furniture.Name == "Shower").ToList().Count;
 			string shower_text = null;
 			if (shower_count > 5)
 			{
@@ -161,7 +161,7 @@ public class HelperFunctions
 	public static string DoLocationDestroyAndScatter(Location loc, SurvivorCollection s_s, string aggressor, bool singular = false)
 	{
 		string text = null;
-		if (loc.LocationType == LocationTypes.drinking_location)
+		if (loc.LocationType == LocationTypes.Bar)
 		{
 			text += "The bar burst into flames as the " + aggressor + " entered. ";
 		}
@@ -172,7 +172,7 @@ public class HelperFunctions
 		;
 		text += "The " + aggressor + " " + ((singular) ? "was" : "were") + " engulfed in the fire. ";
 		ZombieCollection adjacent_zombies;
-		adjacent_zombies = loc.GetAdjacentZombies(Location.ZombieFilters.unbarricaded_only);
+		adjacent_zombies = loc.GetAdjacentZombies(Location.ZombieFilters.All);
 		if (adjacent_zombies.Count > 0 && GameManager.Random.NextDouble() > 0.50F)
 		{
 			text += "The fire spread outside, taking out " + NounToPluralWithCount(adjacent_zombies.Count, "zombie", "zombies") + " before the flames died down. ";
@@ -221,7 +221,7 @@ public class HelperFunctions
 						if (s_s.Count > 2)
 						{
 							text += enemy_pair[1].Name + " said " + enemy_pair[1].HeShe().ToLower() + " had no choice but to leave " + enemy_pair[0].HimHer().ToLower() + ". ";
-							enemy_pair[0].Kill(Survivor.DeathCauses.zombification);
+							enemy_pair[0].Kill(Survivor.DeathCauses.ZombieInfection);
 							escapees.Remove(enemy_pair[0]);
 							List<SurvivorCollection> groups;
 							groups = s_s.AdjustRelationshipsOnDeathAndGetGroups(enemy_pair[0]);
@@ -312,7 +312,7 @@ public class HelperFunctions
 		EvacuateSurvivors(escapees, loc);
 		loc.Inaccessible = true;
 		AudioManager.Play("amb_19_bonfire_distract");
-		loc.MakeMassiveNoise(MapManager.Loudness.Earthshaking);
+		loc.MakeMassiveNoise(MapManager.Loudness.VeryHigh);
 		return text;
 	}
 	public static Collections.ScoreCollection<Location> GetLocationsWeightedForVehiclesAndParts(List<Location> excluded_locations = null)
@@ -326,12 +326,12 @@ public class HelperFunctions
 		;
 		Dictionary<LocationTypes, float> type_weights;
 		type_weights = new Dictionary<LocationTypes, float>();
-		type_weights.Add(LocationTypes.residential, 0.15f);
-		type_weights.Add(LocationTypes.industrial, 0.25f);
-		type_weights.Add(LocationTypes.retail, 0.25f);
-		type_weights.Add(LocationTypes.hospital, 0.10f);
-		type_weights.Add(LocationTypes.education, 0.10f);
-		type_weights.Add(LocationTypes.office, 0.05f);
+		type_weights.Add(LocationTypes.House, 0.15f);
+		type_weights.Add(LocationTypes.Factory, 0.25f);
+		type_weights.Add(LocationTypes.Store, 0.25f);
+		type_weights.Add(LocationTypes.Hospital, 0.10f);
+		type_weights.Add(LocationTypes.School, 0.10f);
+		type_weights.Add(LocationTypes.Bank, 0.05f);
 		float garage_weight;
 		garage_weight = 0.25f;
 		Collections.ScoreCollection<Location> scores;
@@ -422,7 +422,7 @@ public class HelperFunctions
 		tool_prefixes.Add("ConditionBonus", new string[] {"Patched up","Reconditioned"});
 		Dictionary<string, string[]> prefixes;
 		prefixes = new Dictionary<string, string[]>();
-		if (item.PrimaryItemType == Item.GameItemTypes.weapon)
+		if (item.PrimaryItemType == Item.GameItemTypes.Weapon)
 		{
 			entry.AddString("ITEM IS PRIMARY WEAPON");
 			Item.WeaponProperties weapon_properties;
@@ -507,7 +507,7 @@ public class HelperFunctions
 		if (loc != null)
 		{
 			List<Location> locations;
-			locations = LocationManager.GetRandomLocationsFromLocationByDistance(loc, LocationManager.LocationSearchDistance.any).ToList();
+			locations = LocationManager.GetRandomLocationsFromLocationByDistance(loc, LocationManager.LocationSearchDistance.All).ToList();
 			s.MoveSurvivorToLocationDuringNextTurn(locations[GameManager.Random.Next(0,locations.Count)], true);
 		}
 		;
@@ -538,16 +538,16 @@ public class HelperFunctions
 	public static string GetBriefItemOverviewAtLocation(Location loc)
 	{
 		ItemCollection items;
-		items = loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Findable);
+		items = loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 		items.AddRange(ItemManager.GameModeStartingItems[GameManager.CurrentGameMode]);
 		ItemCollection weapons;
-		weapons = items.GetItemsOfType(Item.GameItemTypes.weapon);
+		weapons = items.GetItemsOfType(Item.GameItemTypes.Weapon);
 		ItemCollection tools;
-		tools = items.GetItemsOfType(Item.GameItemTypes.tool);
+		tools = items.GetItemsOfType(Item.GameItemTypes.Tool);
 		ItemCollection food;
-		food = items.GetItemsOfType(Item.GameItemTypes.food);
+		food = items.GetItemsOfType(Item.GameItemTypes.Food);
 		ItemCollection medical;
-		medical = items.GetItemsOfType(Item.GameItemTypes.medical);
+		medical = items.GetItemsOfType(Item.GameItemTypes.Medicine);
 		List<string> descriptions;
 		descriptions = new List<string>();
 		if (weapons.Count > 0)
@@ -1217,7 +1217,7 @@ public class HelperFunctions
 			{
 				Relationship.RelationshipEvent.RelationshipChangeOrigins origin;
 				origin = change.GetTypeOfOrigin();
-				if (origin == Relationship.RelationshipEvent.RelationshipChangeOrigins.ingame_event)
+				if (origin == Relationship.RelationshipEvent.RelationshipChangeOrigins.Battle)
 				{
 					BattleResult battle;
 					battle = change.GetOrigin<BattleResult>();

@@ -2,12 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.LocationManager.Constructs;
 
 public static class ItemSetHelper
 {

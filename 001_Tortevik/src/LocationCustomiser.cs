@@ -2,12 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.ZombieManager;
-using Tortevik.DebugManager;
-using Tortevik.KitManager;
-using Tortevik.GameManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.ZombieManager;
+using static Tortevik.DebugManager;
+using static Tortevik.GameManager;
 
 public class LocationCustomiser
 {
@@ -25,7 +24,7 @@ public class LocationCustomiser
                     switch (loc.LocationType)
                     {
 						#region Tavern
-                        case LocationTypes.Tavern:
+                        case LocationTypes.Bar:
 
                             loc_items = new Dictionary<String, Dictionary<String, int>>() 
 							{ 	
@@ -47,7 +46,7 @@ public class LocationCustomiser
                         #endregion
                         
                         #region CoffeeShop
-                        case LocationTypes.CoffeeShop:
+                        case LocationTypes.Diner:
 
                             loc_items = new Dictionary<String, Dictionary<String, int>>() 
 							{ 	
@@ -76,11 +75,11 @@ public class LocationCustomiser
                         #endregion
                         
                         #region PoliceSub
-                        case LocationTypes.PoliceSub:
+                        case LocationTypes.Compound:
                         
                         	var guns = loc.GetAllItems()
                         		.Where(item => 
-                        			item.ItemTypes.Contains(Item.GameItemTypes.RangedWeapon)
+                        			item.ItemTypes.Contains(Item.GameItemTypes.Weapon)
                         			&& (
 										item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
 										|| item.GetProperty<Item.ToolProperties>().ExerciseBonus.Value > 0
@@ -91,11 +90,11 @@ public class LocationCustomiser
                             break;
                         #endregion
                         #region PoliceStn
-                        case LocationTypes.PoliceStn:
+                        case LocationTypes.PoliceStation:
                         
                         	var guns_and_things = loc.GetAllItems()
                         		.Where(item => 
-                        			item.ItemTypes.Contains(Item.GameItemTypes.RangedWeapon)
+                        			item.ItemTypes.Contains(Item.GameItemTypes.Weapon)
 									&& (
 										item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
 										|| item.GetProperty<Item.ToolProperties>().ExerciseBonus.Value > 0
@@ -107,12 +106,12 @@ public class LocationCustomiser
                         #endregion
                         
                         #region SportsPub
-                        case LocationTypes.SportsPub:
+                        case LocationTypes.Hotel:
                             break;
                         #endregion
                         
                         #region SportsHall
-                        case LocationTypes.SportsHall:
+                        case LocationTypes.School:
                             break;
                         #endregion
                     }
@@ -266,7 +265,7 @@ public class LocationCustomiser
         		addTo = loc.Rooms.Random();
         	}
 
-			item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Visible;
+			item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Obvious;
 		        	        	
         	addTo.Items.Add(item);
 			result.Add(item.Name, loc);
@@ -408,23 +407,23 @@ public class LocationCustomiser
                 break;
         }
         
-        float originalCountAmmo = GetResourceCount(Item.GameItemTypes.Ammo);
+        float originalCountAmmo = GetResourceCount(Item.GameItemTypes.Ammunition);
         foreach (var loc in GameState.Locations.AllLocations)
         foreach (var r in loc.Rooms)
         foreach (var i in r.Items)
         {
-            if (i.PrimaryItemType == Item.GameItemTypes.Ammo)
+            if (i.PrimaryItemType == Item.GameItemTypes.Ammunition)
             {
                 i.Quantity = (int)Math.Ceiling(i.Quantity * factor);
             }
         }
-        var newCountAmmo = GetResourceCount(Item.GameItemTypes.Ammo);
+        var newCountAmmo = GetResourceCount(Item.GameItemTypes.Ammunition);
         Log.Write("Global ammo adj: " + originalCountAmmo + "/" + newCountAmmo + "(factor: " + (newCountAmmo / originalCountAmmo) + ")");
     }
     
     private static int GetResourceCount(Item.GameItemTypes itemType)
     {
-    	if (itemType == Item.GameItemTypes.Ammo)
+    	if (itemType == Item.GameItemTypes.Ammunition)
     	{
     		return (from c in GameState.Locations.AllLocations
 				.GetAccessible()

@@ -1,10 +1,10 @@
 using System;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.GameManager.Collections;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
 
 public class LocationDescribers
 {
@@ -57,19 +57,19 @@ public class LocationDescribers
         switch (loc.LocationType)
         {
             
-            case LocationManager.LocationTypes.Powerhouse:
+            case LocationManager.LocationTypes.Church:
                 theString += "\n\n" + locationArriver.Name + " says this place makes " + locationArriver.HimHer().ToLower() + " feel calm. ";
                 break;
             
-            case LocationTypes.Shop:
+            case LocationTypes.Store:
                 theString += "\n\n" + locationArriver.Name + " says it might be an easy place to defend. ";
                 break;
 
-            case LocationTypes.Workshop:
+            case LocationTypes.Factory:
                 theString += "\n\n" + locationArriver.Name + " says it might be a good place to modify equipment. ";
                 break;
 
-            case LocationManager.LocationTypes.HealthCentre:
+            case LocationManager.LocationTypes.Hospital:
                 theString += "\n\nTreating our injuries will probably be easier here. ";
                 break;
 
@@ -81,7 +81,7 @@ public class LocationDescribers
                 theString += "\n\nHopefully there are some good books lying around that we can study. ";
                 break;
                 
-            case LocationManager.LocationTypes.MilitaryBase:
+            case LocationManager.LocationTypes.Prison:
                     theString += "\n\nThis place should be easy to defend - those guard towers will make sniping more effective. ";
                     break;
 
@@ -89,12 +89,12 @@ public class LocationDescribers
                 theString += "\n\n" + locationArriver.Name + " says " + locationArriver.HeShe().ToLower() + " heard someone laughing. " + locationArriver.HeShe() + " must be hearing things. ";
                 break;
 
-            case LocationManager.LocationTypes.SportsCentre:
+            case LocationManager.LocationTypes.University:
             
                 theString += "\n\nJust being here will probably make us smarter, while the gymnasium and swimming pool will be good places to exercise. ";
                 break;
 
-            case LocationManager.LocationTypes.Supermarket:
+            case LocationManager.LocationTypes.Diner:
                 theString += "\n\n" + locationArriver.Name + " is looking forward to preparing a hearty meal. ";
                 break;
 
@@ -120,15 +120,15 @@ public class LocationDescribers
             int med = 0;
             foreach (var i in l.GetAllItems())
             {
-                if (i.PrimaryItemType == Item.GameItemTypes.Medical)
+                if (i.PrimaryItemType == Item.GameItemTypes.Medicine)
                 {
                     med++;
                 }
-                else if (i.PrimaryItemType == Item.GameItemTypes.Zombie_Killer)
+                else if (i.PrimaryItemType == Item.GameItemTypes.Weapon)
                 {
                     tool++;
                 }
-                else if (i.PrimaryItemType == Item.GameItemTypes.Firearms)
+                else if (i.PrimaryItemType == Item.GameItemTypes.Weapon)
                 {
                     weapons++;
                 }
@@ -164,7 +164,7 @@ public class LocationDescribers
             var count = 0;
             foreach (var i in r.Items)
             {
-                if (i.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Normal) count++;
+                if (i.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Obvious) count++;
             }
             if (count > 0)
             {
@@ -238,17 +238,17 @@ public class LocationDescribers
     {
         var ranking = new Dictionary<Location.Entry.EntryAccessibilities, int>
         {
-            { Location.Entry.EntryAccessibilities.VeryDifficult, 5 },
-            { Location.Entry.EntryAccessibilities.Difficult, 4 },
-            { Location.Entry.EntryAccessibilities.SlightlyDifficult, 3 },
+            { Location.Entry.EntryAccessibilities.VeryHard, 5 },
+            { Location.Entry.EntryAccessibilities.Hard, 4 },
+            { Location.Entry.EntryAccessibilities.Moderate, 3 },
             { Location.Entry.EntryAccessibilities.Easy, 2 },
             { Location.Entry.EntryAccessibilities.VeryEasy, 1 }
         };
         var rankToString = new Dictionary<int, string>
         {
-            { ranking[Location.Entry.EntryAccessibilities.VeryDifficult], "very difficult" },
-            { ranking[Location.Entry.EntryAccessibilities.Difficult], "difficult" },
-            { ranking[Location.Entry.EntryAccessibilities.SlightlyDifficult], "slightly difficult" },
+            { ranking[Location.Entry.EntryAccessibilities.VeryHard], "very difficult" },
+            { ranking[Location.Entry.EntryAccessibilities.Hard], "difficult" },
+            { ranking[Location.Entry.EntryAccessibilities.Moderate], "slightly difficult" },
             { ranking[Location.Entry.EntryAccessibilities.Easy], "easy" },
             { ranking[Location.Entry.EntryAccessibilities.VeryEasy], "very easy" }
         };
@@ -271,9 +271,9 @@ public class LocationDescribers
         var rooms = loc.Rooms;
         var sized = new Dictionary<Location.Room.RoomSizes, int>
         {
-            { Location.Room.RoomSizes.large, 4 },
-            { Location.Room.RoomSizes.medium, 2 },
-            { Location.Room.RoomSizes.small, 1 }
+            { Location.Room.RoomSizes.Large, 4 },
+            { Location.Room.RoomSizes.Medium, 2 },
+            { Location.Room.RoomSizes.Small, 1 }
         };
 
         int count = 0;

@@ -2,24 +2,19 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.DX9Renderer;
-using Tortevik.ZombieManager;
+using static Tortevik.DX9Renderer;
+using static Tortevik.ZombieManager;
 using System.Windows.Forms;
-using Tortevik.DebugManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.ToastManager;
-using Tortevik.GameManager;
-using Tortevik.MapManager;
-using Tortevik.GameState;
-using Tortevik.RescueItemManager;
-using Tortevik.InterfaceManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.Collections;
-using Tortevik.DebugWindow;
-using Tortevik.DiaryManager;
+using static Tortevik.DebugManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.GameManager;
+using static Tortevik.MapManager;
+using static Tortevik.RescueItemManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.DebugWindow;
+using static Tortevik.DiaryManager;
 
 public class MagicDebug {
 
@@ -216,7 +211,7 @@ public class MagicDebug {
 
     public static void MakeNoise() {
 
-        GameState.Locations.StartingLocation.MakeNoise(Loudness.VeryLoud);
+        GameState.Locations.StartingLocation.MakeNoise(Loudness.VeryHigh);
         OutputNoise();
     
     }
@@ -265,12 +260,12 @@ public class MagicDebug {
 
         Location hint_loc = null;
 
-        if (GameState.GameMode == GameModes.Classic) {
+        if (GameState.GameMode == GameModes.Rescue) {
 
             hint_loc = GameStartHelpers.GetClassicLocationHint();
         
         }
-        else if (GameState.GameMode == GameModes.RoadKill) {
+        else if (GameState.GameMode == GameModes.Repair) {
 
             hint_loc = GameStartHelpers.GetRoadKillLocationHint();
 
@@ -318,7 +313,7 @@ public class MagicDebug {
 
         switch (GameState.Environment.Weather) {
 
-            case GameState.Environment.WeatherStates.None: current_weather = "Normal"; break;
+            case GameState.Environment.WeatherStates.Normal: current_weather = "Normal"; break;
             case GameState.Environment.WeatherStates.Raining: current_weather = "Raining"; break;
             case GameState.Environment.WeatherStates.Storming: current_weather = "Storming"; break;
 
@@ -353,7 +348,7 @@ public class MagicDebug {
         modifiable_types.Add(Item.GameItemTypes.Tool);
 
         ItemCollection items = new ItemCollection(loc.GetAllItems()
-            .Where(item => item.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.HiddenFromSearch && modifiable_types.Contains(item.PrimaryItemType) && !item.Modified && ZafehouseScript_Task_Modify.CheckForModifiableItemValues(item, ZafehouseScript_Task_Modify.strategy_dict))
+            .Where(item => item.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Hidden && modifiable_types.Contains(item.PrimaryItemType) && !item.Modified && ZafehouseScript_Task_Modify.CheckForModifiableItemValues(item, ZafehouseScript_Task_Modify.strategy_dict))
             .OrderBy(item => modifiable_types.IndexOf(item.PrimaryItemType))
             .ThenBy(item => GameManager.Random.NextDouble()));
 
@@ -503,7 +498,7 @@ public class MagicDebug {
         for (int i = 0; i < col-1; i++) {
            
             Log.Write("Killing " + surv_list[i].Name);
-            surv_list[i].Kill(Survivor.DeathCauses.BitByZombie);
+            surv_list[i].Kill(Survivor.DeathCauses.ZombieAttack);
        
         }
 
@@ -550,7 +545,7 @@ public class MagicDebug {
 
     public static void PrepareBreachTest() {
 
-        Location breach = LocationManager.GetRandomLocationsFromLocationByDistance(GameState.Locations.StartingLocation, LocationManager.LocationSearchDistance.IsRight)[0];
+        Location breach = LocationManager.GetRandomLocationsFromLocationByDistance(GameState.Locations.StartingLocation, LocationManager.LocationSearchDistance.Neighbour)[0];
 
         foreach (Survivor surv in GameState.Survivors.AllSurvivors) {
 
@@ -576,7 +571,7 @@ public class MagicDebug {
         string win_text = GameState.Survivors.LivingSurvivors.ToString() + " able to contact the chopper, but weren't at the rescue location. ";
         win_text += "The chopper didn't stick around. ";
 
-        GameManager.SetEndGameText(win_text, GameManager.GameVictoryStates.Escaped);
+        GameManager.SetEndGameText(win_text, GameManager.GameVictoryStates.Won);
 
         GameManager.WinGame();
     }
@@ -638,7 +633,7 @@ public class MagicDebug {
             var surv_1 = pair[0];
             var surv_2 = pair[1];
 
-            if (SurvivorManager.PrejudicesExists(surv_1, surv_2) && SurvivorManager.GetPrejudiceDirection(surv_1, surv_2) == SurvivorManager.PrejudiceDirection.LikesDislikes) {
+            if (SurvivorManager.PrejudicesExists(surv_1, surv_2) && SurvivorManager.GetPrejudiceDirection(surv_1, surv_2) == SurvivorManager.PrejudiceDirection.Both) {
 
                 SurvivorManager.Relationships[surv_1, surv_2].Score = GameManager.Random.Next(2, 3);
             
@@ -860,7 +855,7 @@ public class MagicDebug {
 
         var modded_medical = new List<string>() { "Motion sensor" };
 
-        var medical_items = all_item_data.GetItemsOfType(Item.GameItemTypes.Medical, true);
+        var medical_items = all_item_data.GetItemsOfType(Item.GameItemTypes.Medicine, true);
 
         foreach (Item med in medical_items) {
 
@@ -912,7 +907,7 @@ public class MagicDebug {
         var all_item_data = new ItemCollection();
         all_item_data.AddRange(ItemManager.ItemDatabase);
         
-        ItemCollection.ItemFilters sort_cat = ItemCollection.ItemFilters.BaseValue;
+        ItemCollection.ItemFilters sort_cat = ItemCollection.ItemFilters.Value;
         all_item_data.SortBy(sort_cat);
 
         foreach (Item item in all_item_data) {
@@ -1129,7 +1124,7 @@ public class MagicDebug {
 
         var z = new ZombieCollection();
         z.AddRange(loc.GetZombies());
-        z.AddRange(loc.GetAdjacentZombies(Location.ZombieFilters.None));
+        z.AddRange(loc.GetAdjacentZombies(Location.ZombieFilters.All));
 
         ZombieCollection nuked = new ZombieCollection();
 
@@ -1395,8 +1390,8 @@ public class MagicDebug {
 
         foreach (Survivor surv in dying) {
 
-            surv.Kill(Survivor.DeathCauses.BitByZombie);
-            DiaryManager.AddEntry(new StaticDiaryEntry(alive.AdjustRelationshipsOnDeathWithString(surv), GameState.Locations.SelectedLocation, DiaryManager.DiaryEntry.DiaryEntryPriorities.Forced_Report));
+            surv.Kill(Survivor.DeathCauses.ZombieAttack);
+            DiaryManager.AddEntry(new StaticDiaryEntry(alive.AdjustRelationshipsOnDeathWithString(surv), GameState.Locations.SelectedLocation, DiaryManager.DiaryEntry.DiaryEntryPriorities.High));
 
         }
 
@@ -1478,7 +1473,7 @@ public class MagicDebug {
 
         if (GameState.Survivors.LivingSurvivors.Count >= 1) {
 
-            GameState.Survivors.LivingSurvivors[0].Kill(Survivor.DeathCauses.BitByZombie);
+            GameState.Survivors.LivingSurvivors[0].Kill(Survivor.DeathCauses.ZombieAttack);
 
         }
     
@@ -1488,7 +1483,7 @@ public class MagicDebug {
 
         if (GameState.Survivors.LivingSurvivors.Count >= 2) {
 
-            GameState.Survivors.LivingSurvivors[1].Kill(Survivor.DeathCauses.BitByZombie);
+            GameState.Survivors.LivingSurvivors[1].Kill(Survivor.DeathCauses.ZombieAttack);
 
         }
 
@@ -1498,7 +1493,7 @@ public class MagicDebug {
 
         if (GameState.Survivors.LivingSurvivors.Count >= 3) {
 
-            GameState.Survivors.LivingSurvivors[2].Kill(Survivor.DeathCauses.BitByZombie);
+            GameState.Survivors.LivingSurvivors[2].Kill(Survivor.DeathCauses.ZombieAttack);
 
         }
 
@@ -1508,7 +1503,7 @@ public class MagicDebug {
 
         if (GameState.Survivors.LivingSurvivors.Count >= 4) {
 
-            GameState.Survivors.LivingSurvivors[3].Kill(Survivor.DeathCauses.BitByZombie);
+            GameState.Survivors.LivingSurvivors[3].Kill(Survivor.DeathCauses.ZombieAttack);
 
         }
 
@@ -1518,7 +1513,7 @@ public class MagicDebug {
 
         if (GameState.Survivors.LivingSurvivors.Count >= 5) {
 
-            GameState.Survivors.LivingSurvivors[4].Kill(Survivor.DeathCauses.BitByZombie);
+            GameState.Survivors.LivingSurvivors[4].Kill(Survivor.DeathCauses.ZombieAttack);
 
         }
 
@@ -1547,7 +1542,7 @@ public class MagicDebug {
                 for (int i = 0; i < 5; i++) {
 
                     GameState.Locations.SelectedLocation.Rooms[0].Items.Add(copy);
-                    copy.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.HeldByZombie;
+                    copy.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Hidden;
 
                 } //end for i
 

@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.ZombieManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ZombieManager;
 
 public static class OutdoorTrapHelper
     {

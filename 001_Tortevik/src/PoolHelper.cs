@@ -133,7 +133,7 @@ public class PoolHelper
                                  !loc.Inaccessible &&
                                  (loc.Survivors.Count == 0) &&
                                  (!(GetMeddledLocations()).Contains(loc)) &&
-                                 (loc.GetFortificationLevel() != LocationManager.Location.FortificationLevels.Medium) &&
+                                 (loc.GetFortificationLevel() != LocationManager.Location.FortificationLevels.Secured) &&
                                  (!loc.BeingBreached())
                               ))
                         .Random();
@@ -146,7 +146,7 @@ public class PoolHelper
                                  !loc.Inaccessible &&
                                  (loc.Survivors.Count == 0) &&
                                  (!(GetRejectedDeathLocations()).ContainsKey(loc)) &&
-                                 (loc.GetFortificationLevel() != LocationManager.Location.FortificationLevels.Medium) &&
+                                 (loc.GetFortificationLevel() != LocationManager.Location.FortificationLevels.Secured) &&
                                  (!loc.BeingBreached())
                   ))
                         .Random();
@@ -249,7 +249,7 @@ public class PoolHelper
                                  !loc.Building.IsCompound &&
                                  (loc.Survivors.Count == 0) &&
                                  !loc.Inaccessible &&
-                                 (loc.GetFortificationLevel() == LocationManager.Location.FortificationLevels.None)
+                                 (loc.GetFortificationLevel() == LocationManager.Location.FortificationLevels.Unsecured)
                               ))
                         .OrderBy(loc => loc.GetZombieCount())
                         .ToList();

@@ -33,8 +33,8 @@ public class RescueItemHelpers
 		rescue_location_types.Add(Location.ZoningTypes.Residential);
 		rescue_location_types.Add(Location.ZoningTypes.Commercial);
 		rescue_location_types.Add(Location.ZoningTypes.Industrial);
-		rescue_location_types.Add(Location.ZoningTypes.Farm);
-		rescue_location_types.Add(Location.ZoningTypes.Park);
+		rescue_location_types.Add(Location.ZoningTypes.Residential);
+		rescue_location_types.Add(Location.ZoningTypes.Residential);
 		
 		Location rescue_location = RescueVariables.RescueLocation;
 			
@@ -100,7 +100,7 @@ public class RescueItemHelpers
 			case GameModes.Rescue:
 				RescueArrival(loc, s_s, itemPool);
 				break;
-			case GameModes.Hospital:
+			case GameModes.Repair:
 				VehicleVictoryHelpers.RepairArrival(loc, s_s, itemPool);
 				break;
 			default:
@@ -193,7 +193,7 @@ public class RescueItemHelpers
 	                                                Location loc) {
 		// Discover item (ignores if already discovered)
 		ri.Discover();
-		if (ri.Name != "Radio" && ri.Name != "Map" && ri.RescueItemType == RescueItemTypes.Document) {
+		if (ri.Name != "Radio" && ri.Name != "Map" && ri.RescueItemType == RescueItemTypes.Note) {
 			// Add rescue note diary entry
 			DiaryManager.AddRescueItemNoteEntry(loc, ri);
 			
@@ -209,14 +209,14 @@ public class RescueItemHelpers
 			RescueItem radio_ri = RescueItemDatabase["Radio"];
 			radio_ri.Text = (string)Globals["RescueFrequency"];
 		}
-		if (ri.RescueItemType == RescueItemTypes.Photograph) {
+		if (ri.RescueItemType == RescueItemTypes.Photo) {
 			// Add rescue photo diary entry
 			DiaryManager.AddRescueItemPhotoEntry(loc, ri);
 		}
 		
 		// Add introduction for rescue item if there is one
 		if (introduction != null) {
-			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(introduction, loc, DiaryEntryPriorities.Normal));
+			DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(introduction, loc, DiaryEntryPriorities.None));
 		}
 	}
 	
@@ -225,7 +225,7 @@ public class RescueItemHelpers
 		RescueItem ri_to_discover = null;
 		foreach (KeyValuePair<string, RescueItem> kvp in RescueItemManager.RescueItemDatabase) {
 			string rescue_type = "rescue";
-			if (GameState.GameMode == GameModes.Hospital) {
+			if (GameState.GameMode == GameModes.Repair) {
 				rescue_type = "repair";
 			}
 			if (!RescueItemManager.DiscoveredRescueItems.Contains(kvp.Value) 
@@ -256,7 +256,7 @@ public class RescueItemHelpers
 				radio_entry = s_s[0].Name + " found a radio in the " + loc.Rooms[GameManager.Random.Next(0, loc.Rooms.Count-1)].Name.ToLower() + ". If we have the right frequency, we can use this to contact the rescue team when we get to the evac point. ";
 				note_entry  = s_s[0].Name + " found a note pinned to the door. It contains information about a rescue operation. " + s_s[0].HeShe() + " tore out the relevant details. ";
 				break;
-			case GameModes.Hospital:
+			case GameModes.Repair:
 				radio_entry = s_s[0].Name + " found a map in the " + loc.Rooms[GameManager.Random.Next(0, loc.Rooms.Count-1)].Name.ToLower() + ". We can use this to leave the town once we have a vehicle. ";
 				note_entry  = s_s[0].Name + " found a note. It contains details about a recent scavenging operation. ";
 				break;
@@ -295,7 +295,7 @@ public class RescueItemHelpers
 				rescue_note_discovery_entry = "Radio";
 				note_entry  = " a note. It contains details about the rescue operation. ";
 				break;
-			case GameModes.Hospital:
+			case GameModes.Repair:
 				radio_entry = " a map. We can use this to safely leave the town once we find a vehicle. ";
 				rescue_note_discovery_entry = "RepairMap";
 				note_entry  = " a note. It contains details about a recent scavenging operation. ";
@@ -317,11 +317,11 @@ public class RescueItemHelpers
 	}
 	
 	public static void ReceiveNoteFromCorpses(Location loc) {
-		if (GameState.GameMode == GameModes.End) {
+		if (GameState.GameMode == GameModes.Survive) {
 			return;
 		}
 		string mission_mode = "rescue";
-		if (GameState.GameMode == GameModes.Hospital) {
+		if (GameState.GameMode == GameModes.Repair) {
 			mission_mode = "scavenging operation";
 		}
 		string diary_entry = loc.Survivors[0].Name + " discovered some notes stuffed into one of the corpse's pockets. One note mentioned something about a " + mission_mode + " operation. " + loc.Survivors[0].HeShe() + " cut out the relevant details. ";

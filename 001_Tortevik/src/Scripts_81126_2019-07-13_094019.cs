@@ -3,10 +3,7 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Collections.Generic;
 using System.Windows;
-using Tortevik.CustomRuntime.Definitions;
 using Tortevik;
-using BoundCommand = Tortevik.ConsoleCommandManager.ConsoleCommand.BoundCommand;
-using BoundVariable = Tortevik.ConsoleCommandManager.ConsoleCommand.BoundVariable;
 
 public class ZafehouseScript_Dilemma_GirlScout
 {
@@ -14,7 +11,7 @@ public class ZafehouseScript_Dilemma_GirlScout
 	private static DilemmaTracker tracker;
 	private static List<Tortevik.GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>()
 	{
-		Tortevik.GameManager.GameModes.Escape, 
+		Tortevik.GameManager.GameModes.Rescue, 
 		Tortevik.GameManager.GameModes.Repair
 	};
 	public static void OutputDilemmaStatus()
@@ -109,7 +106,7 @@ public class ZafehouseScript_Dilemma_GirlScout
 		}
 		string text = "A young girl arrived at the " + d_location.Name.ToLower() + ". She said she could help us, but" + t + "We turned her away.";
 		CompleteDilemma(false);
-		DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.General));
+		DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
 		tracker.StoreChoice(_d.ShortDescription);
 		tracker.StoreResultVariables("Looked bitten", GameState.Globals["GirlScout_Bitten"].ToString());
 		return null;
@@ -168,7 +165,7 @@ public class ZafehouseScript_Dilemma_GirlScout
 		} else {
 			entryBuilder.AddString("We searched her bag but found nothing of value. ");
 		}
-		entryBuilder.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.General);
+		entryBuilder.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
 		CompleteDilemma(true);
 		tracker.StoreChoice(_d.ShortDescription);
 		tracker.StoreResultVariables("Received special item", item != null ? "True" : "False");
@@ -228,8 +225,8 @@ public class ZafehouseScript_Dilemma_GirlScout
 			tracker.StoreResultVariables("Received special item", "False");
 		}
 		entryBuilder.AddString("Her screams will no doubt attract zombies from all over town.");
-		d_location.MakeMassiveNoise(Tortevik.MapManager.Loudness.Several);
-		entryBuilder.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.General);
+		d_location.MakeMassiveNoise(Tortevik.MapManager.Loudness.VeryHigh);
+		entryBuilder.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
 		CompleteDilemma(true);
 		tracker.StoreChoice(_d.ShortDescription);
 		tracker.StoreResultVariables("Received special item", item != null ? "True" : "False");
@@ -262,7 +259,7 @@ public class ZafehouseScript_Dilemma_GirlScout
 		string again_string = null;
 		switch (GameState.GameMode)
 		{
-			case Tortevik.GameManager.GameModes.Escape:
+			case Tortevik.GameManager.GameModes.Rescue:
 				reference_text = " a walkie talkie. We can use this to contact the rescue chopper when it arrives. ";
 				item_id = "Radio";
 				again_string = " a note. It contains details about the rescue operation. ";

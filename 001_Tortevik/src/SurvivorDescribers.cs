@@ -10,9 +10,9 @@ public class SurvivorDescribers
 {
 	static Dictionary<Item.GameItemTypes, int> carriedItemTypes = new Dictionary<Item.GameItemTypes, int>()
 	{
-		{ Item.GameItemTypes.Armour, 10 },
+		{ Item.GameItemTypes.Tool, 10 },
 		{ Item.GameItemTypes.Food, 6 },
-		{ Item.GameItemTypes.MeleeWeapon, 4 },
+		{ Item.GameItemTypes.Weapon, 4 },
 	};
 
 	static float chanceOfInjury = 0.25f;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Tortevik;
 
-using ZafehouseDiaries;
 
 public class TaskCalculator
 {
@@ -146,8 +145,8 @@ public class TaskCalculator
 		List<string> weather_penalised_tasks = new List<string> { "Spot", "Patrol", "Snipe" };
 		if (weather_penalised_tasks.Contains(_t.Name))
 		{
-			if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Rain || 
-				GameState.Environment.Weather == GameState.Environment.WeatherStates.Storm)
+			if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Raining || 
+				GameState.Environment.Weather == GameState.Environment.WeatherStates.Storming)
 			{
 				eff *= 0.5f;
 				InternalExtensions.StringToConsole("Poor weather for " + _t.Name + ": " + s.Name + " - " + eff);

@@ -1,13 +1,13 @@
 using System;
 using System.Collections.Generic;
 
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.TaskManager;
-using Tortevik.ItemManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.DataManager;
-using Tortevik.GameState;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.DataManager;
+using static Tortevik.GameState;
 
 /// <summary>
 /// This class tracks all details about a particular task. It
@@ -292,13 +292,13 @@ public class TaskTracker {
 			       value);
 		}
 		dh.Add("Location activity", "");
-		loc_performed.Sort(SortModes.HighestToLowest);
+		loc_performed.Sort(SortModes.Descending);
 		foreach(Location loc in loc_performed){
 			dh.Add("  " + loc.Name,
 			       (int)loc_performed[loc]);
 		}
 		dh.Add("Item use", "");
-		item_usage.Sort(SortModes.HighestToLowest);
+		item_usage.Sort(SortModes.Descending);
 		foreach(string item in item_usage){
 			dh.Add("  " + item, 
 			       (int)item_usage[item]);

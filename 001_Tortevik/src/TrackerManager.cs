@@ -2,16 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using Tortevik.GameManager.Events;
 using Tortevik;
-using Tortevik.DataManager;
-using Tortevik.ItemManager;
+using static Tortevik.DataManager;
+using static Tortevik.ItemManager;
 using Extensions;
-using Tortevik.GameManager.Collections;
-using Tortevik.ZombieManager;
-using Tortevik.BattleManager;
-using Tortevik.SurvivorManager;
-using Tortevik.UserInterfaceManager.Screens;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.BattleManager;
+using static Tortevik.SurvivorManager;
 
 //Tracks statistics for a number of different Task, Event, and Dilemma calls
 //New tracker classes can be added here

@@ -256,7 +256,7 @@ public class VehicleVictoryHelpers
         {
             return new ItemManager.ItemCollection();
         }
-        return new ItemCollection(loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible)
+        return new ItemCollection(loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious)
             .Where(item => ((System.Collections.Generic.List<string>)GameState.Globals["VehiclePartsNeededNow"]).Contains(item.Name)).Distinct().ToList());
     }
 
@@ -300,7 +300,7 @@ public class VehicleVictoryHelpers
         {
             return;
         }
-        if (vehicle_loc.DiscoveryState == LocationManager.DiscoveryStates.Entered || vehicle_loc.Entered)
+        if (vehicle_loc.DiscoveryState == LocationManager.DiscoveryStates.Investigated || vehicle_loc.Entered)
         {
             return;
         }

@@ -6,7 +6,6 @@ using static Tortevik.ItemManager;
 using static Tortevik.TaskManager;
 using static Tortevik.SurvivorManager;
 using static Tortevik.DiaryManager;
-using static Tortevik.JourneyManager;
 
 using static Tortevik.GameManager.Collections;
 
@@ -15,7 +14,7 @@ public class ZafehouseScript_Task_ExploreLocation
 	public static void Task_ExploreLocation_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters)
 	{
 		tickInterval = 60;
-		personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.Required, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High);
+		personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High);
 		statisticsRequirements = new Survivor.SurvivorStatistics(1, 3, 2, 0);
 		isIdleTask = true;
 		extraParameters.Add("Gerund", "Exploring");
@@ -25,7 +24,7 @@ public class ZafehouseScript_Task_ExploreLocation
 	{
 		//must have been found and not been explored yet
 		//make sure no zombies are on the location
-		if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Found && UnfoundItemsAtLocation(_t) && _t.Location.GetZombieCount() == 0)
+		if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Discovered && UnfoundItemsAtLocation(_t) && _t.Location.GetZombieCount() == 0)
 			return true;
 		
 		return false;
@@ -47,7 +46,7 @@ public class ZafehouseScript_Task_ExploreLocation
 			
 			foreach(var room in _t.Location.Rooms)
 				foreach (var thing in room.Items)
-					if (thing.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Revealed)
+					if (thing.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Obvious)
 						availableItems.DumbAdd(thing);
 					
 			foreach (Item item in availableItems.ToList())
@@ -58,7 +57,7 @@ public class ZafehouseScript_Task_ExploreLocation
 				
 				if (roll.Roll())
 				{
-					item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Revealed;
+					item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Obvious;
 					item.MarkAsFound(_t.Location);
 					availableItems.Remove(item);
 					foundItems.Add(item);
@@ -141,7 +140,7 @@ public class ZafehouseScript_Task_ExploreLocation
 	
 	public static bool UnfoundItemsAtLocation(Task _t)
 	{	
-		var allUnfoundItems = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered);
+		var allUnfoundItems = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 		
 		allUnfoundItems.AddRange(_t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Hidden));
 

@@ -1,19 +1,4 @@
 using System;
-using Tortevik.GameManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager.PlayerCharacters;
-using Tortevik.DiaryManager;
-using Tortevik.SkillManager;
-using Tortevik.SurvivorManager.NonPlayerCharacters;
-using Tortevik.DebugManager;
-using Tortevik.IdeaManager;
-using Tortevik.GameManager.CharacterCreationObjects;
-using Tortevik.AudioManager;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Parties;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Factions;
 
 public class ZafehouseScript_AmbientSoundsGlobal
 {

@@ -22,7 +22,7 @@ public class ZafehouseScript_AmbientSoundsLocal
 
 	static void PlayZombieSound(LocationManager.Location loc)
 	{
-		var zCount = loc.GetAdjacentZombies(LocationManager.Location.ZombieFilters.None).Count;
+		var zCount = loc.GetAdjacentZombies(LocationManager.Location.ZombieFilters.All).Count;
 		zCount += loc.GetZombieCount ();
 		string s = null;
 

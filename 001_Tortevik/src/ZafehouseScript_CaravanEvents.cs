@@ -6,7 +6,7 @@ using System.Text;
 public class ZafehouseScript_CaravanEvents {
     static int minutesBetweenEvents = 60;
     static float chanceToKillReject = 0.5f;
-    static readonly List<Tortevik.GameManager.GameModes> allowedModes = new List<Tortevik.GameManager.GameModes>(){Tortevik.GameManager.GameModes.Dilemma};
+    static readonly List<Tortevik.GameManager.GameModes> allowedModes = new List<Tortevik.GameManager.GameModes>(){Tortevik.GameManager.GameModes.Survive};
     static int maxZombiesToKillIfSurrounded = 30;
 
     public static void PeriodicEvent_CaravanEvents_Initialise(ref DateTime first_trigger_date)
@@ -53,7 +53,7 @@ public class ZafehouseScript_CaravanEvents {
             if (deathLoc != null) ZafehouseScript_Dilemma_Caravan.forceHelpState(false);
         }
         
-        var loc = Tortevik.GameState.Locations.AllLocations.ToList().Shuffled().Where(location => location.Survivors.Count > 0 && location.GetZombieCount() == 0 && !location.BeingBreached() && (location.IsSurrounded() || location.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.None).Count > maxZombiesToKillIfSurrounded)).Random();
+        var loc = Tortevik.GameState.Locations.AllLocations.ToList().Shuffled().Where(location => location.Survivors.Count > 0 && location.GetZombieCount() == 0 && !location.BeingBreached() && (location.IsSurrounded() || location.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.All).Count > maxZombiesToKillIfSurrounded)).Random();
         if (loc != null)
         {
             IEnumerable<Tortevik.ZombieManager.Zombie> zs = loc.GetZombiesInRadiusAroundLocation(1f, false).Take(maxZombiesToKillIfSurrounded);

@@ -20,7 +20,7 @@ public class ZafehouseScript_Dilemma_Believers
 {
 	static Location d_location;
 	static DilemmaTracker tracker;
-	static List<GameModes> gameModes = new List<GameModes>() { GameModes.Rescue_Arsene_V1 };
+	static List<GameModes> gameModes = new List<GameModes>() { GameModes.Rescue };
 
 	public static void OutputDilemmaStatus()
 	{
@@ -76,7 +76,7 @@ public class ZafehouseScript_Dilemma_Believers
 		GameState.Globals["Believers_SurvivorsReturning"] = false;
 		GameState.Globals["Believers_SurvivorsLeft"] = false;
 
-		if (GameState.GameMode == GameModes.Rescue_Arsene_V1)
+		if (GameState.GameMode == GameModes.Rescue)
 		{
 			return false;
 		}
@@ -179,7 +179,7 @@ public class ZafehouseScript_Dilemma_Believers
 
 		for (int i = 0; i <= 15; i += 1)
 		{
-			var rrr = BattleManager.DoImpromptuBattleSimulation(attackers, zombies_total, 50, BattleManager.EnemyWeaponQualities.Normal, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close, items);
+			var rrr = BattleManager.DoImpromptuBattleSimulation(attackers, zombies_total, 50, BattleManager.EnemyWeaponQualities.Average, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close, items);
 		}
 
 		BattleManager.ImpromptuBattleSimulationMode = false;
@@ -187,11 +187,11 @@ public class ZafehouseScript_Dilemma_Believers
 		var cal = DilemmaPredictor.PredictOddsFromLastSimulatedBattle();
 		var extra = "";
 
-		if (cal == DilemmaPredictor.Odds.Overwhelming && attackers.GetAverageRelationshipScore() >= 7)
+		if (cal == DilemmaPredictor.Odds.Fantastic && attackers.GetAverageRelationshipScore() >= 7)
 		{
 			extra = "\n\nWe can beat these guys; we're working well together and armed to the teeth.";
 		}
-		else if(cal == DilemmaPredictor.Odds.Overwhelming)
+		else if(cal == DilemmaPredictor.Odds.Fantastic)
 		{
 			extra = "\n\nWe're not the most cohesive group, but raw firepower should see us through.";
 		}
@@ -406,7 +406,7 @@ public class ZafehouseScript_Dilemma_Believers
 			_d.Location = d_location;
 		}
 
-		SurvivorManager.CreateNewSurvivorMoveGroupAndMoveImmediately(new SurvivorCollection(defending_ss), new ItemCollection(), _d.Location, origin, LocationManager.RaidActions.None);
+		SurvivorManager.CreateNewSurvivorMoveGroupAndMoveImmediately(new SurvivorCollection(defending_ss), new ItemCollection(), _d.Location, origin, LocationManager.RaidActions.Investigate);
 
 		string entry_b = null;
 
@@ -506,10 +506,10 @@ public class ZafehouseScript_Dilemma_Believers
 				{
 					string esn = HelperFunctions.GetWeaponSound(n);
 
-					var volume = VolumeLevels.Distant;
+					var volume = VolumeLevels.High;
 					if(GameState.Locations.SelectedLocation != _d.Location)
 					{
-						volume = VolumeLevels.Quiet;
+						volume = VolumeLevels.Low;
 					}
 
 					AudioManager.QueuePlay(esn, Random.Next(100, 500), volume);          
@@ -595,7 +595,7 @@ public class ZafehouseScript_Dilemma_Believers
 		{
 			SurvivorManager.SuppressGeneratedSurvivorDeathMessages = true;
 			BattleManager.ImpromptuBattleCauseOfDeath = "Dilemma | Fighting the believers at the church";
-			BattleResult battle_result = BattleManager.DoImpromptuBattleSimulation(attacking_ss, zombies_remaining, 50, EnemyWeaponQualities.Normal, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close);
+			BattleResult battle_result = BattleManager.DoImpromptuBattleSimulation(attacking_ss, zombies_remaining, 50, EnemyWeaponQualities.Average, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close);
 			SurvivorManager.SuppressGeneratedSurvivorDeathMessages = false;
 
 			CombatHelpers.PlayBattleAudioForHumansVHumans(battle_result, attacking_ss, d_location);
@@ -687,22 +687,22 @@ public class ZafehouseScript_Dilemma_Believers
             switch (Random.Next(0, 2))
 			{
 				case 0:
-					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.Metal;
+					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.Reinforced;
 				break;
 
 				case 1:
-					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.WoodAndCladding;
+					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.Heavy;
 				break;
 
 				case 2:
-					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.Wood;
+					e.BarricadeQuality = Location.Entry.EntryBarricadeQualities.Moderate;
 				break;
 			}
 		}
 
 		//They stole everything but...
 		
-		HandOverItems(church.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Immediate), false);
+		HandOverItems(church.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious), false);
 	}
 
 	public static void SetShoppingList(ref Dilemma _d)
@@ -713,17 +713,17 @@ public class ZafehouseScript_Dilemma_Believers
 		}
 
         //Want to chuck everything useful in a list first
-        ItemCollection useful_items = new ItemCollection((from c in (from loc in GameState.Locations.AllLocations from item in loc.GetAllItems() select new { loc, item }) where c.item.PrimaryItemType != Item.GameItemTypes.Ammo where c.item.PrimaryItemType != Item.GameItemTypes.Melee where !c.item.IsSpecial select c.item).ToList());
+        ItemCollection useful_items = new ItemCollection((from c in (from loc in GameState.Locations.AllLocations from item in loc.GetAllItems() select new { loc, item }) where c.item.PrimaryItemType != Item.GameItemTypes.Ammunition where c.item.PrimaryItemType != Item.GameItemTypes.Weapon where !c.item.IsSpecial select c.item).ToList());
 
 		ItemCollection shq = new ItemCollection();
 
 		shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Weapon, true).Take(Random.Next(1, 5)));
 
-        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Clothing, true).Take(Random.Next(3, 8)));
+        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Tool, true).Take(Random.Next(3, 8)));
 
         shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Medicine, true).Take(Random.Next(10, 15)));
 
-        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Food, true).Where(i=>i.GetProperty<Item.FoodProperties>().FoodType != Item.FoodProperties.FoodTypes.MRE).Take(Random.Next(5, 10)));
+        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Food, true).Where(i=>i.GetProperty<Item.FoodProperties>().FoodType != Item.FoodProperties.FoodTypes.Meal).Take(Random.Next(5, 10)));
 
 		GameManager.Functions.ShuffleList(ref shq);
 
@@ -848,12 +848,12 @@ public class ZafehouseScript_Dilemma_Believers
 
 		switch (GameState.GameMode)
 		{
-			case GameModes.Rescue_Arsene_V1:
+			case GameModes.Rescue:
 				common = "a walkie talkie. We can use this to contact the rescue chopper when it arrives. ";
 				rescue_item_id = "Radio";
 				famine_item_id = "a note. It contains details about the rescue operation. ";
 				break;
-			case GameModes.Famine_V2:
+			case GameModes.Repair:
 				common = "a map. We can use this to safely leave the town once we find a vehicle. ";
 				rescue_item_id = "RepairMap";
 				famine_item_id = "a note. It contains details about recent scavenging operation. ";
@@ -876,7 +876,7 @@ public class ZafehouseScript_Dilemma_Believers
 			}
 		}
 
-		if (GameState.GameMode == GameModes.Famine_V2 && Random.Next(0,1) == 0)
+		if (GameState.GameMode == GameModes.Repair && Random.Next(0,1) == 0)
 		{
 			List<string> lacking = (List<string>)GameState.Globals["VehiclePartsNeededNow"];
 

@@ -18,7 +18,7 @@ public class ZafehouseScript_Dilemma_Caravan
     private static LocationManager.Location d_location = null;
     private static ItemManager.Item.GameItemTypes caravan_wants_type;
 
-    private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() {GameManager.GameModes.Story};
+    private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() {GameManager.GameModes.Survive};
     private static int cooldownHours = 12;
     private static int minCharityBeforeHelp = 3;
 
@@ -363,7 +363,7 @@ public class ZafehouseScript_Dilemma_Caravan
             bodyText = bodyText + "\n\nThey said they might come back again. Maybe next time they'll have more luck. ";
         }
 
-        d_location.MakeNoise(MapManager.Loudness.Loud, false);
+        d_location.MakeNoise(MapManager.Loudness.High, false);
 
         SetCaravanVisit();
 
@@ -494,7 +494,7 @@ public class ZafehouseScript_Dilemma_Caravan
                 foreach (SurvivorManager.Survivor patr in patrol_task.AssignedSurvivors)
                 {
                     deb.Add("Patrol round", patr);
-                    BattleManager.EquipBestWeaponForSurvivor(patr, d_location, null, BattleManager.SurvivorBattleResult.CombatDistances.Close, false, d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal));
+                    BattleManager.EquipBestWeaponForSurvivor(patr, d_location, null, BattleManager.SurvivorBattleResult.CombatDistances.Close, false, d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
                     for (int s = 0; s < charity_count; s++)
                     {
@@ -557,7 +557,7 @@ public class ZafehouseScript_Dilemma_Caravan
             trap_takedowns = Math.Min(maxTakedowns, trap_takedowns);
             if (trap_takedowns > 0)
             {
-                AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.OutsideSound);
+                AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.Medium);
                 mob_size = mob_size - trap_takedowns;
             }
         }
@@ -642,7 +642,7 @@ public class ZafehouseScript_Dilemma_Caravan
         }
         deb.Add("Mob size", mob_size);
 
-        BattleManager.BattleResult battleResult = BattleManager.DoImpromptuBattleSimulation(s_s, mob_size, 0, BattleManager.EnemyWeaponQualities.Basic, false, d_location, 4);
+        BattleManager.BattleResult battleResult = BattleManager.DoImpromptuBattleSimulation(s_s, mob_size, 0, BattleManager.EnemyWeaponQualities.Poor, false, d_location, 4);
 
         string gatheredWeapon = CombatHelpers.DropEnemyWeaponsOnDeath(battleResult, d_location);
 
@@ -747,11 +747,11 @@ public class ZafehouseScript_Dilemma_Caravan
         /// Food, medical
         /// or Tools
         /// Remove "protected" items as well as general protection gear
-        ItemManager.ItemCollection tools = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Tool, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal);
+        ItemManager.ItemCollection tools = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Tool, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
         tools = tools.FilterOutProtectionGear();
 
-        ItemManager.ItemCollection medical = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Medical, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal);
-        ItemManager.ItemCollection food = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Food, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal);
+        ItemManager.ItemCollection medical = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Medicine, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
+        ItemManager.ItemCollection food = d_location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Food, true).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         List<ItemManager.ItemCollection> checking_items = new List<ItemManager.ItemCollection> { food, tools, medical };
         /// we'll go for whatever's the most in this case.
@@ -790,7 +790,7 @@ public class ZafehouseScript_Dilemma_Caravan
             case ItemManager.Item.GameItemTypes.Food:
                 type_as_string = "food";
                 break;
-            case ItemManager.Item.GameItemTypes.Medical:
+            case ItemManager.Item.GameItemTypes.Medicine:
                 type_as_string = "medical supplies";
                 break;
         }
@@ -802,7 +802,7 @@ public class ZafehouseScript_Dilemma_Caravan
     {
         ItemManager.ItemCollection given_items = new ItemManager.ItemCollection();
 
-        ItemManager.ItemCollection items = d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal).GetItemsOfType(item_type, false);
+        ItemManager.ItemCollection items = d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(item_type, false);
 
         items = items.FilterOutProtectionGear();
 

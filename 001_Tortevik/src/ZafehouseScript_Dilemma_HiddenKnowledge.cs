@@ -1,16 +1,10 @@
 using Tortevik;
-using Tortevik.AudioManager;
-using Tortevik.BattleManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameManager;
-using Tortevik.GUIManager.Menus;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.RequestManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
-using Tortevik.Plotting;
-using Tortevik.ZombieManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ZombieManager;
 
 using System;
 using System.Collections.Generic;
@@ -23,7 +17,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
     static Tortevik.LocationManager.Location d_location = null;
     static DilemmaTracker tracker;
 
-    static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() { GameManager.GameModes.Plot, GameManager.GameModes.PresetLocationPermanent, GameManager.GameModes.Normal };
+    static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() { GameManager.GameModes.Repair, GameManager.GameModes.Survive, GameManager.GameModes.Rescue };
     public static void OutputDilemmaStatus()
     {
         EntryBuilder b = new EntryBuilder();
@@ -192,7 +186,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
 
         DilemmaPredictor.Odds odds = DilemmaPredictor.PredictOddsFromLastSimulatedBattle();
         string odds_modifier_string = "";
-        if (odds == DilemmaPredictor.Odds.Perfect)
+        if (odds == DilemmaPredictor.Odds.Fantastic)
         { odds_modifier_string = "\n\nWe're confident we can take on the horde and win."; }
         else if (odds == DilemmaPredictor.Odds.Excellent)
            { odds_modifier_string = "\n\nSomeone will likely die if we choose to fight, but we should come out on top."; }
@@ -217,7 +211,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
         b.AddString(GetResolutionIntroString(d_location));
         string heshe = d_location.Survivors.Count == 1 ? d_location.Survivors[0].HeShe() : "We";
         b.AddString(heshe + " left it alone. That door will hold them. ");
-        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Normal);
+        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
 
         tracker.StoreChoice(_d.ShortDescription);
         return null;
@@ -235,7 +229,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
         string heshe = d_location.Survivors.HeSheWe();
         b.AddString(heshe + " broke down the door. ");
         b.AddString(ResolveCombat(d_location.Survivors, d_location));
-        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Normal);
+        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice(_d.ShortDescription);
         return null;
     }
@@ -260,7 +254,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
         b.AddString(output);
         b.AddString(ResolveLibrarianSneak(librarian, d_location.Survivors));
 
-        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Normal);
+        b.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Sneak");
         return null;
     }
@@ -376,7 +370,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
     #region combat
     public static string ResolveCombat(SurvivorCollection s_coll, Tortevik.LocationManager.Location loc, bool simulation_only = false)
     {
-    	tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Located));
+    	tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
         string output = null;
         DebugHelper g = new DebugHelper("HiddenKnowledge Dilemma"); 
@@ -401,7 +395,7 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
                 if (traps_kills > 0)
                 {
                     if (!simulation_only)
-                    { AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.MediumHigh); }
+                    { AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.High); }
                     s_h_zombie_mob_size -= traps_kills;
                 }
                 if (s_h_zombie_mob_size == 0)
@@ -696,10 +690,10 @@ public class ZafehouseScript_Dilemma_HiddenKnowledge
             string type_label = null;
             switch (type)
             {
-                case 0: possible_types.Add(Item.GameItemTypes.ammo); type_label = "ammo";  min = 5; max = 200;  break;
-                case 1: possible_types.Add(Item.GameItemTypes.medical); type_label = "medical supplies"; min = 2; max = 10; break;
-                case 2: possible_types.Add(Item.GameItemTypes.consumable); type_label = "food"; min = 5; max = 10; break;
-                case 3: possible_types.Add(Item.GameItemTypes.melee_weapon); possible_types.Add(Item.GameItemTypes.ranged_weapon); type_label = "weapons"; min = 2; max = 5; break;
+                case 0: possible_types.Add(Item.GameItemTypes.Ammunition); type_label = "ammo";  min = 5; max = 200;  break;
+                case 1: possible_types.Add(Item.GameItemTypes.Medicine); type_label = "medical supplies"; min = 2; max = 10; break;
+                case 2: possible_types.Add(Item.GameItemTypes.Food); type_label = "food"; min = 5; max = 10; break;
+                case 3: possible_types.Add(Item.GameItemTypes.Weapon); possible_types.Add(Item.GameItemTypes.Weapon); type_label = "weapons"; min = 2; max = 5; break;
             }
             // pick a location, a room in that location, which types to use, a quantity of each of those types
 

@@ -4,23 +4,12 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Reflection;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.SaveGameManager;
-using Tortevik.SurvivorManager;
-using Tortevik.RelationshipManager;
-using Tortevik.LocationManager;
-using Tortevik.TaskManager;
-using Tortevik.ItemManager;
-using Tortevik.SkillManager;
-using Tortevik.ProductionManager;
-using Tortevik.PerkManager;
-using Tortevik.Database;
-using Tortevik.ResearchManager;
-using Tortevik.ActionManager;
-using Tortevik.DatabaseManager;
-using Tortevik.EncounterManager;
-using Tortevik.EventsManager;
-using Tortevik.CombatManager;
+using static Tortevik.GameManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.EventsManager;
 
 public class ZafehouseScript_Dilemma_Infected {
 
@@ -38,9 +27,9 @@ public class ZafehouseScript_Dilemma_Infected {
 	static DilemmaTracker tracker;
 
 	static List<GameModes> gameModes = new List<GameModes>() {
-		GameModes.Easy,
-		GameModes.Medium,
-		GameModes.DayZ
+		GameModes.Rescue,
+		GameModes.Repair,
+		GameModes.Survive
 	};
 
 	public static List<string> Dilemma_Infected_Initialise(ref Dilemma _d) {
@@ -53,7 +42,7 @@ public class ZafehouseScript_Dilemma_Infected {
 		choices.Add("InfectedAnswer3");
 
 		_d.RunAtEndOfTurnOnly = true;
-		_d.FrequencyLimit = Dilemma.DilemmaFrequencyLimits.NoLimit;
+		_d.FrequencyLimit = Dilemma.DilemmaFrequencyLimits.None;
 
 		return choices;
 	}
@@ -69,9 +58,9 @@ public class ZafehouseScript_Dilemma_Infected {
 			// set up the location now, for both checks
 			Location l = s.Location;
 
-			if (s.InfectionNoticedState == Survivor.InfectionNoticedStates.Suspected && l != null && l.Survivors.Count > 1 && l.GetZombieCount() == 0) {
+			if (s.InfectionNoticedState == Survivor.InfectionNoticedStates.UnnoticedInfection && l != null && l.Survivors.Count > 1 && l.GetZombieCount() == 0) {
 
-				s.InfectionNoticedState = Survivor.InfectionNoticedStates.Notified;
+				s.InfectionNoticedState = Survivor.InfectionNoticedStates.NoticedInfection;
 
 				// store the choices
 				infected_survivor = s;
@@ -443,7 +432,7 @@ public class ZafehouseScript_Dilemma_Infected {
 		// play sound effect
 		string soundFileName = CombatHelpers.GetSurvivorStrikeAudio(saviour_tool);
 		if (soundFileName != null) {
-			AudioManager.Play(soundFileName, AudioManager.VolumeLevels.Loudest);
+			AudioManager.Play(soundFileName, AudioManager.VolumeLevels.Full);
 		}
 
 		Task treat_task = TaskManager.TaskDatabase["Treat"].Clone();
@@ -546,7 +535,7 @@ public class ZafehouseScript_Dilemma_Infected {
 
 		DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(msg, d_location));
 
-		if (!infected_survivor.Dead && infected_survivor.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.NotInfected) {
+		if (!infected_survivor.Dead && infected_survivor.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.None) {
 			SteamManager.FastCompleteAchievement("ZD_DILEMMA_AMPUTATEWIN");
 		}
 
@@ -602,7 +591,7 @@ public class ZafehouseScript_Dilemma_Infected {
 		}
 
 		// best melee weapons
-		IEnumerable<Item> items = loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.DefaultVisibility).GetItemsOfType(Item.GameItemTypes.ScavengedWeapons).Select(item => new {
+		IEnumerable<Item> items = loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Item.GameItemTypes.Weapon).Select(item => new {
 			item = item,
 			props = item.GetProperty<Item.WeaponProperties>()
 		}).Where(c => c.props.MeleeDamageType == Item.WeaponProperties.MeleeDamageTypes.Slashing && c.props.DamageNear.Value > 0).OrderByDescending(c => c.props.DamageNear.Value)

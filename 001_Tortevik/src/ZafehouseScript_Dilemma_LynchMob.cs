@@ -12,8 +12,8 @@ public class ZafehouseScript_Dilemma_LynchMob
 
     private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>(new GameManager.GameModes[]
     {
-        GameManager.GameModes.CAMPAIGN,
-        GameManager.GameModes.ENDLESSCAMPAIGN
+        GameManager.GameModes.Rescue,
+        GameManager.GameModes.Survive
     });
 
     public static void OutputDilemmaStatus()
@@ -63,7 +63,7 @@ public class ZafehouseScript_Dilemma_LynchMob
         GameState.Globals["LynchMob_VisitingHour"] = (GameManager.CurrentDate.Hour + 1) % 24;
         GameState.Locations.SelectedLocation.TotalStayDuration = 600;
 
-        gameModes.Add(GameManager.GameModes.APOCALYPSE);
+        gameModes.Add(GameManager.GameModes.Repair);
     }
 
     public static List<string> Dilemma_LynchMob_Initialise(ref EventsManager.Dilemma _d)
@@ -106,7 +106,7 @@ public class ZafehouseScript_Dilemma_LynchMob
             return false;
         }
 
-        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.THUNDERSTORM)
+        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Storming)
         {
             return false;
         }
@@ -133,12 +133,12 @@ public class ZafehouseScript_Dilemma_LynchMob
 
                     playerWinChance = 1f;
 
-                    if (l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.FORTIFIED)
+                    if (l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.Fortified)
                     {
                         playerWinChance = 0.5f;
                     }
 
-                    if (l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.STRONGHOLD)
+                    if (l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.Fortified)
                     {
                         playerWinChance = 0.05f;
                     }
@@ -215,7 +215,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         for (i = 0; i <= 15; i++)
         {
-            BattleManager.DoImpromptuBattleSimulation(l.Survivors, defenderCount, 15, BattleManager.EnemyWeaponQualities.TIER_1, false, defenderLocation, 10, 1f);
+            BattleManager.DoImpromptuBattleSimulation(l.Survivors, defenderCount, 15, BattleManager.EnemyWeaponQualities.Poor, false, defenderLocation, 10, 1f);
         }
 
         BattleManager.ImpromptuBattleSimulationMode = false;
@@ -224,11 +224,11 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         string ret = "";
 
-        if (odds == DilemmaPredictor.Odds.BEST && l.Survivors.GetAverageRelationshipScore() >= 7f)
+        if (odds == DilemmaPredictor.Odds.Fantastic && l.Survivors.GetAverageRelationshipScore() >= 7f)
         {
             ret = "\n\nGiven the quality of our weapons and our high spirits, we should easily account for the mob.";
         }
-        else if (odds == DilemmaPredictor.Odds.BEST)
+        else if (odds == DilemmaPredictor.Odds.Fantastic)
         {
             ret = "\n\nWe might not be getting along, but our weapons should devastate the mob.";
         }
@@ -304,7 +304,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
     public static string Dilemma_LynchMobAnswer3_ShortDescription(ref EventsManager.Dilemma _d)
     {
-        if (d_location.LocationType == LocationManager.LocationTypes.SMALL_BAR || 
+        if (d_location.LocationType == LocationManager.LocationTypes.Bar || 
             d_location.GetItemsByName("Can of gasoline").GetItemsOfVisibility().Count > 5)
         {
             return "Set fire to the " + d_location.Name.ToLower() + " and run. ";
@@ -324,7 +324,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         eb.AddString((d_location.Survivors.Count == 1 ? d_location.Survivors[0].Name : "We") + " decided to leave them a little surprise. ");
 
-        if (d_location.LocationType == LocationManager.LocationTypes.SMALL_BAR)
+        if (d_location.LocationType == LocationManager.LocationTypes.Bar)
         {
             eb.AddString((d_location.Survivors.Count == 1 ? d_location.Survivors[0].Name : "We") + " acted quickly, setting fire to the bar. ");
         }
@@ -533,7 +533,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         if (trapTakedowns > 0)
         {
-            AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.STANDARD);
+            AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.Medium);
             mobSize -= trapTakedowns;
         }
         
@@ -629,7 +629,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         HelperFunctions.SetFuzzyImpromptuDeathCap();
 
-        BattleManager.BattleResult br = BattleManager.DoImpromptuBattleSimulation(s_coll, mobSize, 15, BattleManager.EnemyWeaponQualities.TIER_1, false, loc, 10, 1f);
+        BattleManager.BattleResult br = BattleManager.DoImpromptuBattleSimulation(s_coll, mobSize, 15, BattleManager.EnemyWeaponQualities.Poor, false, loc, 10, 1f);
 
         if (simulation_only)
         {

@@ -1,29 +1,22 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using ZafehouseDiaries;
 using System.Windows.Forms;
 
 using Tortevik;
-using Tortevik.BattleManager;
-using Tortevik.EventsManager;
-using Tortevik.ItemManager;
-using Tortevik.GameState;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.InterfaceManager;
-using Tortevik.SurvivorManager;
-using Tortevik.SteamManager;
-using Tortevik.DlcManager;
-using Tortevik.ZombieManager;
-using Tortevik.BattleManager.SurvivorBattleResult;
+using static Tortevik.BattleManager;
+using static Tortevik.EventsManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ZombieManager;
 
 public class ZafehouseScript_Dilemma_MobyDick
 {
     private static Location d_location = null;
     private static DilemmaTracker tracker;
 
-    private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>{ GameManager.GameModes.ZAFEHOUSE };
+    private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>{ GameManager.GameModes.Rescue };
 
     public static void OutputDilemmaStatus()
     {
@@ -136,7 +129,7 @@ public class ZafehouseScript_Dilemma_MobyDick
 
         DilemmaPredictor.Odds odds = DilemmaPredictor.PredictOddsFromLastSimulatedBattle();
 
-        if (odds == DilemmaPredictor.Odds.Certain)
+        if (odds == DilemmaPredictor.Odds.Fantastic)
             text = "\n\nWe should be able to deal with this so-called super zombie easily.";
         else if (odds == DilemmaPredictor.Odds.Excellent)
             text = "\n\nOur group is prepared, however, there's a chance it'll focus on and kill one of us.";
@@ -168,7 +161,7 @@ public class ZafehouseScript_Dilemma_MobyDick
         AddAhabSpecialItem();
         AddAhabWeapon();
 
-        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text + result_text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.NORMAL));
+        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text + result_text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
         GameState.Globals["MobyDick_Completed"] = true;
         tracker.StoreChoice(_d.ShortDescription);
 
@@ -184,7 +177,7 @@ public class ZafehouseScript_Dilemma_MobyDick
     {
         string text = "A battered, injured man arrived saying he's been hunting some kind of super zombie. He wanted us to help, but we refused. ";
 
-        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.NORMAL));
+        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(text, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
         GameState.Globals["MobyDick_Completed"] = true;
         MobyDickRefusal();
 
@@ -784,7 +777,7 @@ public class ZafehouseScript_Dilemma_MobyDick
         {
             foreach (Injury i in result.Injuries)
             {
-                if (i.InjuryMagnitude == Injury.InjuryMagnitudes.MAJOR_FATAL || i.InjuryMagnitude == Injury.InjuryMagnitudes.MAJOR_MAJOR_NONFATAL || i.InjuryMagnitude == Injury.InjuryMagnitudes.MINOR_SERIOUS_NONFATAL)
+                if (i.InjuryMagnitude == Injury.InjuryMagnitudes.Fatal || i.InjuryMagnitude == Injury.InjuryMagnitudes.Critical || i.InjuryMagnitude == Injury.InjuryMagnitudes.Serious)
                 {
                     if (!injuries.Contains(i.Name))
                         injuries.Add(i.Name);
@@ -807,7 +800,7 @@ public class ZafehouseScript_Dilemma_MobyDick
             {
                 foreach (BattleManager.DamageResult.LimbDamageResult limb in result.AffectedLimbs)
                 {
-                    if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SEVERE || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.EXCEPTIONAL)
+                    if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large)
                     {
                         if (!limbs.Contains(limb.DamagedLimb.Name))
                             limbs.Add(limb.DamagedLimb.Name);
@@ -836,7 +829,7 @@ public class ZafehouseScript_Dilemma_MobyDick
                 {
                     foreach (BattleManager.DamageResult.LimbDamageResult limb in result.AffectedLimbs)
                     {
-                        if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SEVERE || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.EXCEPTIONAL || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.MODERATE)
+                        if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large || limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Moderate)
                         {
                             limbs.Add(limb.DamagedLimb.Name);                            
                         }
@@ -924,28 +917,28 @@ public class ZafehouseScript_Dilemma_MobyDick
 
     public static string HeShe(Survivor s)
     {
-        if (s.Gender == SurvivorManager.Gender.FEMALE)
+        if (s.Gender == SurvivorManager.Gender.Female)
             return "She";
         return "He";
     }
 
     public static string HimHer(Survivor s)
     {
-        if (s.Gender == SurvivorManager.Gender.FEMALE)
+        if (s.Gender == SurvivorManager.Gender.Female)
             return "Her";
         return "Him";
     }
 
     public static string HisHer(Survivor s)
     {
-        if (s.Gender == SurvivorManager.Gender.FEMALE)
+        if (s.Gender == SurvivorManager.Gender.Female)
             return "Her";
         return "His";
     }
 
     public static string HisHers(Survivor s)
     {
-        if (s.Gender == SurvivorManager.Gender.FEMALE)
+        if (s.Gender == SurvivorManager.Gender.Female)
             return "Hers";
         return "His";
     }

@@ -15,7 +15,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	static Location d_location = null;
 	static DilemmaTracker tracker = null;
 	
-	static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>(){GameManager.GameModes.AllGameModes};
+	static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>(){GameManager.GameModes.Rescue};
 	
 	public static void OutputDilemmaStatus()
 	{
@@ -164,7 +164,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		
 		DilemmaPredictor.Odds odds = DilemmaPredictor.PredictOddsFromLastSimulatedBattle();
 				
-		if(odds == DilemmaPredictor.Odds.Certain){
+		if(odds == DilemmaPredictor.Odds.Fantastic){
 			success_text = "\n\nEven without the Stranger's help, the creature stands no chance against us.";
 		} else if(odds == DilemmaPredictor.Odds.Excellent){
 			success_text = "\n\nThe group is ready to take this thing on, but someone could die.";
@@ -243,7 +243,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	
 	public static string Dilemma_MobyDickStrikeAnswer3_ShortDescription(ref EventsManager.Dilemma _d)
 	{
-		if(d_location.LocationType == LocationManager.LocationTypes.PUBCLUB || d_location.GetItemsByName("Can of gasoline").GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.ACTIVE).Count > 5){
+		if(d_location.LocationType == LocationManager.LocationTypes.Bar || d_location.GetItemsByName("Can of gasoline").GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).Count > 5){
 			return "Set fire to the "+d_location.Name.ToLower()+" and run. ";
 		} else {
 			return null;
@@ -257,7 +257,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		diary_entry.AddString("A large zombie, faster and more powerful than any we've seen, attacked the "+d_location.Name.ToLower()+". ");
 		
 		// Set fire to the location
-		if(d_location.LocationType == LocationManager.LocationTypes.PUBCLUB){
+		if(d_location.LocationType == LocationManager.LocationTypes.Bar){
 			diary_entry.AddString((d_location.Survivors.Count == 1 ? d_location.Survivors[0].Name : "We")+" acted quickly, setting fire to the bar. ");
 		} else {
 			diary_entry.AddString((d_location.Survivors.Count == 1 ? d_location.Survivors[0].Name : "We")+" acted quickly, setting a trap with the cans of gasoline we had lying around. ");
@@ -295,7 +295,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	
 	public static string QuickCombat(SurvivorManager.SurvivorCollection s_coll)
 	{	
-		tracker.StorePreBattleItemLoadout(d_location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.ACTIVE));
+		tracker.StorePreBattleItemLoadout(d_location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
 		
 		ZombieManager.ZombieCollection zombies = new ZombieManager.ZombieCollection();
 		for(int i = 0; i < (int)1; i++)
@@ -867,9 +867,9 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		
 		foreach(Survivor.DamageResult dr in sbr.AttacksFromZombiesResults){
 			foreach(Injury i in ((BattleManager.DamageResult)dr).Injuries){
-				if(i.InjuryMagnitude == Injury.InjuryMagnitudes.CRUSHED ||
-					i.InjuryMagnitude == Injury.InjuryMagnitudes.SHAKEN ||
-					i.InjuryMagnitude == Injury.InjuryMagnitudes.INCAPACITATING){
+				if(i.InjuryMagnitude == Injury.InjuryMagnitudes.Critical ||
+					i.InjuryMagnitude == Injury.InjuryMagnitudes.Serious ||
+					i.InjuryMagnitude == Injury.InjuryMagnitudes.Fatal){
 						
 					if(!most_injured_losers.Contains(i.Name)){
 						most_injured_losers.Add(i.Name);
@@ -897,8 +897,8 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 			{
 				// Find a bad injury
 				foreach(BattleManager.DamageResult.LimbDamageResult ldr in ((BattleManager.DamageResult)drz).AffectedLimbs){
-					if(ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SMASHED ||
-						ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SERIOUS){
+					if(ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large ||
+						ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large){
 							if(!zombie_injuries.Contains(ldr.DamagedLimb.Name)){
 								zombie_injuries.Add(ldr.DamagedLimb.Name);
 							}
@@ -933,9 +933,9 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 				{
 					// Find any injury, and worry about severity if ANY injuries are recorded
 					foreach(BattleManager.DamageResult.LimbDamageResult ldr in ((BattleManager.DamageResult)drz).AffectedLimbs){
-						if(ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SMASHED ||
-							ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.SERIOUS ||
-							ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.MINOR){
+						if(ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large ||
+							ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large ||
+							ldr.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Small){
 								zombie_injuries.Add(ldr.DamagedLimb.Name);
 								DebugManager.Log.Write("ZOMBIE INJURY: "+ldr.DamagedLimb.Name);
 						} else {
@@ -1042,7 +1042,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	}
 	
 	public static string HeShe(Survivor s){
-		if(s.Gender == SurvivorManager.Gender.FEMALE){
+		if(s.Gender == SurvivorManager.Gender.Female){
 			return "She";
 		} else {
 			return "He";

@@ -11,7 +11,7 @@ public class ZafehouseScript_Dilemma_Outpost
     static DilemmaTracker tracker;
 
     static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes> { 
-            GameManager.GameModes.TOURIST_TRAP 
+            GameManager.GameModes.Rescue 
         };
 
     public static void OutputDilemmaStatus()
@@ -33,9 +33,9 @@ public class ZafehouseScript_Dilemma_Outpost
         GameState.Globals["Outpost_InitialDelay"] = 0;
         GameState.Globals["Outpost_ArrivalDayOfWeek"] = GameManager.CurrentDate.DayOfWeek;
         GameState.Globals["Outpost_DepartureDayOfWeek"] = ((int)GameManager.CurrentDate.DayOfWeek + 1) % 7;
-        gameModes.Add(GameManager.GameModes.REGULAR_MEDIUM);
-        gameModes.Add(GameManager.GameModes.TOURIST_TRAP);
-        gameModes.Add(GameManager.GameModes.SIMULATION);
+        gameModes.Add(GameManager.GameModes.Repair);
+        gameModes.Add(GameManager.GameModes.Rescue);
+        gameModes.Add(GameManager.GameModes.Survive);
     }
     
     public static List<string> Dilemma_Outpost_Initialise(ref EventsManager.Dilemma _d)
@@ -146,7 +146,7 @@ public class ZafehouseScript_Dilemma_Outpost
 
         for (int i = 0; i <= 15; i++)
         {
-            BattleManager.DoImpromptuBattleSimulation(arriving_ss, soldierCount, 50, BattleManager.EnemyWeaponQualities.BASIC,
+            BattleManager.DoImpromptuBattleSimulation(arriving_ss, soldierCount, 50, BattleManager.EnemyWeaponQualities.Poor,
                 false, null, 1000, aggressorHandicap, false, survivorsInventory: items);
         }
 
@@ -156,9 +156,9 @@ public class ZafehouseScript_Dilemma_Outpost
 
         // Base decision on simulation results
         var final_string = "";
-        if (success == DilemmaPredictor.Odds.Good && arriving_ss.GetAverageRelationshipScore() >= 7)
+        if (success == DilemmaPredictor.Odds.Fantastic && arriving_ss.GetAverageRelationshipScore() >= 7)
             final_string += "\n\nWe can beat these guys; we're working well together and armed to the teeth.";
-        else if (success == DilemmaPredictor.Odds.Good)
+        else if (success == DilemmaPredictor.Odds.Fantastic)
             final_string += "\n\nWe're not the most cohesive group, but raw firepower should see us through.";
         else if (success == DilemmaPredictor.Odds.Excellent)
             final_string += "\n\nWe could get the upper hand over these guys, but we'd lose people.";
@@ -256,7 +256,7 @@ public class ZafehouseScript_Dilemma_Outpost
         // Equip survivors with best rifle
         bool canUseHighSnipeChance = false;
 
-        var equipper = new ItemManager.Equipper(items, ItemManager.Item.GameItemTypes.WEAPON, "AccuracyNear", true);
+        var equipper = new ItemManager.Equipper(items, ItemManager.Item.GameItemTypes.Weapon, "AccuracyNear", true);
 
         var survivorsWhoHaveEquip = new SurvivorManager.SurvivorCollection();
         foreach (var survivor in BattleManager.GetSurvivorsOrderedByBestCombatants(attacking_ss))
@@ -320,9 +320,9 @@ public class ZafehouseScript_Dilemma_Outpost
                 foreach (var shotWeaponName in shotsFired.GetRange(0, numberOfSoundsToPlay))
                 {
                     var fileName = HelperFunctions.GetWeaponSound(shotWeaponName);
-                    var volume = AudioManager.VolumeLevels.HIGH;
+                    var volume = AudioManager.VolumeLevels.High;
                     if (GameState.Locations.SelectedLocation != _d.Location)
-                        volume = AudioManager.VolumeLevels.MEDIUM;
+                        volume = AudioManager.VolumeLevels.Medium;
 
                     AudioManager.QueuePlay(fileName,
                             GameManager.Random.Next(100, 500),
@@ -387,7 +387,7 @@ public class ZafehouseScript_Dilemma_Outpost
         SurvivorManager.SuppressGeneratedSurvivorDeathMessages = true;
         BattleManager.ImpromptuBattleCauseOfDeath = "Dilemma | Fighting the military";
         var battleResult = BattleManager.DoImpromptuBattleSimulation(attacking_ss, defendersRemaining, 50,
-            BattleManager.EnemyWeaponQualities.BASIC, false, null, 1000, aggressorHandicap, false);
+            BattleManager.EnemyWeaponQualities.Poor, false, null, 1000, aggressorHandicap, false);
         SurvivorManager.SuppressGeneratedSurvivorDeathMessages = false;
 
         CombatHelpers.PlayBattleAudioForHumansVHumans(battleResult, attacking_ss, d_location, true);
@@ -466,13 +466,13 @@ public class ZafehouseScript_Dilemma_Outpost
             switch (chance)
             {
                 case 0:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.VERY_GOOD;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Reinforced;
                     break;
                 case 1:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.GOOD;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Heavy;
                     break;
                 case 2:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.AVERAGE;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Moderate;
                     break;
             }
         }
@@ -511,11 +511,11 @@ public class ZafehouseScript_Dilemma_Outpost
                 allItems.Add(tempItem);
 
                 // Add ammo based on weapon type
-                if (tempItem.GetWeaponType() == ItemManager.Item.WeaponType.GUN)
+                if (tempItem.GetWeaponType() == ItemManager.Item.WeaponType.Ranged)
                 {
                     var numOfBullets = GameManager.Random.Next(minBullets, maxBullets2);
 
-                    var ammunition = ItemManager.ItemDatabase.GetItemsOfType(ItemManager.Item.GameItemTypes.AMMUNITION);
+                    var ammunition = ItemManager.ItemDatabase.GetItemsOfType(ItemManager.Item.GameItemTypes.Ammunition);
 
                     var ammoForWeapon = ammunition.Where(ammo => ammo.GetProperty<ItemManager.Item.AmmunitionProperties>().WeaponType == tempItem.GetProperty<ItemManager.Item.WeaponProperties>().AmmunitionType).FirstOrDefault();
                     if (ammoForWeapon != null)
@@ -543,13 +543,13 @@ public class ZafehouseScript_Dilemma_Outpost
             switch (chance)
             {
                 case 0:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.BAD;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Light;
                     break;
                 case 1:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.POOR;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Light;
                     break;
                 case 2:
-                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.VERY_POOR;
+                    entrance.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Weak;
                     break;
             }
         }

@@ -3,13 +3,12 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using Tortevik;
-using Tortevik.EventsManager;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.ItemManager;
-using Tortevik.StatisticsManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ZombieManager;
+using static Tortevik.EventsManager;
+using static Tortevik.GameManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ZombieManager;
 using static Tortevik.BattleManager;
 using static Tortevik.DiaryManager;
 using static Tortevik.DiaryManager.DiaryEntry;
@@ -146,7 +145,7 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             double percentDestroyed = zombies.Count * 0.2f;
             // additional business logic if he's packing a sword or a machete
             if (hero.BattleProperties.AssignedWeapon != null &&
-                hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Blade_Weapon)
+                hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
             {
                 percentDestroyed = zombies.Count * 0.25f;
             }
@@ -179,7 +178,7 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             }
 
 
-            if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee_Weapon)
+            if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
             {
                 results.Append("Faced with the horde, " + hero.Name + " did not hesitate. " +hero.HeShe() + " charged into the fray, wildly swinging " + hero.HisHer().ToLower() + " " + hero.BattleProperties.AssignedWeapon.Name.ToLower() + ". ");
             } else
@@ -205,7 +204,7 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             if (leaderDied)
             {
                 results.Append("In the end, it was too much for " + hero.Name + " to face alone. ");
-                if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee_Weapon)
+                if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
                 {
                     results.Append("We watched as " + hero.HeShe().ToLower() + " was gored to death in close-quarters combat. ");
                 } else
@@ -297,7 +296,7 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             {
                 StaticText = results.ToString(),
                 SourceLocation = loc,
-                Priority = DiaryEntryPriorities.NormalResults
+                Priority = DiaryEntryPriorities.None
             });
 
         }

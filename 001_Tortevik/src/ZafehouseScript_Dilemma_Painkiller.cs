@@ -2,19 +2,17 @@ using System;
 using System.Collections.Generic;
 
 using Tortevik;
-using Tortevik.EventsManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.GameManager;
-using Tortevik.TaskManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.GameManager;
 
 public class ZafehouseScript_Dilemma_Painkiller {
   private static Tortevik.LocationManager.Location d_location = null;
   private static Tortevik.SurvivorManager.SurvivorCollection worst_pair = null;
   private static DilemmaTracker tracker;
   private static List<Tortevik.GameManager.GameModes> gameModes = new List<GameModes>() {
-    GameManager.GameModes.Challenge,
-    GameManager.GameModes.Custom
+    GameManager.GameModes.Survive,
+    GameManager.GameModes.Rescue
   };
 
   public static void OutputDilemmaStatus() {

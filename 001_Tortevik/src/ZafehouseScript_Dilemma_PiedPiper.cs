@@ -7,7 +7,7 @@ public class ZafehouseScript_Dilemma_PiedPiper {
     
     static LocationManager.Location d_location = null;
 
-    static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() { GameManager.GameModes.Normal, GameManager.GameModes.Indefinite, GameManager.GameModes.Rest };
+    static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() { GameManager.GameModes.Rescue, GameManager.GameModes.Repair, GameManager.GameModes.Survive };
     
     static DilemmaTracker tracker;
     
@@ -142,7 +142,7 @@ public class ZafehouseScript_Dilemma_PiedPiper {
         if(items == null)
         {
             eb.AddString("We could not find anything of value for the Piper. Just before the Piper sped away, he blasted a siren, attracting even more zombies to our location.");
-            d_location.MakeMassiveNoise(MapManager.Loudness.Masssive);
+            d_location.MakeMassiveNoise(MapManager.Loudness.VeryHigh);
         }
         else
         {
@@ -172,7 +172,7 @@ public class ZafehouseScript_Dilemma_PiedPiper {
         eb.AddString("We ignored him. Just before the Piper sped away, he blasted a siren, attracting even more zombies to our location.");
         eb.WriteToDiary();
         
-        d_location.MakeMassiveNoise(MapManager.Loudness.Masssive);
+        d_location.MakeMassiveNoise(MapManager.Loudness.VeryHigh);
         tracker.StoreChoice(_d.ShortDescription); 
 
         return null;
@@ -207,7 +207,7 @@ public class ZafehouseScript_Dilemma_PiedPiper {
     static ItemManager.ItemCollection GetItemsForPiper(LocationManager.Location d_location, int max_items)
     {
         // get the items at the location
-        ItemManager.ItemCollection loc_items = d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Visible);
+        ItemManager.ItemCollection loc_items = d_location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
         // shuffle 'em
         GameManager.Functions.ShuffleList(ref loc_items);
         
@@ -216,15 +216,15 @@ public class ZafehouseScript_Dilemma_PiedPiper {
         
         for(int i = 0; give_items.Count < max_items && i < loc_items.Count; i++)
         {
-            if(loc_items[i].CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Visible 
-                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.ARMOUR
-                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.MEDICAL
-                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.QUEST
-                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.WEAPON
-                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.DirtCheap
-                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Cheap
-                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Normal
-                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Valuable
+            if(loc_items[i].CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious 
+                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.Tool
+                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.Medicine
+                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.None
+                && loc_items[i].PrimaryItemType != ItemManager.Item.GameItemTypes.Weapon
+                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.VeryLow
+                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Low
+                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Average
+                && loc_items[i].ItemValue != ItemManager.Item.GameItemValues.Good
                 && loc_items[i].IsSpecial != true
                 ) // the Piper isn't interested
             {

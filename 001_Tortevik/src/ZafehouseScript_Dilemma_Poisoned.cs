@@ -5,23 +5,22 @@ using System.Windows.Forms;
 
 using Tortevik;
 
-using ZafehouseDiaries;
 
 public class ZafehouseScript_Dilemma_Poisoned
 {
     private static Tortevik.LocationManager.Location d_location = null;
     private static Tortevik.SurvivorManager.SurvivorCollection worst_pair = null;
-    private static ZafehouseDiaries.DilemmaTracker tracker;
+    private static DilemmaTracker tracker;
     
     private static List<Tortevik.GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes> { 
-        Tortevik.GameManager.GameModes.Standard,
-        Tortevik.GameManager.GameModes.Zafari,
-        Tortevik.GameManager.GameModes.Debug
+        Tortevik.GameManager.GameModes.Rescue,
+        Tortevik.GameManager.GameModes.Repair,
+        Tortevik.GameManager.GameModes.Survive
     };
 
     public static void OutputDilemmaStatus()
     {
-        ZafehouseDiaries.EntryBuilder e = new ZafehouseDiaries.EntryBuilder(null);
+        EntryBuilder e = new EntryBuilder(null);
         e.AddString("--- Poisoned Status ---");
         e.AddString("Complete: " + ((bool) Tortevik.GameState.Globals["PoisonedComplete"]).ToString());
         e.WriteToDebugger();
@@ -29,7 +28,7 @@ public class ZafehouseScript_Dilemma_Poisoned
 
     public static List<string> Dilemma_Poisoned_Initialise(ref Tortevik.EventsManager.Dilemma _d)
     {
-        tracker = ZafehouseDiaries.Trackers.GetDilemmaTracker(_d.ShortDescription);
+        tracker = Trackers.GetDilemmaTracker(_d.ShortDescription);
         // Create our state collection
         List<string> states = new List<string>();
         states.Add("PoisonedAnswer");
@@ -59,7 +58,7 @@ public class ZafehouseScript_Dilemma_Poisoned
 
         // Chance of being convinced of antagonist
         float illness_chance = 0.2f;
-        if (location.LocationType == Tortevik.LocationManager.LocationTypes.Lounge)
+        if (location.LocationType == Tortevik.LocationManager.LocationTypes.Bar)
             illness_chance = 0.4f;
         if (!HelperFunctions.DilemmaPass(illness_chance, 60)) 
             return false;
@@ -252,10 +251,10 @@ public class ZafehouseScript_Dilemma_Poisoned
     {
         Tortevik.ItemManager.ItemCollection meals_available = new Tortevik.ItemManager.ItemCollection();
     
-        foreach (Tortevik.ItemManager.Item food in loc.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal).GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Food, false))
+        foreach (Tortevik.ItemManager.Item food in loc.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Food, false))
         {
             Tortevik.ItemManager.Item.FoodProperties fp = food.GetProperty<Tortevik.ItemManager.Item.FoodProperties>();
-            if (fp.FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Fresh)
+            if (fp.FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Ingredient)
             {
                 meals_available.Add(food);
             }

@@ -12,7 +12,7 @@ public class ZafehouseScript_Dilemma_Scavengers
 
     static private DilemmaTracker tracker;
 
-    static private List<GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>() { GameManager.GameModes.GLOBAL_VAR };
+    static private List<GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>() { GameManager.GameModes.Repair };
     public static void OutputDilemmaStatus()
     {
         var eb = new EntryBuilder(null);
@@ -148,7 +148,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         }
 
         eb.AddString(theString);
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice(_d.ShortDescription);
         return null;
     }
@@ -166,7 +166,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         var item_name = GameState.Globals["VehiclePartsNeededAll"][0];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -184,7 +184,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         var item_name = GameState.Globals["VehiclePartsNeededAll"][1];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -202,7 +202,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         var item_name = GameState.Globals["VehiclePartsNeededAll"][2];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -220,7 +220,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         eb.AddString(GetResolutionIntro(ref _d));
         var item_name = GameState.Globals["VehiclePartsNeededAll"][3];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -237,7 +237,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         eb.AddString(GetResolutionIntro(ref _d));
         var item_name = GameState.Globals["VehiclePartsNeededAll"][4];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -274,7 +274,7 @@ public class ZafehouseScript_Dilemma_Scavengers
 
         // hide item in location
         target_loc.AddItem(target_item);
-        target_item.CurrentVisibility = ItemManager.Item.ItemDistributionRule.GameItemVisibility.HiddenFromSearch;
+        target_item.CurrentVisibility = ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden;
 
         return target_loc;
     }
@@ -283,7 +283,7 @@ public class ZafehouseScript_Dilemma_Scavengers
     {
 
         // get collection of all items in location that are visible
-        var items = loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal);
+        var items = loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         has_items_for_scavengers = true;
         foreach (KeyValuePair<string, int> kv in GameState.Globals["VehicleScavengerItemsNeeded"])
@@ -295,7 +295,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                     ItemManager.Item.GameItemTypes meal_type = Tortevik.ItemManager.Item.GameItemTypes.Food;
                     foreach (var i in items)
                     {
-                        if (i.PrimaryItemType == meal_type && !i.IsSpecial && i.GetProperty<ItemManager.Item.FoodProperties>().FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.MEAL)
+                        if (i.PrimaryItemType == meal_type && !i.IsSpecial && i.GetProperty<ItemManager.Item.FoodProperties>().FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Meal)
                         {
                             items_to_take.Add(i);
                         }
@@ -305,7 +305,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                 case "firearms":
 
                     // get collection of all firearms
-                    ItemManager.Item.GameItemTypes weapon_type = Tortevik.ItemManager.Item.GameItemTypes.Firearms;
+                    ItemManager.Item.GameItemTypes weapon_type = Tortevik.ItemManager.Item.GameItemTypes.Weapon;
                     foreach (var i in items)
                     {
                         if (i.PrimaryItemType == weapon_type && !i.GetProperty<ItemManager.Item.WeaponProperties>().IsMelee)
@@ -316,7 +316,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                     break;
 
                 case "medical supplies":
-                    ItemManager.Item.GameItemTypes med_type = Tortevik.ItemManager.Item.GameItemTypes.Medical;
+                    ItemManager.Item.GameItemTypes med_type = Tortevik.ItemManager.Item.GameItemTypes.Medicine;
 
                     foreach (var i in items)
                     {

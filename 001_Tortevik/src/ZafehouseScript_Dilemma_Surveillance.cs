@@ -3,16 +3,14 @@ using System.Collections.Generic;
 using System.Linq;
 
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.DiaryManager;
-using Tortevik.EventsManager;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.InterfaceManager;
-using Tortevik.MapManager;
-using Tortevik.TaskManager;
-using Tortevik.AudioManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.EventsManager;
+using static Tortevik.GameManager;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
+using static Tortevik.TaskManager;
+using static Tortevik.AudioManager;
 
 public class ZafehouseScript_Dilemma_Surveillance
 {
@@ -24,29 +22,29 @@ public class ZafehouseScript_Dilemma_Surveillance
 	private static int numNeighbours = 3;
 
 	// - Loudness at the original location
-	private static Loudness centreLocLoudness = Loudness.Massive;
+	private static Loudness centreLocLoudness = Loudness.VeryHigh;
 	
 	// - Loudness at neighbouring locations
-	private static Loudness neighbourLoudness = Loudness.VeryLoud;
+	private static Loudness neighbourLoudness = Loudness.VeryHigh;
 
 	// -The location type that the dilemma must trigger at.
-	private static LocationTypes dilemmaLocType = LocationTypes.SecurityOffice;
+	private static LocationTypes dilemmaLocType = LocationTypes.PoliceStation;
 
 	// - The location types in which the sensors may activate.
 	private static List<LocationTypes> acceptableLocationTypesForSensors = new List<LocationTypes>() {
-		LocationTypes.Suburban, 
-		LocationTypes.Downtown, 
-		LocationTypes.Shop, 
-		LocationTypes.Industrial,
-		LocationTypes.Military, // bunker
-		LocationTypes.CityCentre
+		LocationTypes.House, 
+		LocationTypes.Store, 
+		LocationTypes.Store, 
+		LocationTypes.Factory,
+		LocationTypes.Compound, // bunker
+		LocationTypes.Bank
 	};
 	
 	// - The game modes in which the dilemma can occur
 	private static List<GameModes> gameModes = new List<GameModes> {
-		GameManager.GameModes.Realistic,
-		GameManager.GameModes.Expert, 
-		GameManager.GameModes.Balanced
+		GameManager.GameModes.Rescue,
+		GameManager.GameModes.Repair, 
+		GameManager.GameModes.Survive
 	};
 	
 		// - The base chance of a random dilemma occuring, making no changes to 
@@ -247,7 +245,7 @@ public class ZafehouseScript_Dilemma_Surveillance
 			
 			MakeMassiveNoiseInVicinity(_neighbours, _d.Location);
 			
-			AudioManager.Play("dilemma_surveillance_alarm", VolumeLevels.FullGame); 
+			AudioManager.Play("dilemma_surveillance_alarm", VolumeLevels.Full); 
 		}
 		
 		entryBuilder.AddString(_st);
@@ -307,11 +305,11 @@ public class ZafehouseScript_Dilemma_Surveillance
 		foreach(Location l in locs) {
 			// clone a sensor
 			Item _item = ItemDatabase.GetItemWithName("Motion sensor").Clone(true);
-			_item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible;			
+			_item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Obvious;			
 			l.AddItem(_item);
 			
-			if(l.GetMapSymbolState() == Location.MapSymbolStates.NotVisited) {
-				l.SetMapSymbolState(Location.MapSymbolStates.NotVisitedPresent);
+			if(l.GetMapSymbolState() == Location.MapSymbolStates.None) {
+				l.SetMapSymbolState(Location.MapSymbolStates.Dashed);
 			}
 			
 			if(!l.GetQuestionMarkState() && !l.GetCrossMarkState()) {
@@ -328,7 +326,7 @@ public class ZafehouseScript_Dilemma_Surveillance
 	}
 		
 	private static List<Location> GetNeighbours(Location centreLocation) {
-		return LocationManager.GetRandomLocationsFromLocationByDistance(centreLocation, LocationSearchDistance.OneLocation)
+		return LocationManager.GetRandomLocationsFromLocationByDistance(centreLocation, LocationSearchDistance.Neighbour)
 			.Take(numNeighbours).ToList();
 	}
 	

@@ -2,10 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.ItemDistributionManager;
-using Tortevik.ZafehouseScriptAssets;
-using Tortevik.ExtensionMethods;
+using static Tortevik.ItemManager;
 
 
 public class ZafehouseScript_Dilemma_Trader
@@ -75,7 +72,7 @@ public class ZafehouseScript_Dilemma_Trader
 	//		while the game is loading to find a new date for this dilemma.
 	//
 	/****************************************************************************************************/
-	private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() {GameManager.GameModes.NormalWithTime, GameManager.GameModes.Repair, GameManager.GameModes.TowerDefence};
+	private static List<GameManager.GameModes> gameModes = new List<GameManager.GameModes>() {GameManager.GameModes.Rescue, GameManager.GameModes.Repair, GameManager.GameModes.Survive};
 	public static bool Dilemma_Trader_Conditions( ref EventsManager.Dilemma _d )
 	{		
 		if (!gameModes.Contains(GameState.GameMode)) return false;
@@ -153,7 +150,7 @@ public class ZafehouseScript_Dilemma_Trader
 		
 		string trader_wants_string = GetItemTypeAsString( trader_wants_type );
 
-		List<Item.GameItemTypes> types = new List<Item.GameItemTypes>() { Item.GameItemTypes.Tools, Item.GameItemTypes.MedicalSupplies, Item.GameItemTypes.Weapons };
+		List<Item.GameItemTypes> types = new List<Item.GameItemTypes>() { Item.GameItemTypes.Tool, Item.GameItemTypes.Medicine, Item.GameItemTypes.Weapon };
 		types.Remove( trader_wants_type );
 		
 		trader_is_offering = types[ GameManager.Random.Next( 0, types.Count - 1 ) ];
@@ -193,7 +190,7 @@ public class ZafehouseScript_Dilemma_Trader
 			i.Destroy();
 		}
 
-		DiaryManager.StaticDiaryEntry de = new DiaryManager.StaticDiaryEntry( tmpString, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal );		
+		DiaryManager.StaticDiaryEntry de = new DiaryManager.StaticDiaryEntry( tmpString, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None );		
 		DiaryManager.AddEntry( de );
 
         tracker.StoreChoice(_d.ShortDescription);
@@ -228,11 +225,11 @@ public class ZafehouseScript_Dilemma_Trader
 		
 		eb.AddString( tmpString );
 		
-		d_location.MakeNoise( MapManager.Loudness.Loud );
+		d_location.MakeNoise( MapManager.Loudness.High );
 
 		GameState.Globals["Trader_Dead"] = true;
 		
-		if( GameState.GameMode != GameManager.GameModes.TowerDefence && GameManager.Random.Next( 0, 1 ) == 0 )
+		if( GameState.GameMode != GameManager.GameModes.Survive && GameManager.Random.Next( 0, 1 ) == 0 )
 		{
 			string found_item = null;
 			string note_type = null;
@@ -240,7 +237,7 @@ public class ZafehouseScript_Dilemma_Trader
 			
 			switch( GameState.GameMode )
 			{
-				case GameManager.GameModes.NormalWithTime:
+				case GameManager.GameModes.Rescue:
 					found_item = " found a radio buried in the trader's trolley. We can use this to contact the rescue chopper when it arrives. ";
 					note_type = "Radio";
 					note_extra = " found a note buried in the trader's trolley. It contains details about the rescue operation. ";
@@ -272,7 +269,7 @@ public class ZafehouseScript_Dilemma_Trader
 			}
 		}
 		
-		eb.WriteToDiary( DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal );
+		eb.WriteToDiary( DiaryManager.DiaryEntry.DiaryEntryPriorities.None );
         tracker.StoreChoice(_d.ShortDescription);
 
         return( null );
@@ -288,7 +285,7 @@ public class ZafehouseScript_Dilemma_Trader
 		string tmpString = "A woman pushing a shopping trolley arrived, offering to trade with us.  ";
 		tmpString += "We sent her away. ";
 		
-		DiaryManager.StaticDiaryEntry de = new DiaryManager.StaticDiaryEntry( tmpString, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal );		
+		DiaryManager.StaticDiaryEntry de = new DiaryManager.StaticDiaryEntry( tmpString, d_location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None );		
 		DiaryManager.AddEntry( de );
 
         tracker.StoreChoice(_d.ShortDescription);
@@ -304,13 +301,13 @@ public class ZafehouseScript_Dilemma_Trader
 		ItemCollection traded_items = new ItemCollection();
 		
 		// grab existing items from the location
-		ItemCollection weapons = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Weapons, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Discoverable );
+		ItemCollection weapons = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Weapon, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious );
 		
 		// assume we're only giving non-worn things
-		ItemCollection gear = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Tools, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Discoverable );
+		ItemCollection gear = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Tool, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious );
 		gear = gear.FilterOutProtectionGear();
 
-		ItemCollection meds = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.MedicalSupplies, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Discoverable );
+		ItemCollection meds = d_location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Medicine, true ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious );
 
 		List<ItemCollection> checklist = new List<ItemCollection>() { weapons, gear, meds };
 		ItemCollection biggest = new ItemCollection();
@@ -339,13 +336,13 @@ public class ZafehouseScript_Dilemma_Trader
 		
 		switch( item_type )
 		{
-			case Item.GameItemTypes.Tools:
+			case Item.GameItemTypes.Tool:
 				item_string = "tools";
 				break;
-			case Item.GameItemTypes.Weapons:
+			case Item.GameItemTypes.Weapon:
 				item_string = "weapons";
 				break;
-			case Item.GameItemTypes.MedicalSupplies:
+			case Item.GameItemTypes.Medicine:
 				item_string = "medical supplies";
 				break;
 		}
@@ -355,7 +352,7 @@ public class ZafehouseScript_Dilemma_Trader
 
 	private static ItemCollection GiveItemsToTrader( Item.GameItemTypes item_type, int max_items )
 	{
-		List<Item> trade_items = d_location.GetAllItems().GetItemsOfType( item_type, false ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Discoverable ).Where( i => i.IsSpecial == false && i.WornOnBody == Item.BodyLocations.None ).ToList();
+		List<Item> trade_items = d_location.GetAllItems().GetItemsOfType( item_type, false ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious ).Where( i => i.IsSpecial == false && i.WornOnBody == Item.BodyLocations.None ).ToList();
 		ItemCollection traded_items = new ItemCollection();
 
 		max_items = System.Math.Min( max_items, trade_items.Count );
@@ -410,7 +407,7 @@ public class ZafehouseScript_Dilemma_Trader
 			if( s.Location != null
 			    && s.Location.Survivors.Count >= 1
 			    && s.Location.GetAdjacentZombies( LocationManager.Location.ZombieFilters.All ).Count < 20
-			    && s.Location.LocationType == LocationManager.LocationTypes.ResidentialArea
+			    && s.Location.LocationType == LocationManager.LocationTypes.House
 			    && GetItemsForTrader( s.Location, 0 ).Count >= 5
 			  )
 			{

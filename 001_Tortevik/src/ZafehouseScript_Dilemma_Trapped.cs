@@ -3,15 +3,15 @@ using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
 using System.Windows.Forms;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Dilemma_Trapped
 {
     private static DilemmaTracker tracker;
     private static List<Tortevik.GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>()
         {
-            Tortevik.GameManager.GameModes.ScenarioSinglePlayer,
-            Tortevik.GameManager.GameModes.SurvivalSinglePlayer
+            Tortevik.GameManager.GameModes.Rescue,
+            Tortevik.GameManager.GameModes.Survive
         };
 
     private static Location d_location = null;
@@ -82,7 +82,7 @@ public class ZafehouseScript_Dilemma_Trapped
         foreach (Location loc in GameState.Locations.AllLocations)
         {
             // we want locations that are quite populated, where the zombies have been watching for a while
-            if (loc.Survivors.Count >= 3 && loc.GetZombieCount() == 0 && loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.MaintainedOnly).Count >= 5)
+            if (loc.Survivors.Count >= 3 && loc.GetZombieCount() == 0 && loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.Spotted).Count >= 5)
             {
                 // verify that none of the survivors are combat ready
                 if (loc.Survivors.Where(s => s.BreachingCombatMode).Count() != 0)
@@ -167,7 +167,7 @@ public class ZafehouseScript_Dilemma_Trapped
             attacked.Name.ToLower() + ". We heard " + lamb.Name + " screaming for help, but it was too late. \n\n" + 
             "We decided to lock the door from the outside. ";
 
-        int zombies = 3 + (int)Math.Ceiling(loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.MaintainedOnly).Count * 0.25f);
+        int zombies = 3 + (int)Math.Ceiling(loc.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.Spotted).Count * 0.25f);
         Tortevik.BattleManager.BattleResult br = LambBattle(loc, lamb, zombies, 1);
 
         int lamb_kills = NumberOfZombiesKilledByLamb(br, lamb);
@@ -222,7 +222,7 @@ public class ZafehouseScript_Dilemma_Trapped
             attacked.Name.ToLower() + ". We heard " + lamb.Name + " screaming for help - " + lamb.HeShe().ToLower() + " was trapped. \n\n" +
             "Unprepared for a battle, we ran to help anyway.";
 
-        int zombies = (int)Math.Ceiling(2d + loc.GetAdjacentZombies(Location.ZombieFilters.MaintainedOnly).Count * 0.5);
+        int zombies = (int)Math.Ceiling(2d + loc.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count * 0.5);
         Tortevik.BattleManager.BattleResult br = DoMainBattle(loc, loc.Survivors, zombies, 2);
         resolution = MainBattleString(br, loc);
 
@@ -329,7 +329,7 @@ public class ZafehouseScript_Dilemma_Trapped
 
         foreach (Location.Room room in loc.Rooms)
         {
-            if (room.Purpose == Location.Room.Purposes.BarricadeStorage || room.Purpose == Location.Room.Purposes.Vehicle)
+            if (room.Purpose == Location.Room.Purposes.Storage || room.Purpose == Location.Room.Purposes.Storage)
             {
                 if (GetEntrance(loc, room) != null)
                 {
@@ -495,7 +495,7 @@ public class ZafehouseScript_Dilemma_Trapped
     private static Tortevik.BattleManager.BattleResult DoMainBattle(Location loc, Tortevik.SurvivorManager.SurvivorCollection s_coll, 
             int remaining_zs, float strength)
     {
-        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Visible));
+        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious));
         Tortevik.ZombieManager.ZombieCollection zcoll = new Tortevik.ZombieManager.ZombieCollection();
 
         for (int i = 0; i < remaining_zs; i++)
@@ -547,8 +547,8 @@ public class ZafehouseScript_Dilemma_Trapped
         {
             foreach (Tortevik.SurvivorManager.Injury injury in dr.Injuries)
             {
-                if (injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Fatal || injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Bad || 
-                    injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Intense)
+                if (injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Fatal || injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Critical || 
+                    injury.InjuryMagnitude == Tortevik.SurvivorManager.Injury.InjuryMagnitudes.Serious)
                 {
                     if (!wounds.Contains(injury.Name))
                     {
@@ -580,8 +580,8 @@ public class ZafehouseScript_Dilemma_Trapped
             {
                 foreach (Tortevik.BattleManager.DamageResult.LimbDamageResult aL in dr.AffectedLimbs)
                 {
-                    if (aL.DamageMagnitude == Tortevik.BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Major ||
-                        aL.DamageMagnitude == Tortevik.BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Fatal)
+                    if (aL.DamageMagnitude == Tortevik.BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large ||
+                        aL.DamageMagnitude == Tortevik.BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large)
                     {
                         if (!dmgLimbs.Contains(aL.DamagedLimb.Name))
                         {

@@ -2,25 +2,21 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.ZombieManager;
-using ZafehouseDiaries;
-using Tortevik.GameManager.Collections;
-using Tortevik.DiaryManager;
+using static Tortevik.GameManager;
+using static Tortevik.LocationManager;
+using static Tortevik.GameManager.Collections;
 using System.Windows.Forms;
-using Tortevik.PartyManager;
-using Tortevik.InventoryManager.ItemTypes;
-using Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
 public class ZafehouseScript_Dilemma_Vaccine
     {
         static Location d_location = null;
         static Survivor demanding_survivor = null;
         static Survivor smartest_survivor = null;
-        static List<LocationTypes> potentialLocTypes = new List<LocationTypes>() { LocationTypes.Hospital, LocationTypes.Labs};
+        static List<LocationTypes> potentialLocTypes = new List<LocationTypes>() { LocationTypes.Hospital, LocationTypes.University};
         static DilemmaTracker tracker;
-        static List<GameModes> gameModes = new List<GameModes>() { GameModes.Normal, GameModes.EternalNight, GameModes.Sandbox };
+        static List<GameModes> gameModes = new List<GameModes>() { GameModes.Rescue, GameModes.Repair, GameModes.Survive };
 
         /*
          * DEBUGGING FUNCTIONS
@@ -243,7 +239,7 @@ public class ZafehouseScript_Dilemma_Vaccine
                 GameState.Globals["VaccinatedSurvivor"] = demanding_survivor;
                 SteamManager.FastCompleteAchievement("ZD_DILEMMA_VACCINEWORKED");
 
-                if (demanding_survivor.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.NotInfected) {
+                if (demanding_survivor.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.None) {
                     f += "It started working almost immediately. ";
                     f += demanding_survivor.Name + " is no longer infected, and we suspect " + demanding_survivor.HeShe().ToLower() + "'ll stay that way";
                     demanding_survivor.RemoveInfection();
@@ -251,7 +247,7 @@ public class ZafehouseScript_Dilemma_Vaccine
                 } else {
                     f += "It's hard to know if it worked, but at least it didn't kill " + demanding_survivor.HimHer().ToLower() + ". ";
                 }
-                dh.Add("Was infected", !(demanding_survivor.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.NotInfected));
+                dh.Add("Was infected", !(demanding_survivor.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.None));
 
 
 
@@ -410,17 +406,17 @@ public class ZafehouseScript_Dilemma_Vaccine
 
                 float rate = 0f;
                 // Stinky zombification level
-                if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.Zombie)
+                if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.Fatal)
                     rate += 100f;
-                else if (s.ZombieInfectionProgression == ZafehouseDiaries.Survivor.ZombieInfectionLevels.NearlyDead)
+                else if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.VeryHigh)
                     rate += 60f;
-                else if (s.ZombieInfectionProgression == ZafehouseDiaries.Survivor.ZombieInfectionLevels.GettingZombified)
+                else if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.High)
                     rate += 50f;
-                else if (s.ZombieInfectionProgression == ZafehouseDiaries.Survivor.ZombieInfectionLevels.SeverelyInfected)
+                else if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.Medium)
                     rate += 40f;
-                else if (s.ZombieInfectionProgression == ZafehouseDiaries.Survivor.ZombieInfectionLevels.ModeratelyInfected)
+                else if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.Low)
                     rate += 30f;
-                else if (s.ZombieInfectionProgression == ZafehouseDiaries.Survivor.ZombieInfectionLevels.MildlyInfected)
+                else if (s.ZombieInfectionProgression == Survivor.ZombieInfectionLevels.VeryLow)
                     rate += 20f;
 
                 // Smuckiness

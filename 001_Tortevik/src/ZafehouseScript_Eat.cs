@@ -2,18 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Fields;
-using Tortevik.GameState;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.Containers;
-using Tortevik.LocationManager;
-using Tortevik.ModificationManager;
-using Tortevik.PlotManager;
-using Tortevik.SurvivorManager;
-using Random = Tortevik.GameManager.Random;
+using static Tortevik.DiaryManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.GameManager;
 
 public class ZafehouseScript_Eat
 {
@@ -25,7 +18,7 @@ public class ZafehouseScript_Eat
 
     private static int minimumFoodBeforeSpoil = 0;
     private static int minimumCorpsesBeforeSpoil = 3;
-    private static List<Item.FoodProperties.FoodTypes> spoilableFoodTypes = new List<Item.FoodProperties.FoodTypes> { Item.FoodProperties.FoodTypes.Ration };
+    private static List<Item.FoodProperties.FoodTypes> spoilableFoodTypes = new List<Item.FoodProperties.FoodTypes> { Item.FoodProperties.FoodTypes.Meal };
 
     // ============================ Initialisation ==========================
     public static void PeriodicEvent_Eat_Initialise(ref DateTime first_trigger_date)
@@ -93,7 +86,7 @@ public class ZafehouseScript_Eat
                     {
                         Item eat_this = food[0];
                         Item.FoodProperties.FoodTypes foodtype = food[0].GetProperty<Item.FoodProperties>().FoodType;
-                        if (foodtype == Item.FoodProperties.FoodTypes.Ration)
+                        if (foodtype == Item.FoodProperties.FoodTypes.Meal)
                         {
                             ate.Add(s);
                             s.Eat(eat_this);
@@ -181,7 +174,7 @@ public class ZafehouseScript_Eat
 
     private static ItemCollection GetOrderedFood(string priority, Location loc, Survivor s)
     {
-        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Seen);
+        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
         ItemCollection snacks = new ItemCollection();
         ItemCollection normal_meals = new ItemCollection();
         ItemCollection emergency_meals = new ItemCollection();
@@ -192,8 +185,8 @@ public class ZafehouseScript_Eat
             Item.FoodProperties.FoodTypes food_type = food.GetProperty<Item.FoodProperties>().FoodType;
 
             if (food_type == Item.FoodProperties.FoodTypes.Snack) snacks.Add(food);
-            else if (food_type == Item.FoodProperties.FoodTypes.Ration && !food.IsSpecial) normal_meals.Add(food);
-            else if (food_type == Item.FoodProperties.FoodTypes.Ration && food.IsSpecial && s.TimeSpentStarvingInHours > 8) emergency_meals.Add(food);
+            else if (food_type == Item.FoodProperties.FoodTypes.Meal && !food.IsSpecial) normal_meals.Add(food);
+            else if (food_type == Item.FoodProperties.FoodTypes.Meal && food.IsSpecial && s.TimeSpentStarvingInHours > 8) emergency_meals.Add(food);
             else if (food_type == Item.FoodProperties.FoodTypes.Ingredient) ingredients.Add(food);
         }
 
@@ -220,7 +213,7 @@ public class ZafehouseScript_Eat
 
     private static bool FoodAvailable(Location loc)
     {
-        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Seen);
+        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
         if (food_items.Count > 0)
             return true;
         else return false;
@@ -228,7 +221,7 @@ public class ZafehouseScript_Eat
 
     private static Item PrepareEmergencyMeal(Location loc)
     {
-        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Seen);
+        ItemCollection food_items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
         int num_taken = 0;
         int total_nourishment_taken = 0;
 
@@ -259,7 +252,7 @@ public class ZafehouseScript_Eat
             return null;
 
         // Doesn't spoil until we have a certain amount of food in the location
-        IEnumerable<Item> foods = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).Where(food => food.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Seen
+        IEnumerable<Item> foods = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).Where(food => food.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious
                                                                                                        && spoilableFoodTypes.Contains(food.GetProperty<Item.FoodProperties>().FoodType));
         if (foods.Count() <= minimumFoodBeforeSpoil)
             return null;

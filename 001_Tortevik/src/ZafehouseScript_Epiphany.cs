@@ -58,7 +58,7 @@ public class ZafehouseScript_Epiphany {
 
             EntryBuilder e = new EntryBuilder(loc);
             e.AddString(survivor.Name + " was inspired after staring at " + epiphanyTriggers.Random() + " in the " + loc.Name.ToLower() + ". " + survivor.HeShe() + " has left " + survivor.HisHer().ToLower() + " past prejudices behind. ");
-            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Hidden);
+            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.VeryLow);
 
             IncrementEpiphanyCount();
         }

@@ -43,13 +43,13 @@ public class ZafehouseScript_GearConditionEvents
    	
 			// grab 1 randomstandard item of gear			
 			var tools = loc.GetAllItems().GetItemsOfVisibility(
-						Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Standard);
+						Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
 			var item_to_destroy  =
 			tools.Where
 			(
 				item=>
-				item.ItemTypes.Contains(Tortevik.ItemManager.Item.GameItemTypes.Melee) &&
+				item.ItemTypes.Contains(Tortevik.ItemManager.Item.GameItemTypes.Tool) &&
 				(item.GetProperty<Tortevik.ItemManager.Item.ToolProperties>().MeleeProtectionBonus > 0 ||
 				item.GetProperty<Tortevik.ItemManager.Item.ToolProperties>().RangedProtectionBonus > 0) && 
 				item.GetProperty<Tortevik.ItemManager.Item.ToolProperties>().ConditionBonus <= 1

@@ -36,7 +36,7 @@ public class ZafehouseScript_GlobalEvents {
           loc,
           Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low
         ));
-        global::Tortevik.AudioManager.Play("amb_2_birds", Tortevik.AudioManager.VolumeLevels.Loud, false, false, false);
+        global::Tortevik.AudioManager.Play("amb_2_birds", Tortevik.AudioManager.VolumeLevels.High, false, false, false);
       } else if (hour == 18 || hour == 19) {
         Tortevik.DiaryManager.AddEntry(new global::Tortevik.DiaryManager.StaticDiaryEntry(
           "It's getting dark outside. We'll need to be more vigilant. ",

@@ -1,22 +1,13 @@
 using System;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager.Item;
-using Tortevik.SurvivorManager;
-using Tortevik.SurvivorManager.Survivor;
-using Tortevik.MapManager;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager.Location;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
-using Tortevik.WeatherManager.Weather;
-using Tortevik.UserInterface;
-using Tortevik.EventManager;
-using Tortevik.ZedManager.Zombie;
 
-using Tortevik.DiaryManager;
-using Tortevik.ExceptionManager;
-using Tortevik.GameManager.Collections;
+using static Tortevik.DiaryManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// A periodic event that treats infection as it progresses.
@@ -45,7 +36,7 @@ public class ZafehouseScript_InfectionEvents
             TimeSpan infectionTime = GameManager.CurrentDate - s.ZombieInfectionTimeStamp;
 
             if (s.Location != null                                  /* Survivor is infected */
-                && s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.NotInfected
+                && s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.None
                 && s.ZombieInfectionSuppressedTime == 0             /* and infection isn't suspended.*/
                 && infectionTime.TotalHours >= 2                    /* Gives a grace period to prevent insta-treatments */
                 && !GameState.Survivors.InfectedSurvivorsThisTurn.Contains(s))   /* and has not just become infected */
@@ -89,7 +80,7 @@ public class ZafehouseScript_InfectionEvents
     {
         ItemCollection visibleMedicine = loc.GetAllItems()
             .GetItemsOfType(Item.GameItemTypes.Medicine, false)
-            .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible);
+            .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         ScoreCollection<Item> infectionMedicine = new ScoreCollection<Item>();
 

@@ -1,18 +1,6 @@
 using System.Collections.Generic;
-using Tortevik.GameManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager.PlayerCharacters;
-using Tortevik.DiaryManager;
-using Tortevik.SkillManager;
-using Tortevik.SurvivorManager.NonPlayerCharacters;
-using Tortevik.DebugManager;
-using Tortevik.IdeaManager;
-using Tortevik.GameManager.CharacterCreationObjects;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Parties;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Factions;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
 public class ZafehouseScript_Injury_Base
 {
@@ -29,8 +17,8 @@ public class ZafehouseScript_Injury_Base
         ailleg.NegatesInjuries.Add("Broken left leg");
         ailleg.NegatesInjuries.Add("Broken left ankle");
         ailleg.NegatesInjuries.Add("Amputated left foot");
-        ailleg.InjuryEffects.Add(new Injury.InjuryEffect(ailleg, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.65f, -1, false));
-        ailleg.InjuryEffects.Add(new Injury.InjuryEffect(ailleg, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.5f, -1, false));
+        ailleg.InjuryEffects.Add(new Injury.InjuryEffect(ailleg, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.65f, -1, false));
+        ailleg.InjuryEffects.Add(new Injury.InjuryEffect(ailleg, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.5f, -1, false));
         injuries.Add(ailleg);
 
         Injury aileg = new Injury();
@@ -44,8 +32,8 @@ public class ZafehouseScript_Injury_Base
         aileg.NegatesInjuries.Add("Broken right leg");
         aileg.NegatesInjuries.Add("Broken right ankle");
         aileg.NegatesInjuries.Add("Amputated right foot");
-        aileg.InjuryEffects.Add(new Injury.InjuryEffect(aileg, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.65f, -1, false));
-        aileg.InjuryEffects.Add(new Injury.InjuryEffect(aileg, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.5f, -1, false));
+        aileg.InjuryEffects.Add(new Injury.InjuryEffect(aileg, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.65f, -1, false));
+        aileg.InjuryEffects.Add(new Injury.InjuryEffect(aileg, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.5f, -1, false));
         injuries.Add(aileg);
 
         Injury aiharm = new Injury();
@@ -59,9 +47,9 @@ public class ZafehouseScript_Injury_Base
         aiharm.NegatesInjuries.Add("Broken right arm");
         aiharm.NegatesInjuries.Add("Broken right hand");
         aiharm.NegatesInjuries.Add("Amputated right hand");
-        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.5f, -1, true));
-        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.5f, -1, true));
-        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.5f, -1, false));
+        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.5f, -1, true));
+        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.5f, -1, true));
+        aiharm.InjuryEffects.Add(new Injury.InjuryEffect(aiharm, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.5f, -1, false));
         injuries.Add(aiharm);
 
         Injury ailarm = new Injury();
@@ -75,9 +63,9 @@ public class ZafehouseScript_Injury_Base
         ailarm.NegatesInjuries.Add("Broken left arm");
         ailarm.NegatesInjuries.Add("Broken left hand");
         ailarm.NegatesInjuries.Add("Amputated left hand");
-        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.5f, -1, true));
-        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.5f, -1, true));
-        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.5f, -1, false));
+        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.5f, -1, true));
+        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.5f, -1, true));
+        ailarm.InjuryEffects.Add(new Injury.InjuryEffect(ailarm, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.5f, -1, false));
         injuries.Add(ailarm);
 
         Injury brleg = new Injury();
@@ -89,8 +77,8 @@ public class ZafehouseScript_Injury_Base
         brleg.PairName = "Broken legs";
         brleg.PairsWith = "Broken right leg";
         brleg.ZombieInfectionChance = 2;
-        brleg.InjuryEffects.Add(new Injury.InjuryEffect(brleg, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.45f, -1, true));
-        brleg.InjuryEffects.Add(new Injury.InjuryEffect(brleg, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.3f, -1, true));
+        brleg.InjuryEffects.Add(new Injury.InjuryEffect(brleg, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.45f, -1, true));
+        brleg.InjuryEffects.Add(new Injury.InjuryEffect(brleg, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.3f, -1, true));
         injuries.Add(brleg);
 
         Injury breg = new Injury();
@@ -102,8 +90,8 @@ public class ZafehouseScript_Injury_Base
         breg.PairName = "Broken legs";
         breg.PairsWith = "Broken left leg";
         breg.ZombieInfectionChance = 2;
-        breg.InjuryEffects.Add(new Injury.InjuryEffect(breg, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.45f, -1, true));
-        breg.InjuryEffects.Add(new Injury.InjuryEffect(breg, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.3f, -1, true));
+        breg.InjuryEffects.Add(new Injury.InjuryEffect(breg, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.45f, -1, true));
+        breg.InjuryEffects.Add(new Injury.InjuryEffect(breg, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.3f, -1, true));
         injuries.Add(breg);
 
         Injury brleg2 = new Injury();
@@ -115,8 +103,8 @@ public class ZafehouseScript_Injury_Base
         brleg2.PairName = "Broken ankles";
         brleg2.PairsWith = "Broken right ankle";
         brleg2.ZombieInfectionChance = 2;
-        brleg2.InjuryEffects.Add(new Injury.InjuryEffect(brleg2, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.25f, -1, true));
-        brleg2.InjuryEffects.Add(new Injury.InjuryEffect(brleg2, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.15f, -1, true));
+        brleg2.InjuryEffects.Add(new Injury.InjuryEffect(brleg2, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.25f, -1, true));
+        brleg2.InjuryEffects.Add(new Injury.InjuryEffect(brleg2, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.15f, -1, true));
         injuries.Add(brleg2);
 
         Injury breg2 = new Injury();
@@ -128,8 +116,8 @@ public class ZafehouseScript_Injury_Base
         breg2.PairName = "Broken ankles";
         breg2.PairsWith = "Broken left ankle";
         breg2.ZombieInfectionChance = 2;
-        breg2.InjuryEffects.Add(new Injury.InjuryEffect(breg2, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.25f, -1, true));
-        breg2.InjuryEffects.Add(new Injury.InjuryEffect(breg2, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.15f, -1, true));
+        breg2.InjuryEffects.Add(new Injury.InjuryEffect(breg2, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.25f, -1, true));
+        breg2.InjuryEffects.Add(new Injury.InjuryEffect(breg2, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.15f, -1, true));
         injuries.Add(breg2);
 
         Injury brharm2 = new Injury();
@@ -141,9 +129,9 @@ public class ZafehouseScript_Injury_Base
         brharm2.PairName = "Broken hands";
         brharm2.PairsWith = "Broken right hand";
         brharm2.ZombieInfectionChance = 2;
-        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.2f, -1, true));
-        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.4f, -1, true));
-        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.2f, -1, true));
+        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.2f, -1, true));
+        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.4f, -1, true));
+        brharm2.InjuryEffects.Add(new Injury.InjuryEffect(brharm2, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.2f, -1, true));
         injuries.Add(brharm2);
 
         Injury brhreg2 = new Injury();
@@ -155,9 +143,9 @@ public class ZafehouseScript_Injury_Base
         brhreg2.PairName = "Broken hands";
         brhreg2.PairsWith = "Broken left hand";
         brhreg2.ZombieInfectionChance = 2;
-        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.2f, -1, true));
-        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.4f, -1, true));
-        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.2f, -1, true));
+        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.2f, -1, true));
+        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.4f, -1, true));
+        brhreg2.InjuryEffects.Add(new Injury.InjuryEffect(brhreg2, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.2f, -1, true));
         injuries.Add(brhreg2);
 
         Injury brharm = new Injury();
@@ -169,9 +157,9 @@ public class ZafehouseScript_Injury_Base
         brharm.PairName = "Broken arms";
         brharm.PairsWith = "Broken right arm";
         brharm.ZombieInfectionChance = 5;
-        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.5f, -1, true));
-        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.5f, -1, true));
-        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.3f, -1, true));
+        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.5f, -1, true));
+        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.5f, -1, true));
+        brharm.InjuryEffects.Add(new Injury.InjuryEffect(brharm, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.3f, -1, true));
         injuries.Add(brharm);
 
         Injury brharm2_1 = new Injury();
@@ -183,9 +171,9 @@ public class ZafehouseScript_Injury_Base
         brharm2_1.PairName = "Broken arms";
         brharm2_1.PairsWith = "Broken left arm";
         brharm2_1.ZombieInfectionChance = 5;
-        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.RecoilBonus, 0.5f, -1, true));
-        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.StrBonus, 0.5f, -1, true));
-        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.3f, -1, true));
+        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.AccuracyModifier, 0.5f, -1, true));
+        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.MeleeDamageModifier, 0.5f, -1, true));
+        brharm2_1.InjuryEffects.Add(new Injury.InjuryEffect(brharm2_1, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.3f, -1, true));
         injuries.Add(brharm2_1);
 
         Injury lacerations = new Injury();
@@ -195,8 +183,8 @@ public class ZafehouseScript_Injury_Base
         lacerations.InjuryMagnitude = Injury.InjuryMagnitudes.Minor;
         lacerations.Unique = false;
         lacerations.ZombieInfectionChance = 25;
-        lacerations.InjuryEffects.Add(new Injury.InjuryEffect(lacerations, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.1f, -1, true));
-        lacerations.InjuryEffects.Add(new Injury.InjuryEffect(lacerations, Injury.InjuryEffect.InjuryEffectTypes.BloodLoss, 0.5f, -1, true));
+        lacerations.InjuryEffects.Add(new Injury.InjuryEffect(lacerations, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.1f, -1, true));
+        lacerations.InjuryEffects.Add(new Injury.InjuryEffect(lacerations, Injury.InjuryEffect.InjuryEffectTypes.MaxStaminaModifier, 0.5f, -1, true));
         injuries.Add(lacerations);
 
         Injury contusions = new Injury();
@@ -206,8 +194,8 @@ public class ZafehouseScript_Injury_Base
         contusions.InjuryMagnitude = Injury.InjuryMagnitudes.Minor;
         contusions.Unique = false;
         contusions.ZombieInfectionChance = 5;
-        contusions.InjuryEffects.Add(new Injury.InjuryEffect(contusions, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.15f, -1, true));
-        contusions.InjuryEffects.Add(new Injury.InjuryEffect(contusions, Injury.InjuryEffect.InjuryEffectTypes.Speed, 0.1f, -1, true));
+        contusions.InjuryEffects.Add(new Injury.InjuryEffect(contusions, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.15f, -1, true));
+        contusions.InjuryEffects.Add(new Injury.InjuryEffect(contusions, Injury.InjuryEffect.InjuryEffectTypes.MovementModifier, 0.1f, -1, true));
         injuries.Add(contusions);
 
         Injury concussion = new Injury();
@@ -217,10 +205,10 @@ public class ZafehouseScript_Injury_Base
         concussion.InjuryMagnitude = Injury.InjuryMagnitudes.Serious;
         concussion.Unique = true;
         concussion.ZombieInfectionChance = 0;
-        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.Hearing, 0.25f, -1, true));
-        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.Vision, 0.25f, -1, true));
-        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.Presentation, 25f, -1, true));
-        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.Sickness, 5f, -1f, false, true, 100, new VariableInteger(8, 12), true));
+        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.WitsModifier, 0.25f, -1, true));
+        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.AcumenModifier, 0.25f, -1, true));
+        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.UnconsciousnessChance, 25f, -1, true));
+        concussion.InjuryEffects.Add(new Injury.InjuryEffect(concussion, Injury.InjuryEffect.InjuryEffectTypes.InstantDeathChance, 5f, -1f, false, true, 100, new VariableInteger(8, 12), true));
         injuries.Add(concussion);
 
         Injury gunshot1 = new Injury();
@@ -230,8 +218,8 @@ public class ZafehouseScript_Injury_Base
         gunshot1.InjuryMagnitude = Injury.InjuryMagnitudes.Serious;
         gunshot1.Unique = false;
         gunshot1.ZombieInfectionChance = 0;
-        gunshot1.InjuryEffects.Add(new Injury.InjuryEffect(gunshot1, Injury.InjuryEffect.InjuryEffectTypes.BloodLoss, 0.25f, -1, true));
-        gunshot1.InjuryEffects.Add(new Injury.InjuryEffect(gunshot1, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.2f, -1, true));
+        gunshot1.InjuryEffects.Add(new Injury.InjuryEffect(gunshot1, Injury.InjuryEffect.InjuryEffectTypes.MaxStaminaModifier, 0.25f, -1, true));
+        gunshot1.InjuryEffects.Add(new Injury.InjuryEffect(gunshot1, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.2f, -1, true));
         injuries.Add(gunshot1);
 
         Injury gunshot2 = new Injury();
@@ -241,8 +229,8 @@ public class ZafehouseScript_Injury_Base
         gunshot2.InjuryMagnitude = Injury.InjuryMagnitudes.Critical;
         gunshot2.Unique = false;
         gunshot2.ZombieInfectionChance = 0;
-        gunshot2.InjuryEffects.Add(new Injury.InjuryEffect(gunshot2, Injury.InjuryEffect.InjuryEffectTypes.BloodLoss, 0.5f, -1, true));
-        gunshot2.InjuryEffects.Add(new Injury.InjuryEffect(gunshot2, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.4f, -1, true));
+        gunshot2.InjuryEffects.Add(new Injury.InjuryEffect(gunshot2, Injury.InjuryEffect.InjuryEffectTypes.MaxStaminaModifier, 0.5f, -1, true));
+        gunshot2.InjuryEffects.Add(new Injury.InjuryEffect(gunshot2, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.4f, -1, true));
         injuries.Add(gunshot2);
 
         Injury gunshot3 = new Injury();
@@ -252,8 +240,8 @@ public class ZafehouseScript_Injury_Base
         gunshot3.InjuryMagnitude = Injury.InjuryMagnitudes.Fatal;
         gunshot3.Unique = false;
         gunshot3.ZombieInfectionChance = 0;
-        gunshot3.InjuryEffects.Add(new Injury.InjuryEffect(gunshot3, Injury.InjuryEffect.InjuryEffectTypes.BloodLoss, 0.75f, -1, true));
-        gunshot3.InjuryEffects.Add(new Injury.InjuryEffect(gunshot3, Injury.InjuryEffect.InjuryEffectTypes.ActionPoints, 0.6f, -1, true));
+        gunshot3.InjuryEffects.Add(new Injury.InjuryEffect(gunshot3, Injury.InjuryEffect.InjuryEffectTypes.MaxStaminaModifier, 0.75f, -1, true));
+        gunshot3.InjuryEffects.Add(new Injury.InjuryEffect(gunshot3, Injury.InjuryEffect.InjuryEffectTypes.ActivityModifier, 0.6f, -1, true));
         injuries.Add(gunshot3);
     }
 }

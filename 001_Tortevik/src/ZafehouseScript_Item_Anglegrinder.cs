@@ -1,12 +1,8 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.ClothingManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.PlayerCharacter;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 
 public class ZafehouseScript_Item_Anglegrinder
 {
@@ -14,11 +10,11 @@ public class ZafehouseScript_Item_Anglegrinder
     {
         Item item = new Item("Angle grinder", "Angle grinders");
 
-        item.ItemValue = Item.GameItemValues.valuePrecious;
-        item.Weight = Item.GameItemWeights.weightHeavy;
+        item.ItemValue = Item.GameItemValues.Great;
+        item.Weight = Item.GameItemWeights.Heavy;
         item.Durability = 100;
         item.MaxDurability = 100;
-        item.NoiseOnUse = Loudness.loudnessVeryLoud;
+        item.NoiseOnUse = Loudness.VeryHigh;
 
         // Tool properties
         Item.ToolProperties toolProperties = item.CreateProperty<Item.ToolProperties>();
@@ -36,13 +32,13 @@ public class ZafehouseScript_Item_Anglegrinder
         weaponProperties.DamageNear = 10;
         weaponProperties.DamageClose = 5;
 
-        weaponProperties.WieldRating = Item.WeaponProperties.WieldRatings.wieldTwoHanded;
-        weaponProperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        weaponProperties.WieldRating = Item.WeaponProperties.WieldRatings.Hard;
+        weaponProperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         // Distribution
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialHouse, Location.Room.Purposes.rtStorage, Item.ItemDistributionRule.Rarity.CommonForRoom, 0, 1);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltIndustrial, Location.Room.Purposes.rtStorage, Item.ItemDistributionRule.Rarity.RareForRoom, 1, 1);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltIndustrial, Location.Room.Purposes.rtConstruction, Item.ItemDistributionRule.Rarity.UncommonForRoom, 1, 1);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 0, 1);
+        item.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 1);
+        item.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Work, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1);
 
         items.Add(item);
     }

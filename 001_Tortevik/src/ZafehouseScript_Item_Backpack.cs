@@ -1,17 +1,6 @@
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.Item;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.LocationManager.Location;
-using Tortevik.WeatherManager.Weather;
-using Tortevik.UserInterface;
-using Tortevik.EventManager;
-using Tortevik.ZedManager.Zombie;
-using Tortevik.SurvivorManager.Survivor;
-using Tortevik.DiaryManager;
-using Tortevik.ExceptionManager;
-using Tortevik.GameManager;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// Add your items to the game here.
@@ -31,8 +20,8 @@ public class ZafehouseScript_Item_Backpack
     {
         Item i = new Item("Backpack", "Backpacks");
             
-        i.ItemValue = Item.GameItemValues.Valuable;
-        i.Weight = Item.GameItemWeights.Slight;
+        i.ItemValue = Item.GameItemValues.Good;
+        i.Weight = Item.GameItemWeights.VeryLight;
         i.Durability = 100;
         i.MaxDurability = 100;
         i.IsSpecial = true;
@@ -41,9 +30,9 @@ public class ZafehouseScript_Item_Backpack
         Item.ToolProperties at = i.CreateProperty<Item.ToolProperties>();
         at.CarryingCapacityBonus = 5;
 
-        i.AddNewDistributionRule(Location.ZoningTypes.Suburban, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Mundane, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.None);
-        i.AddNewDistributionRule(Location.ZoningTypes.Urban, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Unusual, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
-        i.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Valuable, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.None);
+        i.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Common, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Never);
+        i.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        i.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Never);
         items.Add(i);
     }
 }

@@ -1,13 +1,7 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 
 using System.Windows.Forms;
 
@@ -24,13 +18,13 @@ public class ZafehouseScript_Item_Circularsaw
             pluralName: "Circular saws"
         );
 
-        x.ItemValue = Item.GameItemValues.Medium;
+        x.ItemValue = Item.GameItemValues.Average;
         x.Weight = Item.GameItemWeights.Heavy;
 
         x.Durability = 100;
         x.MaxDurability = 100;
 
-        x.NoiseOnUse = Loudness.Very;
+        x.NoiseOnUse = Loudness.VeryHigh;
 
         // ----------------------
 
@@ -56,42 +50,42 @@ public class ZafehouseScript_Item_Circularsaw
         w.DamageNear = 25;
         w.DamageClose = 100;
 
-        w.WieldRating = Item.WeaponProperties.WieldRatings.VeryHard;
-        w.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Cutting;
+        w.WieldRating = Item.WeaponProperties.WieldRatings.Hard;
+        w.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Slashing;
 
         // ----------------------
 
         x.AddNewDistributionRule
         (
-            Location.ZoningTypes.Rural,
-            Location.Room.Purposes.Misc,
+            Location.ZoningTypes.Residential,
+            Location.Room.Purposes.None,
             Item.ItemDistributionRule.Rarity.Rare,
             0, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Misc,
-            Item.ItemDistributionRule.Rarity.Medium,
+            Location.Room.Purposes.None,
+            Item.ItemDistributionRule.Rarity.Uncommon,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Laundry,
+            Location.Room.Purposes.Hygiene,
             Item.ItemDistributionRule.Rarity.Common,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         items.Add(x);

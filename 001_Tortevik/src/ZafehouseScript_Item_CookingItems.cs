@@ -1,6 +1,6 @@
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 using ToolProperties = Tortevik.ItemManager.Item.ToolProperties;
 using WeaponProperties = Tortevik.ItemManager.Item.WeaponProperties;
 
@@ -10,8 +10,8 @@ public class ZafehouseScript_Item_CookingItems
     {
 		#region FryingPan
         Item fryingPan = new Item("Frying pan", "Frying pans");
-		fryingPan.NoiseOnUse = Loudness.Quiet;
-		fryingPan.ItemValue = Item.GameItemValues.Medium;
+		fryingPan.NoiseOnUse = Loudness.Low;
+		fryingPan.ItemValue = Item.GameItemValues.Average;
 		fryingPan.Weight = Item.GameItemWeights.Light;
 		fryingPan.Durability = 100;
 		fryingPan.MaxDurability = 100;
@@ -27,20 +27,20 @@ public class ZafehouseScript_Item_CookingItems
         weaponPropertiesFryingPan.DamageFar = 0;
         weaponPropertiesFryingPan.DamageNear = 10;
         weaponPropertiesFryingPan.DamageClose = 10;
-		weaponPropertiesFryingPan.WieldRating = WeaponProperties.WieldRatings.OneHand;
-        weaponPropertiesFryingPan.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Bludgeon;
+		weaponPropertiesFryingPan.WieldRating = WeaponProperties.WieldRatings.Easy;
+        weaponPropertiesFryingPan.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Crushing;
 		
-        fryingPan.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		fryingPan.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.HotelInn, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		fryingPan.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		fryingPan.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
+        fryingPan.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		fryingPan.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		fryingPan.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		fryingPan.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 		
 		items.Add(fryingPan);
 		#endregion
 		#region ButterKnife
         Item butterKnife = new Item("Butter knife", "Butter knives");
-		butterKnife.NoiseOnUse = Loudness.Quiet;
-		butterKnife.ItemValue = Item.GameItemValues.Medium;
+		butterKnife.NoiseOnUse = Loudness.Low;
+		butterKnife.ItemValue = Item.GameItemValues.Average;
 		butterKnife.Weight = Item.GameItemWeights.VeryLight;
 		butterKnife.Durability = 100;
 		butterKnife.MaxDurability = 100;
@@ -56,20 +56,20 @@ public class ZafehouseScript_Item_CookingItems
         weaponPropertiesButterKnife.DamageFar = 0;
         weaponPropertiesButterKnife.DamageNear = 5;
         weaponPropertiesButterKnife.DamageClose = 5;
-        weaponPropertiesButterKnife.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Pierce;
-		weaponPropertiesButterKnife.WieldRating = WeaponProperties.WieldRatings.OneHand;
+        weaponPropertiesButterKnife.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Piercing;
+		weaponPropertiesButterKnife.WieldRating = WeaponProperties.WieldRatings.Easy;
 		
-        butterKnife.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		butterKnife.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.HotelInn, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		butterKnife.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		butterKnife.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonLow, 5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
+        butterKnife.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		butterKnife.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		butterKnife.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		butterKnife.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 		
 		items.Add(butterKnife);
 		#endregion
 		#region WoodenSpoon
         Item woodenSpoon = new Item("Wooden spoon", "Wooden spoons");
-		woodenSpoon.NoiseOnUse = Loudness.Quiet;
-		woodenSpoon.ItemValue = Item.GameItemValues.Medium;
+		woodenSpoon.NoiseOnUse = Loudness.Low;
+		woodenSpoon.ItemValue = Item.GameItemValues.Average;
 		woodenSpoon.Weight = Item.GameItemWeights.VeryLight;
 		woodenSpoon.Durability = 100;
 		woodenSpoon.MaxDurability = 100;
@@ -85,23 +85,23 @@ public class ZafehouseScript_Item_CookingItems
         weaponPropertiesWoodenSpoon.DamageFar = 0;
         weaponPropertiesWoodenSpoon.DamageNear = 2;
         weaponPropertiesWoodenSpoon.DamageClose = 2;
-        weaponPropertiesWoodenSpoon.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Bludgeon;
-		weaponPropertiesWoodenSpoon.WieldRating = WeaponProperties.WieldRatings.OneHand;
+        weaponPropertiesWoodenSpoon.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Crushing;
+		weaponPropertiesWoodenSpoon.WieldRating = WeaponProperties.WieldRatings.Easy;
 		
-        woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.HotelInn, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 3, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
+        woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		woodenSpoon.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 3, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 		
 		items.Add(woodenSpoon);
 		#endregion
 		#region Saucepan
         Item saucepan = new Item("Saucepan", "Saucepans");
-		saucepan.ItemValue = Item.GameItemValues.Medium;
-		saucepan.Weight = Item.GameItemWeights.Medium;
+		saucepan.ItemValue = Item.GameItemValues.Average;
+		saucepan.Weight = Item.GameItemWeights.Moderate;
 		saucepan.Durability = 100;
 		saucepan.MaxDurability = 100;
-		saucepan.NoiseOnUse = Loudness.Quiet;
+		saucepan.NoiseOnUse = Loudness.Low;
 		
         ToolProperties toolPropertiesSaucepan = saucepan.CreateProperty<ToolProperties>();
         toolPropertiesSaucepan.CookingBonus = new VariableInteger(20, 30);
@@ -114,26 +114,26 @@ public class ZafehouseScript_Item_CookingItems
         weaponPropertiesSaucepan.DamageFar = 0;
         weaponPropertiesSaucepan.DamageNear = 10;
         weaponPropertiesSaucepan.DamageClose = 10;
-        weaponPropertiesSaucepan.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Bludgeon;
-		weaponPropertiesSaucepan.WieldRating = WeaponProperties.WieldRatings.TwoHand;
+        weaponPropertiesSaucepan.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Crushing;
+		weaponPropertiesSaucepan.WieldRating = WeaponProperties.WieldRatings.Hard;
 		
-        saucepan.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		saucepan.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.HotelInn, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		saucepan.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		saucepan.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
+        saucepan.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		saucepan.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		saucepan.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		saucepan.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 		
 		items.Add(saucepan);
 		#endregion
 		#region CarvingKnife
         Item carvingKnife = new Item("Carving knife", "Carving knives");
-		carvingKnife.ItemValue = Item.GameItemValues.Medium;
+		carvingKnife.ItemValue = Item.GameItemValues.Average;
 		carvingKnife.Weight = Item.GameItemWeights.VeryLight;
 		carvingKnife.Durability = 100;
 		carvingKnife.MaxDurability = 100;
 		
         ToolProperties toolPropertiesCarvingKnife = carvingKnife.CreateProperty<ToolProperties>();
         toolPropertiesCarvingKnife.CookingBonus = new VariableInteger(10, 20);
-		carvingKnife.NoiseOnUse = Loudness.Quiet;
+		carvingKnife.NoiseOnUse = Loudness.Low;
 		
         // Weapon values
         WeaponProperties weaponPropertiesCarvingKnife = carvingKnife.CreateProperty<WeaponProperties>();
@@ -143,13 +143,13 @@ public class ZafehouseScript_Item_CookingItems
         weaponPropertiesCarvingKnife.DamageFar = 0;
         weaponPropertiesCarvingKnife.DamageNear = 10;
         weaponPropertiesCarvingKnife.DamageClose = new VariableInteger(5, 15);
-        weaponPropertiesCarvingKnife.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Cut;
-		weaponPropertiesCarvingKnife.WieldRating = WeaponProperties.WieldRatings.OneHand;
+        weaponPropertiesCarvingKnife.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Slashing;
+		weaponPropertiesCarvingKnife.WieldRating = WeaponProperties.WieldRatings.Easy;
 		
-        carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Outskirts, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		carvingKnife.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.HotelInn, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-		carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
-        carvingKnife.AddNewDistributionRule(Location.ZoningTypes.CommercialHigher, Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyHidden);
+        carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+		carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        carvingKnife.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 		
 		items.Add(carvingKnife);
 		#endregion

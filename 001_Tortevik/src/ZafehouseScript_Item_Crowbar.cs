@@ -1,12 +1,6 @@
 using Tortevik;
-using Tortevik.ZombieManager;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.DataStructures;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.InterfaceManager;
-using Tortevik.AudioManager;
-using Tortevik.ScriptManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Item_Crowbar 
 {
@@ -14,7 +8,7 @@ public class ZafehouseScript_Item_Crowbar
 	{
 		Item crowbar = new Item("Crowbar", "Crowbars");
 
-		crowbar.ItemValue = Item.GameItemValues.Standard;
+		crowbar.ItemValue = Item.GameItemValues.Average;
 		crowbar.Weight = Item.GameItemWeights.Heavy;
 		crowbar.Durability = 100;
 		crowbar.MaxDurability = 100;
@@ -33,23 +27,23 @@ public class ZafehouseScript_Item_Crowbar
 		weapon.DamageFar = 0;
 		weapon.DamageNear = 20;
 		weapon.DamageClose = 25;
-		weapon.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.SingleHanded;
-		weapon.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+		weapon.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		weapon.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
 
-		crowbar.AddNewDistributionRule(Location.ZoningTypes.ZoneHouse,
+		crowbar.AddNewDistributionRule(Location.ZoningTypes.Residential,
 			Location.Room.Purposes.Storage,
 			Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
-			Item.ItemDistributionRule.GameItemVisibilityWeight.Rare,
-			Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
-			Item.ItemDistributionRule.GameItemVisibilityWeight.Common);
+			Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+			Item.ItemDistributionRule.GameItemVisibilityWeight.Never,
+			Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
-		crowbar.AddNewDistributionRule(Location.ZoningTypes.ZoneLight,
+		crowbar.AddNewDistributionRule(Location.ZoningTypes.Industrial,
 				Location.Room.Purposes.Storage,
-				Item.ItemDistributionRule.Rarity.Standard, 1, 1,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Rare,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Common);
+				Item.ItemDistributionRule.Rarity.Common, 1, 1,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Never,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		items.Add(crowbar);
 

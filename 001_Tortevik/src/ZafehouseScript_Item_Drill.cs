@@ -10,7 +10,7 @@ public class ZafehouseScript_Item_Drill
 		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Light;
 		item.Durability = 100;
 		item.MaxDurability = 100;
-		item.NoiseOnUse = Tortevik.MapManager.Loudness.Moderate;
+		item.NoiseOnUse = Tortevik.MapManager.Loudness.Medium;
 
 		Tortevik.ItemManager.Item.ToolProperties tP = item.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
 		tP.BuildingBonus = new Tortevik.ItemManager.VariableInteger(20, 30);
@@ -23,19 +23,19 @@ public class ZafehouseScript_Item_Drill
 		wP.DamageFar = 0;
 		wP.DamageNear = 10;
 		wP.DamageClose = 10;
-		wP.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Two;
-		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Pierce;
+		wP.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Hard;
+		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Piercing;
 
 		//set up how often the item appears in different places
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Rural, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Medical, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Treat, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);

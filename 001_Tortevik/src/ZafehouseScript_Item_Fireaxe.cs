@@ -1,9 +1,7 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.ItemActionEvents;
-using Tortevik.MapManager;
-using Tortevik.LocationManager;
-using Tortevik.CharacterManager;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// This script defines the fireaxe.
@@ -20,11 +18,11 @@ public class ZafehouseScript_Item_Fireaxe
 		Item item = new Item("Fire axe", "Fire axes");
 
 		//Item data
-		item.ItemValue   = Item.GameItemValues.Normal;
-		item.Weight      = Item.GameItemWeights.NotVeryHeavy;
+		item.ItemValue   = Item.GameItemValues.Average;
+		item.Weight      = Item.GameItemWeights.Moderate;
 		item.Durability = 100;
 		item.MaxDurability = 100;
-		item.NoiseOnUse = Loudness.Loud;
+		item.NoiseOnUse = Loudness.High;
 
 		//Properties
 		Item.ToolProperties toolproperties = item.CreateProperty<Item.ToolProperties>();
@@ -37,13 +35,13 @@ public class ZafehouseScript_Item_Fireaxe
 		weaponproperties.DamageFar       = new VariableInteger(0);
 		weaponproperties.DamageNear      = new VariableInteger(30);
 		weaponproperties.DamageClose     = new VariableInteger(40);
-		weaponproperties.WieldRating     = Item.WeaponProperties.WieldRatings.TwoHanded;
-		weaponproperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Sharp;
+		weaponproperties.WieldRating     = Item.WeaponProperties.WieldRatings.Hard;
+		weaponproperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Slashing;
 
 		//Distribution
-		item.AddNewDistributionRule(Location.ZoningTypes.Suburban,    Location.Room.Purposes.Warehouse,    Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
-		item.AddNewDistributionRule(Location.ZoningTypes.Urban,       Location.Room.Purposes.Refrigerator,   Item.ItemDistributionRule.Rarity.Rare,     1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
-		item.AddNewDistributionRule(Location.ZoningTypes.Rural, Location.Room.Purposes.Warehouse, Item.ItemDistributionRule.Rarity.Very_Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
+		item.AddNewDistributionRule(Location.ZoningTypes.Residential,    Location.Room.Purposes.Storage,    Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		item.AddNewDistributionRule(Location.ZoningTypes.Commercial,       Location.Room.Purposes.Eat,   Item.ItemDistributionRule.Rarity.Rare,     1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		//Add the item to the game
 		items.Add(item);

@@ -1,9 +1,6 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.ItemActionEvents;
-using Tortevik.MapManager;
-using Tortevik.LocationManager;
-using Tortevik.CharacterManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// This script defines the food items.
@@ -20,23 +17,23 @@ public class ZafehouseScript_Item_Food
 		Item snackitem = new Item("Snack", "Snacks");
 
 		//Item data
-		snackitem.ItemValue   = Item.GameItemValues.Cheap;
+		snackitem.ItemValue   = Item.GameItemValues.Low;
 		snackitem.Weight      = Item.GameItemWeights.VeryLight;
 		snackitem.Durability = 100;
 		snackitem.MaxDurability = 100;
 
 		//Properties
 		Item.FoodProperties foodproperties = snackitem.CreateProperty<Item.FoodProperties>();
-		foodproperties.FoodType = Item.FoodProperties.FoodTypes.Food;
+		foodproperties.FoodType = Item.FoodProperties.FoodTypes.Snack;
 		foodproperties.NourishmentBonus = new VariableInteger(5, 10);
 
 
 		//Distribution
-		snackitem.AddNewDistributionRule(Location.ZoningTypes.Suburban,    Location.Room.Purposes.LivingRoom,    Item.ItemDistributionRule.Rarity.Rare,   1, 4, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
-		snackitem.AddNewDistributionRule(Location.ZoningTypes.Suburban,    Location.Room.Purposes.Kitchen, Item.ItemDistributionRule.Rarity.Rare,   5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		snackitem.AddNewDistributionRule(Location.ZoningTypes.Urban,       Location.Room.Purposes.Refrigerator,  Item.ItemDistributionRule.Rarity.Rare,  10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		snackitem.AddNewDistributionRule(Location.ZoningTypes.Urban,       Location.Room.Purposes.Kitchen,    Item.ItemDistributionRule.Rarity.Uncommon,  1,  2, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		snackitem.AddNewDistributionRule(Location.ZoningTypes.HighDensity, Location.Room.Purposes.Hall);
+		snackitem.AddNewDistributionRule(Location.ZoningTypes.Residential,    Location.Room.Purposes.Social,    Item.ItemDistributionRule.Rarity.Rare,   1, 4, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		snackitem.AddNewDistributionRule(Location.ZoningTypes.Residential,    Location.Room.Purposes.Eat, Item.ItemDistributionRule.Rarity.Rare,   5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		snackitem.AddNewDistributionRule(Location.ZoningTypes.Commercial,       Location.Room.Purposes.Eat,  Item.ItemDistributionRule.Rarity.Rare,  10, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		snackitem.AddNewDistributionRule(Location.ZoningTypes.Commercial,       Location.Room.Purposes.Eat,    Item.ItemDistributionRule.Rarity.Uncommon,  1,  2, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		snackitem.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Social);
 
 		//Add the item type to the game
 		items.Add(snackitem);
@@ -46,22 +43,22 @@ public class ZafehouseScript_Item_Food
 		Item ingredientitem = new Item("Cooking ingredient", "Cooking ingredients");
 
 		//Item data
-		ingredientitem.ItemValue   = Item.GameItemValues.Cheap;
+		ingredientitem.ItemValue   = Item.GameItemValues.Low;
 		ingredientitem.Weight      = Item.GameItemWeights.VeryLight;
 		ingredientitem.Durability = 100;
 		ingredientitem.MaxDurability = 100;
 
 		//Properties
 		Item.FoodProperties foodproperties2 = ingredientitem.CreateProperty<Item.FoodProperties>();
-		foodproperties2.FoodType = Item.FoodProperties.FoodTypes.Cooking;
+		foodproperties2.FoodType = Item.FoodProperties.FoodTypes.Ingredient;
 		foodproperties2.NourishmentBonus = new VariableInteger(10, 20);
 
 		//Distribution
-		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Rural,       Location.Room.Purposes.Kitchen,    Item.ItemDistributionRule.Rarity.Rare,  3,  9, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Urban,    Location.Room.Purposes.Refrigerator,   Item.ItemDistributionRule.Rarity.Rare,  9, 18, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Agricultural, Location.Room.Purposes.Warehouse,  Item.ItemDistributionRule.Rarity.Very_Rare,    18, 36, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Urban,    Location.Room.Purposes.Kitchen,    Item.ItemDistributionRule.Rarity.Rare,   5, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.HighDensity, Location.Room.Purposes.Hall);
+		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Residential,       Location.Room.Purposes.Eat,    Item.ItemDistributionRule.Rarity.Rare,  3,  9, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Commercial,    Location.Room.Purposes.Eat,   Item.ItemDistributionRule.Rarity.Rare,  9, 18, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage,  Item.ItemDistributionRule.Rarity.Rare,    18, 36, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Commercial,    Location.Room.Purposes.Eat,    Item.ItemDistributionRule.Rarity.Rare,   5, 20, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		ingredientitem.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Social);
 
 		//Add the item type to the game
 		items.Add(ingredientitem);
@@ -71,19 +68,19 @@ public class ZafehouseScript_Item_Food
 		Item cookeditem = new Item("Small meal", "Small meals");
 
 		//Item data
-		cookeditem.ItemValue   = Item.GameItemValues.Normal;
-		cookeditem.Weight      = Item.GameItemWeights.NotVeryHeavy;
+		cookeditem.ItemValue   = Item.GameItemValues.Average;
+		cookeditem.Weight      = Item.GameItemWeights.Moderate;
 		cookeditem.Durability = 100;
 		cookeditem.MaxDurability = 100;
 
 		//Properties
 		Item.FoodProperties foodproperties3 = cookeditem.CreateProperty<Item.FoodProperties>();
-		foodproperties3.FoodType = Item.FoodProperties.FoodTypes.Cooked;
+		foodproperties3.FoodType = Item.FoodProperties.FoodTypes.Meal;
 		foodproperties3.NourishmentBonus = new VariableInteger(20, 40);
 
 		//Distribution
-		cookeditem.AddNewDistributionRule(Location.ZoningTypes.Urban,    Location.Room.Purposes.Refrigerator,     Item.ItemDistributionRule.Rarity.Uncommon,  3,  6, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
-		cookeditem.AddNewDistributionRule(Location.ZoningTypes.Urban,    Location.Room.Purposes.Kitchen,    Item.ItemDistributionRule.Rarity.Uncommon,  5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
+		cookeditem.AddNewDistributionRule(Location.ZoningTypes.Commercial,    Location.Room.Purposes.Eat,     Item.ItemDistributionRule.Rarity.Uncommon,  3,  6, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		cookeditem.AddNewDistributionRule(Location.ZoningTypes.Commercial,    Location.Room.Purposes.Eat,    Item.ItemDistributionRule.Rarity.Uncommon,  5, 10, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		//Add the item type to the game
 		items.Add(cookeditem);
@@ -96,18 +93,18 @@ public class ZafehouseScript_Item_Food
 		specialitem.IsSpecial = true;
 
 		//Item data
-		specialitem.ItemValue   = Item.GameItemValues.Normal;
-		specialitem.Weight      = Item.GameItemWeights.NotVeryHeavy;
+		specialitem.ItemValue   = Item.GameItemValues.Average;
+		specialitem.Weight      = Item.GameItemWeights.Moderate;
 		specialitem.Durability = 100;
 		specialitem.MaxDurability = 100;
 
 		//Properties
 		Item.FoodProperties foodproperties4 = specialitem.CreateProperty<Item.FoodProperties>();
-		foodproperties4.FoodType = Item.FoodProperties.FoodTypes.Cooked;
+		foodproperties4.FoodType = Item.FoodProperties.FoodTypes.Meal;
 		foodproperties4.NourishmentBonus = new VariableInteger(500);
 
 		//Distribution
-		specialitem.AddNewDistributionRule(Location.ZoningTypes.Urban,    Location.Room.Purposes.Kitchen,   Item.ItemDistributionRule.Rarity.Very_Rare,   1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Very_Visible);
+		specialitem.AddNewDistributionRule(Location.ZoningTypes.Commercial,    Location.Room.Purposes.Eat,   Item.ItemDistributionRule.Rarity.Rare,   1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		//Add the item type to the game
 		items.Add(specialitem);

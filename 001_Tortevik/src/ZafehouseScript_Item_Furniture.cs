@@ -1,4 +1,4 @@
-using Tortevik.ItemManager;
+using static Tortevik.ItemManager;
 
 public class ZafehouseScript_Item_Furniture
 {
@@ -10,8 +10,8 @@ public class ZafehouseScript_Item_Furniture
             "Chair",
             "Chairs")
         {
-            ItemValue = Item.GameItemValues.Tiny,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.VeryLow,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         chair.Durability = 100;
@@ -19,11 +19,11 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties chairFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny);
 
         chairFurniture.KnockedOverAddsDifficulty = true;
 
@@ -38,61 +38,61 @@ public class ZafehouseScript_Item_Furniture
         chairWeapon.DamageNear = 5;
         chairWeapon.DamageClose = 20;
 
-        chairWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
-        chairWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        chairWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        chairWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 4);
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 8,
             count_max: 16);
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 4,
             count_max: 8);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 2);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.OutsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Rare,
             count_min: 1,
             count_max: 1);
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 10,
             count_max: 30);
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         chair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
@@ -108,7 +108,7 @@ public class ZafehouseScript_Item_Furniture
             "Table",
             "Tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -117,29 +117,29 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties tableFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         tableFurniture.KnockedOverAddsDifficulty = true;
 
         table.AddProperty(tableFurniture);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         table.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         table.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep);
 
         table.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
@@ -154,7 +154,7 @@ public class ZafehouseScript_Item_Furniture
 
         table.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 4,
             count_max: 12);
@@ -168,7 +168,7 @@ public class ZafehouseScript_Item_Furniture
             "Pew",
             "Pews")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -177,10 +177,10 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties pewFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         pewFurniture.KnockedOverAddsDifficulty = true;
 
@@ -194,7 +194,7 @@ public class ZafehouseScript_Item_Furniture
             "Pool table",
             "Pool tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -203,11 +203,11 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties poolTableFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate);
         poolTableFurniture.KnockedOverAddsDifficulty = true;
 
         poolTable.AddProperty(poolTableFurniture);
@@ -220,7 +220,7 @@ public class ZafehouseScript_Item_Furniture
             "Lounge",
             "Lounges")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -229,24 +229,24 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties loungeFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeFurniture.KnockedOverAddsDifficulty = true;
 
         lounge.AddProperty(loungeFurniture);
         lounge.AddNewDistributionRule(
            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-           roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+           roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
            rarity_: Item.ItemDistributionRule.Rarity.Common,
            count_min: 1,
            count_max: 1);
         lounge.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal);
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(lounge);
         #endregion
@@ -256,7 +256,7 @@ public class ZafehouseScript_Item_Furniture
             "Lounge chair",
             "Lounge chairs")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -265,11 +265,11 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties loungeChairFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeChairFurniture.KnockedOverAddsDifficulty = true;
 
@@ -277,14 +277,14 @@ public class ZafehouseScript_Item_Furniture
 
         loungeChair.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         loungeChair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal);
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(loungeChair);
         #endregion
@@ -294,7 +294,7 @@ public class ZafehouseScript_Item_Furniture
             "Stool",
             "Stools")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -304,10 +304,10 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties stoolFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         stoolFurniture.KnockedOverAddsDifficulty = true;
 
         stool.AddProperty(stoolFurniture);
@@ -320,26 +320,26 @@ public class ZafehouseScript_Item_Furniture
         stoolWeapon.DamageFar = 0;
         stoolWeapon.DamageNear = 5;
         stoolWeapon.DamageClose = 15;
-        stoolWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        stoolWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
+        stoolWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        stoolWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         stool.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 3);
 
         stool.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 3);
 
         stool.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 4,
             count_max: 12);
@@ -353,7 +353,7 @@ public class ZafehouseScript_Item_Furniture
             "Coffee table",
             "Coffee tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -362,9 +362,9 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties coffeeTableFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeeTableFurniture.KnockedOverAddsDifficulty = true;
@@ -372,8 +372,8 @@ public class ZafehouseScript_Item_Furniture
         coffeeTable.AddProperty(coffeeTableFurniture);
 
         coffeeTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
@@ -387,7 +387,7 @@ public class ZafehouseScript_Item_Furniture
             "Shelf",
             "Shelves")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -396,7 +396,7 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties shelfFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
             materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
@@ -407,14 +407,14 @@ public class ZafehouseScript_Item_Furniture
 
         shelf.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 0,
             count_max: 2);
 
         shelf.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         shelf.AddNewDistributionRule(
              zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
@@ -431,7 +431,7 @@ public class ZafehouseScript_Item_Furniture
             "Lamp",
             "Lamps")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -440,11 +440,11 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties lampFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light);
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
         lampFurniture.KnockedOverAddsDifficulty = true;
 
         lamp.AddProperty(lampFurniture);
@@ -456,19 +456,19 @@ public class ZafehouseScript_Item_Furniture
         lampWeapon.DamageFar = 0;
         lampWeapon.DamageNear = 5;
         lampWeapon.DamageClose = 10;
-        lampWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        lampWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         lampWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         lamp.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
 
         lamp.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         lamp.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
@@ -476,7 +476,7 @@ public class ZafehouseScript_Item_Furniture
 
         lamp.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 2,
             count_max: 6);
@@ -489,7 +489,7 @@ public class ZafehouseScript_Item_Furniture
             "Television",
             "Televisions")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -499,30 +499,30 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties televisionFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         televisionFurniture.KnockedOverAddsDifficulty = true;
         television.AddProperty(televisionFurniture);
 
         television.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
 
         television.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Rare,
             count_min: 1,
             count_max: 1);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(television);
 
@@ -533,8 +533,8 @@ public class ZafehouseScript_Item_Furniture
             "Broken computer",
             "Broken computers")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         brokenComputer.Durability = 100;
@@ -543,16 +543,16 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties brokenComputerFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         brokenComputerFurniture.KnockedOverAddsDifficulty = true;
         brokenComputer.AddProperty(brokenComputerFurniture);
 
         brokenComputer.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 0,
             count_max: 1);
@@ -560,29 +560,29 @@ public class ZafehouseScript_Item_Furniture
 
         brokenComputer.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 2);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 4);
 
         brokenComputer.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         brokenComputer.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(brokenComputer);
 
@@ -593,7 +593,7 @@ public class ZafehouseScript_Item_Furniture
             "Dead laptop",
             "Dead laptops")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -603,9 +603,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties deadLaptopFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deadLaptopFurniture.KnockedOverAddsDifficulty = false;
 
@@ -618,27 +618,27 @@ public class ZafehouseScript_Item_Furniture
         deadLaptopWeapon.DamageFar = 0;
         deadLaptopWeapon.DamageNear = 5;
         deadLaptopWeapon.DamageClose = 10;
-        deadLaptopWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        deadLaptopWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         deadLaptopWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         deadLaptop.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
             rarity_: Item.ItemDistributionRule.Rarity.Rare,
             count_min: 1,
             count_max: 1);
 
         deadLaptop.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         deadLaptop.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen);
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(deadLaptop);
 
@@ -649,8 +649,8 @@ public class ZafehouseScript_Item_Furniture
             "Refrigerator",
             "Refrigerators")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.ExtremelyHeavy,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Immoveable,
         };
 
         refrigerator.Durability = 100;
@@ -659,9 +659,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties refrigeratorFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         refrigeratorFurniture.KnockedOverAddsDifficulty = true;
 
@@ -669,14 +669,14 @@ public class ZafehouseScript_Item_Furniture
 
         refrigerator.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         refrigerator.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 4);
@@ -689,7 +689,7 @@ public class ZafehouseScript_Item_Furniture
             "Microwave oven",
             "Microwave ovens")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -699,9 +699,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties microwaveOvenFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         microwaveOvenFurniture.KnockedOverAddsDifficulty = true;
         microwaveOven.AddProperty(microwaveOvenFurniture);
@@ -713,19 +713,19 @@ public class ZafehouseScript_Item_Furniture
         microwaveOvenWeapon.DamageFar = 0;
         microwaveOvenWeapon.DamageNear = 5;
         microwaveOvenWeapon.DamageClose = 10;
-        microwaveOvenWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        microwaveOvenWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
+        microwaveOvenWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        microwaveOvenWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         microwaveOven.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
 
         microwaveOven.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 4);
@@ -739,7 +739,7 @@ public class ZafehouseScript_Item_Furniture
             "Toaster",
             "Toasters")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -749,9 +749,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties toasterFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         toasterFurniture.KnockedOverAddsDifficulty = true;
         toaster.AddProperty(toasterFurniture);
@@ -763,19 +763,19 @@ public class ZafehouseScript_Item_Furniture
         toasterWeapon.DamageFar = 0;
         toasterWeapon.DamageNear = 5;
         toasterWeapon.DamageClose = 10;
-        toasterWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
-        toasterWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        toasterWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        toasterWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         toaster.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
 
         toaster.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 4);
@@ -788,7 +788,7 @@ public class ZafehouseScript_Item_Furniture
             "Kettle",
             "Kettles")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -798,9 +798,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties kettleFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         kettleFurniture.KnockedOverAddsDifficulty = true;
         kettle.AddProperty(kettleFurniture);
@@ -812,12 +812,12 @@ public class ZafehouseScript_Item_Furniture
         kettleWeapon.DamageFar = 0;
         kettleWeapon.DamageNear = 5;
         kettleWeapon.DamageClose = 10;
-        kettleWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        kettleWeapon.WieldRating = Item.WeaponProperties.WieldRatings.VeryEasy;
+        kettleWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        kettleWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         kettle.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
@@ -830,7 +830,7 @@ public class ZafehouseScript_Item_Furniture
             "Coffee pot",
             "Coffee pots")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -840,9 +840,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties coffeePotFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Small,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeePotFurniture.KnockedOverAddsDifficulty = true;
         coffeePot.AddProperty(coffeePotFurniture);
@@ -854,8 +854,8 @@ public class ZafehouseScript_Item_Furniture
         coffeePotWeapon.DamageFar = 0;
         coffeePotWeapon.DamageNear = 10;
         coffeePotWeapon.DamageClose = 15;
-        coffeePotWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        coffeePotWeapon.WieldRating = Item.WeaponProperties.WieldRatings.VeryEasy;
+        coffeePotWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        coffeePotWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         items.Add(coffeePot);
 
@@ -866,7 +866,7 @@ public class ZafehouseScript_Item_Furniture
             "Beer keg",
             "Beer kegs")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -876,9 +876,9 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties beerKegFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         beerKegFurniture.KnockedOverAddsDifficulty = true;
         beerKeg.AddProperty(beerKegFurniture);
@@ -892,7 +892,7 @@ public class ZafehouseScript_Item_Furniture
             "Desk",
             "Desks")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -901,9 +901,9 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties deskFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deskFurniture.KnockedOverAddsDifficulty = true;
@@ -911,14 +911,14 @@ public class ZafehouseScript_Item_Furniture
 
         desk.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         desk.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 10,
             count_max: 20);
@@ -931,8 +931,8 @@ public class ZafehouseScript_Item_Furniture
             "Bathroom mirror",
             "Bathroom mirrors")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         bathroomMirror.Durability = 100;
@@ -942,7 +942,7 @@ public class ZafehouseScript_Item_Furniture
             size: Item.FurnitureProperties.FurnitureSize.Large,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
             pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bathroomMirrorFurniture.KnockedOverAddsDifficulty = true;
@@ -950,7 +950,7 @@ public class ZafehouseScript_Item_Furniture
 
         bathroomMirror.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
@@ -964,8 +964,8 @@ public class ZafehouseScript_Item_Furniture
             "Shower",
             "Shower areas")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.ExtremelyHeavy,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Immoveable,
             IgnoreForBarricades = true,
         };
 
@@ -975,10 +975,10 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties showerFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light);
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
 
         showerFurniture.KnockedOverAddsDifficulty = true;
 
@@ -986,7 +986,7 @@ public class ZafehouseScript_Item_Furniture
 
         shower.AddNewDistributionRule(
              zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
+             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
              rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
              count_min: 1,
              count_max: 1);
@@ -999,8 +999,8 @@ public class ZafehouseScript_Item_Furniture
             "Medicine cabinet",
             "Medicine cabinets")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         medicineCabinet.Durability = 100;
@@ -1009,29 +1009,29 @@ public class ZafehouseScript_Item_Furniture
         Item.FurnitureProperties medicineCabinetFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
             materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         medicineCabinetFurniture.KnockedOverAddsDifficulty = true;
         medicineCabinet.AddProperty(medicineCabinetFurniture);
 
         medicineCabinet.AddNewDistributionRule(
              zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
+             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
              rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
              count_min: 1,
              count_max: 1);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
             count_max: 6);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 2,
@@ -1046,7 +1046,7 @@ public class ZafehouseScript_Item_Furniture
             "Bed",
             "Beds")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -1055,38 +1055,38 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties bedFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
             pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         bedFurniture.KnockedOverAddsDifficulty = false;
         bed.AddProperty(bedFurniture);
 
         bed.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 1);
 
         bed.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 1,
             count_max: 2);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.OutsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 4,
             count_max: 8);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Common,
             count_min: 4,
             count_max: 8);
@@ -1100,8 +1100,8 @@ public class ZafehouseScript_Item_Furniture
             "Bedside table",
             "Bedside tables")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         bedsideTable.Durability = 100;
@@ -1109,24 +1109,24 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties bedsideTableFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bedsideTableFurniture.KnockedOverAddsDifficulty = true;
         bedsideTable.AddProperty(bedsideTableFurniture);
 
         bedsideTable.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 2);
 
         bedsideTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 4,
             count_max: 8);
@@ -1140,8 +1140,8 @@ public class ZafehouseScript_Item_Furniture
             "Wardrobe",
             "Wardrobes")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         wardrobe.Durability = 100;
@@ -1149,24 +1149,24 @@ public class ZafehouseScript_Item_Furniture
 
         Item.FurnitureProperties wardrobeFurniture = new Item.FurnitureProperties(
             size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
+            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
             materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         wardrobeFurniture.KnockedOverAddsDifficulty = true;
         wardrobe.AddProperty(wardrobeFurniture);
 
         wardrobe.AddNewDistributionRule(
             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 1,
             count_max: 1);
 
         wardrobe.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
             count_min: 4,
             count_max: 8);

@@ -1,6 +1,4 @@
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.Effects;
+using static Tortevik.ItemManager;
 using Tortevik;
 public class ZafehouseScript_Item_Greece
 {
@@ -8,11 +6,11 @@ public class ZafehouseScript_Item_Greece
     {
         Item kopis = new Item("Kopis", "Kopis");
         kopis.IsSpecial = true;
-        kopis.ItemValue = Item.GameItemValues.SpecialItem;
+        kopis.ItemValue = Item.GameItemValues.Great;
         kopis.Weight = Item.GameItemWeights.Light;
         kopis.Durability = 100;
         kopis.MaxDurability = 100;
-        kopis.NoiseOnUse = MapManager.Loudness.QuietInteraction;
+        kopis.NoiseOnUse = MapManager.Loudness.Low;
 
         Item.WeaponProperties kopisStats = kopis.CreateProperty<Item.WeaponProperties>();
         kopisStats.AccuracyFar = 0;
@@ -21,7 +19,7 @@ public class ZafehouseScript_Item_Greece
         kopisStats.DamageFar = 0;
         kopisStats.DamageNear = 70;
         kopisStats.DamageClose = 70;
-        kopisStats.WieldRating = Item.WeaponProperties.WieldRatings.PrimarilyOneHand;
+        kopisStats.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
         kopisStats.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Slashing;
 
         items.Add(kopis);
@@ -29,11 +27,11 @@ public class ZafehouseScript_Item_Greece
 
         Item dory = new Item("Dory", "Dory");
         dory.IsSpecial = true;
-        dory.ItemValue = Item.GameItemValues.SpecialItem;
-        dory.Weight = Item.GameItemWeights.Medium;
+        dory.ItemValue = Item.GameItemValues.Great;
+        dory.Weight = Item.GameItemWeights.Moderate;
         dory.Durability = 100;
         dory.MaxDurability = 100;
-        dory.NoiseOnUse = MapManager.Loudness.QuietInteraction;
+        dory.NoiseOnUse = MapManager.Loudness.Low;
 
         Item.WeaponProperties doryStats = dory.CreateProperty<Item.WeaponProperties>();
         doryStats.AccuracyFar = 0;
@@ -42,7 +40,7 @@ public class ZafehouseScript_Item_Greece
         doryStats.DamageFar = 0;
         doryStats.DamageNear = 70;
         doryStats.DamageClose = 50;
-        doryStats.WieldRating = Item.WeaponProperties.WieldRatings.PrimarilyOneHand;
+        doryStats.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
         doryStats.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Piercing;
 
         items.Add(dory);
@@ -50,11 +48,11 @@ public class ZafehouseScript_Item_Greece
 
         Item hoplon = new Item("Hoplon", "Hoplons");
         hoplon.IsSpecial = true;
-        hoplon.ItemValue = Item.GameItemValues.SpecialItem;
+        hoplon.ItemValue = Item.GameItemValues.Great;
         hoplon.Weight = Item.GameItemWeights.Light;
         hoplon.Durability = 100;
         hoplon.MaxDurability = 100;
-        hoplon.WornOnBody = Item.BodyLocations.ArmsAndHands;
+        hoplon.WornOnBody = Item.BodyLocations.Arms;
         hoplon.SpecialUse = "A large protective barrier designed to deflect melee blows and control crowds.";
 
         Item.ToolProperties hoplonStats = hoplon.CreateProperty<Item.ToolProperties>();

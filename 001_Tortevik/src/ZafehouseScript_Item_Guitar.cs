@@ -11,7 +11,7 @@ public class ZafehouseScript_Item_Guitar
 		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Light;
 		item.Durability = 100;
 		item.MaxDurability = 100;
-		item.NoiseOnUse = Tortevik.MapManager.Loudness.Quiet;
+		item.NoiseOnUse = Tortevik.MapManager.Loudness.Low;
 
 		Tortevik.ItemManager.Item.ToolProperties tP = item.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
 		tP.MusicBonus = new Tortevik.ItemManager.VariableInteger(10, 20);
@@ -22,15 +22,15 @@ public class ZafehouseScript_Item_Guitar
 		wP.DamageFar = 0;
 		wP.DamageNear = 5;
 		wP.DamageClose = 20;
-		wP.WieldRating= Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.One;
-		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+		wP.WieldRating= Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
 		//set up how often the item appears in different places
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Rural, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Suburban, Tortevik.LocationManager.Location.Room.Purposes.Bedroom, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Sleep, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);

@@ -6,11 +6,11 @@ public class ZafehouseScript_Item_Hacksaw
 			"Hacksaw", //singluar name
 			"Hacksaws" //plural
 			);
-		item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.High;
+		item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.VeryGood;
 		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Light;
 		item.Durability = 100;
 		item.MaxDurability = 100;
-		item.NoiseOnUse = Tortevik.MapManager.Loudness.Loud;
+		item.NoiseOnUse = Tortevik.MapManager.Loudness.High;
 
 		Tortevik.ItemManager.Item.ToolProperties tP = item.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
 		tP.BuildingBonus = new Tortevik.ItemManager.VariableInteger(10, 20);
@@ -25,21 +25,21 @@ public class ZafehouseScript_Item_Hacksaw
 		wP.DamageFar = 0;
 		wP.DamageNear = 10;
 		wP.DamageClose = 15;
-		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slash;
-		wP.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.One;
+		wP.MeleeDamageType = Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slashing;
+		wP.WieldRating = Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 	
 
 
 		//set up how often the item appears in different places
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Rural, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Ware, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 			Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Urban, Tortevik.LocationManager.Location.Room.Purposes.Medical, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Treat, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 		Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);

@@ -1,13 +1,7 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 
 using System.Windows.Forms;
 
@@ -38,7 +32,7 @@ public class ZafehouseScript_Item_Hammer
         t.DemolitionBonus = new VariableInteger(15, 25);
         t.BarricadingBonus = new VariableInteger(25, 35);
 
-        x.NoiseOnUse = Loudness.Pow;
+        x.NoiseOnUse = Loudness.High;
 
         // ----------------------
 
@@ -55,39 +49,39 @@ public class ZafehouseScript_Item_Hammer
         w.DamageClose = 20;
 
         w.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
-        w.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Impact;
+        w.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         x.AddNewDistributionRule
         (
-            Location.ZoningTypes.Rural,
-            Location.Room.Purposes.Misc,
-            Item.ItemDistributionRule.Rarity.Medium,
+            Location.ZoningTypes.Residential,
+            Location.Room.Purposes.None,
+            Item.ItemDistributionRule.Rarity.Uncommon,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Misc,
-            Item.ItemDistributionRule.Rarity.Medium,
+            Location.Room.Purposes.None,
+            Item.ItemDistributionRule.Rarity.Uncommon,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Laundry,
+            Location.Room.Purposes.Hygiene,
             Item.ItemDistributionRule.Rarity.Common,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         items.Add(x);

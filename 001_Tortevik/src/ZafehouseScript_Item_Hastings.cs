@@ -1,47 +1,43 @@
 using System.Linq;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
 using Item = Tortevik.ItemManager.Item;
 
 public class ZafehouseScript_Item_Hastings {
   public static void AddItemsToGame(ref ItemManager.ItemCollection items) {
     var mace = new Item("Mace", "Maces");
     mace.IsSpecial = true;
-    mace.ItemValue = Item.GameItemValues.Medium;
+    mace.ItemValue = Item.GameItemValues.Average;
     mace.Weight = Item.GameItemWeights.Light;
     mace.Durability = 100; mace.MaxDurability = 100;
-    mace.NoiseOnUse = Loudness.Faint;
+    mace.NoiseOnUse = Loudness.VeryLow;
     var meprops = mace.CreateProperty<Item.WeaponProperties>();
     meprops.AccuracyFar = 0; meprops.AccuracyNear = 70; meprops.AccuracyClose = 70;
     meprops.DamageFar = 0; meprops.DamageNear = 60; meprops.DamageClose = 80;
-    meprops.WieldRating = Item.WeaponProperties.WieldRatings.OneHandOnly;
-    meprops.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+    meprops.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
+    meprops.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
     items.Add(mace);
 
     var lswd = new Item("Long sword", "Long swords");
     lswd.IsSpecial = true;
-    lswd.ItemValue = Item.GameItemValues.Medium;
-    lswd.Weight = Item.GameItemWeights.Normal;
+    lswd.ItemValue = Item.GameItemValues.Average;
+    lswd.Weight = Item.GameItemWeights.Moderate;
     lswd.Durability = 100; lswd.MaxDurability = 100;
-    lswd.NoiseOnUse = Loudness.Faint;
+    lswd.NoiseOnUse = Loudness.VeryLow;
     var lsprops = lswd.CreateProperty<Item.WeaponProperties>();
     lsprops.AccuracyFar = 0; lsprops.AccuracyNear = 50; lsprops.AccuracyClose = 60;
     lsprops.DamageFar = 0; lsprops.DamageNear = 50; lsprops.DamageClose = 90;
-    lsprops.WieldRating = Item.WeaponProperties.WieldRatings.OneHandOnly;
+    lsprops.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
     lsprops.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Slashing;
     items.Add(lswd);
 
     var hauberk = new Item("Hauberk", "Hauberks");
     hauberk.IsSpecial = true;
-    hauberk.ItemValue = Item.GameItemValues.Medium;
+    hauberk.ItemValue = Item.GameItemValues.Average;
     hauberk.Weight = Item.GameItemWeights.Light;
     hauberk.Durability = 100; hauberk.MaxDurability = 100;
-    hauberk.WornOnBody = Item.BodyLocations.Body;
+    hauberk.WornOnBody = Item.BodyLocations.Chest;
     hauberk.SpecialUse = "Provides protection from projectile and melee attacks.";
     var hauberkprops = hauberk.CreateProperty<Item.ToolProperties>();
     hauberkprops.RangedProtectionBonus = new VariableInteger(10, 20);

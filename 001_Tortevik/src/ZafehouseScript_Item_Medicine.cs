@@ -1,12 +1,7 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.ClothingManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.PlayerCharacter;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Item_Medicine
 {
@@ -14,8 +9,8 @@ public class ZafehouseScript_Item_Medicine
     {
         Item item = new Item("Splint", "Splints");
 
-        item.ItemValue = Item.GameItemValues.valuePrecious;
-        item.Weight = Item.GameItemWeights.weightLight;
+        item.ItemValue = Item.GameItemValues.Great;
+        item.Weight = Item.GameItemWeights.Light;
         item.Durability = 100;
         item.MaxDurability = 100;
 
@@ -32,10 +27,10 @@ public class ZafehouseScript_Item_Medicine
         medicineProperties.ReducesInjuryDuration = 0.8F;
 
         // Distribution
-        item.AddNewDistributionRule(Location.ZoningTypes.ltBusinessPharmacy, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.UncommonForRoom, 1, 2);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.UncommonForRoom, 4, 8);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtDesk, Item.ItemDistributionRule.Rarity.RareForRoom, 1, 2);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltPoliceStation, Location.Room.Purposes.rtCabinet);
+        item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalHealth, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 4, 8);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Work, Item.ItemDistributionRule.Rarity.Rare, 1, 2);
+        item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Storage);
 
         items.Add(item);
 
@@ -44,8 +39,8 @@ public class ZafehouseScript_Item_Medicine
         // Basic medicine ----------
         item = new Item("Bandage", "Bandages");
 
-        item.ItemValue = Item.GameItemValues.valuePrecious;
-        item.Weight = Item.GameItemWeights.weightCrumb;
+        item.ItemValue = Item.GameItemValues.Great;
+        item.Weight = Item.GameItemWeights.Negligible;
         item.Durability = 100;
         item.MaxDurability = 100;
 
@@ -59,12 +54,12 @@ public class ZafehouseScript_Item_Medicine
         medicineProperties.ReducesInjuryDuration = 0.3F;
 
         // Distribution
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialHouse, Location.Room.Purposes.rtDrawer, Item.ItemDistributionRule.Rarity.RareForRoom, 0, 2);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltBusinessPharmacy, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.UncommonForRoom, 1, 4);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialApartment, Location.Room.Purposes.rtTableFew, Item.ItemDistributionRule.Rarity.UncommonForRoom, 1, 4);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtStorage, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 8, 12);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 4, 8);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtTableFew, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 2, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 0, 2);
+        item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalHealth, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 1, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Social, Item.ItemDistributionRule.Rarity.Uncommon, 1, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 8, 12);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 4, 8);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Social, Item.ItemDistributionRule.Rarity.Common, 2, 4);
 
         items.Add(item);
 
@@ -73,8 +68,8 @@ public class ZafehouseScript_Item_Medicine
         // Painkillers
         item = new Item("Packet of painkillers", "Packets of painkillers");
 
-        item.ItemValue = Item.GameItemValues.valuePrecious;
-        item.Weight = Item.GameItemWeights.weightCrumb;
+        item.ItemValue = Item.GameItemValues.Great;
+        item.Weight = Item.GameItemWeights.Negligible;
         item.Durability = 100;
         item.MaxDurability = 100;
         item.InternalTextureName = "item_painkillers.jpg";
@@ -89,10 +84,10 @@ public class ZafehouseScript_Item_Medicine
         medicineProperties.DoesNotTreat = true;
 
         // Distribution
-        item.AddNewDistributionRule(Location.ZoningTypes.ltBusinessPharmacy, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.UncommonForRoom, 1, 2);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtStorage, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 2, 12);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 4, 8);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtTableFew, Item.ItemDistributionRule.Rarity.SuperfluousForRoom, 2, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalHealth, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 1, 2);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 2, 12);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 4, 8);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Social, Item.ItemDistributionRule.Rarity.Common, 2, 4);
 
         items.Add(item);
 
@@ -101,8 +96,8 @@ public class ZafehouseScript_Item_Medicine
         // Antibiotics
         item = new Item("Dose of antibiotics", "Doses of antibiotics");
 
-        item.ItemValue = Item.GameItemValues.valuePrecious;
-        item.Weight = Item.GameItemWeights.weightCrumb;
+        item.ItemValue = Item.GameItemValues.Great;
+        item.Weight = Item.GameItemWeights.Negligible;
         item.Durability = 100;
         item.MaxDurability = 100;
         item.InternalTextureName = "item_antibiotics.jpg";
@@ -113,8 +108,8 @@ public class ZafehouseScript_Item_Medicine
         medicineProperties.BoostsZombieInfectionImmunity = true;
 
         // Distribution
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtStorage, Item.ItemDistributionRule.Rarity.UncommonForRoom, 2, 4);
-        item.AddNewDistributionRule(Location.ZoningTypes.ltResidentialLargeBuilding, Location.Room.Purposes.rtShelf, Item.ItemDistributionRule.Rarity.UncommonForRoom, 2, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 2, 4);
+        item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 2, 4);
 
         items.Add(item);
     }

@@ -1,6 +1,6 @@
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 using ToolProperties = Tortevik.ItemManager.Item.ToolProperties;
 using WeaponProperties = Tortevik.ItemManager.Item.WeaponProperties;
 
@@ -23,12 +23,12 @@ public class ZafehouseScript_Item_Pliers
         weaponProperties.DamageFar = 0;
         weaponProperties.DamageNear = 5;
         weaponProperties.DamageClose = 5;
-		weaponProperties.WieldRating = WeaponProperties.WieldRatings.OneHand;
-        weaponProperties.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Pierce;
+		weaponProperties.WieldRating = WeaponProperties.WieldRatings.Easy;
+        weaponProperties.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Piercing;
 
-        pliers.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
-        pliers.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.UncommonHigh, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
-        pliers.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.Toolshed, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
+        pliers.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        pliers.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        pliers.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 
 		items.Add(pliers);
 		

@@ -1,10 +1,7 @@
 using System.Linq;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.Extensions;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
 
 
 
@@ -19,11 +16,11 @@ public class ZafehouseScript_Item_ProtectionGear
             //vest military
             item = new Item("Ballistics vest", "Ballistics vests")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
-                WornOnBody = Item.BodyLocations.Body,
+                WornOnBody = Item.BodyLocations.Chest,
                 SpecialUse = "Provides protection from projectile and melee attacks.",
             };
 
@@ -34,7 +31,7 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
 
-            item.AddNewDistributionRule(Location.ZoningTypes.CheckPoint, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Normal, 1, 3);
+            item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 1, 3);
 
 
             items.Add(item);
@@ -43,11 +40,11 @@ public class ZafehouseScript_Item_ProtectionGear
             //riot shield
             item = new Item("Riot shield", "Riot shields")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
-                WornOnBody = Item.BodyLocations.Extra1,
+                WornOnBody = Item.BodyLocations.Arms,
                 SpecialUse = "A large protective barrier designed to deflect melee blows and control crowds.",
             };
 
@@ -57,15 +54,15 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.MeleeProtectionBonus = new VariableInteger(20, 25);
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
-            item.AddNewDistributionRule(Location.ZoningTypes.CheckPoint, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Normal, 1,3);
+            item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 1,3);
           
            items.Add(item);
 
             //riot helmet
             item = new Item("Riot helmet", "Riot helmets")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
                 WornOnBody = Item.BodyLocations.Head,
@@ -78,7 +75,7 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.MeleeProtectionBonus = new VariableInteger(10, 14);
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
-            item.AddNewDistributionRule(Location.ZoningTypes.CheckPoint, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Normal, 1, 3);
+            item.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 1, 3);
 
             items.Add(item);
 
@@ -86,8 +83,8 @@ public class ZafehouseScript_Item_ProtectionGear
             //construct worker hardhat
             item = new Item("Hard hat", "Hard hats")
             {
-                ItemValue = Item.GameItemValues.Medium,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.Average,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
                 WornOnBody = Item.BodyLocations.Head,
@@ -101,14 +98,14 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
 
-            item.AddNewDistributionRule(Location.ZoningTypes.Buildings, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Rare, 1, 3);
+            item.AddNewDistributionRule(Location.ZoningTypes.All, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 3);
             items.Add(item);
 
 
             //hockey mask
             item = new Item("Hockey mask", "Hockey masks")
             {
-                ItemValue = Item.GameItemValues.Medium,
+                ItemValue = Item.GameItemValues.Average,
                 Weight = Item.GameItemWeights.Light,
                 Durability = 100,
                 MaxDurability = 100,
@@ -124,16 +121,16 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
 
-            item.AddNewDistributionRule(Location.ZoningTypes.City, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Normal, 1, 2);
-            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Rare, 1, 1);
+            item.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 1, 2);
+            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 1);
 
             items.Add(item);
 
             //motorcycle helmet
             item = new Item("Motorcycle helmet", "Motorcycle helmets")
             {
-                ItemValue = Item.GameItemValues.Medium,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.Average,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
                 WornOnBody = Item.BodyLocations.Head,
@@ -146,7 +143,7 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.MeleeProtectionBonus = new VariableInteger(8, 12);
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
-            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Rare, 1, 1);
+            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 1);
 
             items.Add(item);
 
@@ -154,11 +151,11 @@ public class ZafehouseScript_Item_ProtectionGear
             //motorcycle jacket
             item = new Item("Motorcycle jacket", "Motorcycle jackets")
             {
-                ItemValue = Item.GameItemValues.Medium,
+                ItemValue = Item.GameItemValues.Average,
                 Weight = Item.GameItemWeights.Light,
                 Durability = 100,
                 MaxDurability = 100,
-                WornOnBody = Item.BodyLocations.Body,
+                WornOnBody = Item.BodyLocations.Chest,
                 InternalTextureName = "item_motorcyclejacket.jpg",
                 SpecialUse = "Provides protection for the body.",
              };
@@ -169,7 +166,7 @@ public class ZafehouseScript_Item_ProtectionGear
                 p.MeleeProtectionBonus = new VariableInteger(10, 15);
                 p.ConditionBonus = new VariableInteger(40, 60);
             });
-            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Barricade, Item.ItemDistributionRule.Rarity.Rare, 1,1);
+            item.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1,1);
 
 
             items.Add(item);
@@ -178,11 +175,11 @@ public class ZafehouseScript_Item_ProtectionGear
             //combat vest high armor
             item = new Item("Combat vest", "Combat vests")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
-                WornOnBody = Item.BodyLocations.Body,
+                WornOnBody = Item.BodyLocations.Chest,
                 SpecialUse = "Provides heavy protection from projectile and melee attacks.",
             };
 
@@ -199,11 +196,11 @@ public class ZafehouseScript_Item_ProtectionGear
             //combat shield
             item = new Item("Combat shield", "Combat shields")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
-                WornOnBody = Item.BodyLocations.Extra1,
+                WornOnBody = Item.BodyLocations.Arms,
                 SpecialUse = "A large, heavy protective barrier designed to deflect melee and projectiles.",
            };
 
@@ -220,8 +217,8 @@ public class ZafehouseScript_Item_ProtectionGear
             //combat helmet
             item = new Item("Combat helmet", "Combat helmets")
             {
-                ItemValue = Item.GameItemValues.High,
-                Weight = Item.GameItemWeights.Medium,
+                ItemValue = Item.GameItemValues.VeryGood,
+                Weight = Item.GameItemWeights.Moderate,
                 Durability = 100,
                 MaxDurability = 100,
                 WornOnBody = Item.BodyLocations.Head,

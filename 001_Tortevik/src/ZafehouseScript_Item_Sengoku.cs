@@ -1,17 +1,6 @@
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.Item;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.LocationManager.Location;
-using Tortevik.WeatherManager.Weather;
-using Tortevik.UserInterface;
-using Tortevik.EventManager;
-using Tortevik.ZedManager.Zombie;
-using Tortevik.SurvivorManager.Survivor;
-using Tortevik.DiaryManager;
-using Tortevik.ExceptionManager;
-using Tortevik.GameManager;
 
 /// <summary>
 /// Add your items to the game here.
@@ -34,12 +23,12 @@ public class ZafehouseScript_Item_Sengoku
         Item i1 = new Item("Katana", "Katanas");
         i1.IsSpecial = true;
 
-        i1.ItemValue = Item.GameItemValues.Rare;
-        i1.Weight = Item.GameItemWeights.Average;
+        i1.ItemValue = Item.GameItemValues.VeryGood;
+        i1.Weight = Item.GameItemWeights.Moderate;
         i1.Durability = 100;
         i1.MaxDurability = 100;
 
-        i1.NoiseOnUse = Loudness.Noisy;
+        i1.NoiseOnUse = Loudness.Medium;
 
         Item.WeaponProperties w1 = i1.CreateProperty<Item.WeaponProperties>();
         w1.AccuracyFar = 0;
@@ -48,8 +37,8 @@ public class ZafehouseScript_Item_Sengoku
         w1.DamageFar = 0;
         w1.DamageNear = 70;
         w1.DamageClose = 70;
-        w1.WieldRating = Item.WeaponProperties.WieldRatings.WieldFlexible;
-        w1.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Cutting;
+        w1.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        w1.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Slashing;
 
         items.Add(i1);
 
@@ -58,12 +47,12 @@ public class ZafehouseScript_Item_Sengoku
         Item i2 = new Item("Kanabo", "Kanabo");
         i2.IsSpecial = true;
 
-        i2.ItemValue = Item.GameItemValues.Rare;
-        i2.Weight = Item.GameItemWeights.Average;
+        i2.ItemValue = Item.GameItemValues.VeryGood;
+        i2.Weight = Item.GameItemWeights.Moderate;
         i2.Durability = 100;
         i2.MaxDurability = 100;
 
-        i2.NoiseOnUse = Loudness.Noisy;
+        i2.NoiseOnUse = Loudness.Medium;
 
         Item.WeaponProperties w2 = i2.CreateProperty<Item.WeaponProperties>();
         w2.AccuracyFar = 0;
@@ -72,8 +61,8 @@ public class ZafehouseScript_Item_Sengoku
         w2.DamageFar = 0;
         w2.DamageNear = 40;
         w2.DamageClose = 50;
-        w2.WieldRating = Item.WeaponProperties.WieldRatings.WieldFlexible;
-        w2.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        w2.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        w2.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         items.Add(i2);
 
@@ -82,8 +71,8 @@ public class ZafehouseScript_Item_Sengoku
         Item i3 = new Item("Kabuto", "Kabuto");
         i3.IsSpecial = true;
 
-        i3.ItemValue = Item.GameItemValues.Rare;
-        i3.Weight = Item.GameItemWeights.Average;
+        i3.ItemValue = Item.GameItemValues.VeryGood;
+        i3.Weight = Item.GameItemWeights.Moderate;
         i3.Durability = 100;
         i3.MaxDurability = 100;
         i3.WornOnBody = Item.BodyLocations.Head;

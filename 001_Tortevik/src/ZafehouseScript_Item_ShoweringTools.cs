@@ -10,9 +10,9 @@ public static void AddItemsToGame(ref Tortevik.ItemManager.ItemCollection items)
 		
 	Tortevik.ItemManager.Item item = new Tortevik.ItemManager.Item
         ("Bar of soap", "Bars of soap");
-	item.NoiseOnUse = Tortevik.MapManager.Loudness.Quiet;
-	item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Small;
-    item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Trivial;
+	item.NoiseOnUse = Tortevik.MapManager.Loudness.Low;
+	item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Low;
+    item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Negligible;
     item.Durability = 100;
     item.MaxDurability = 100;
     
@@ -21,12 +21,12 @@ public static void AddItemsToGame(ref Tortevik.ItemManager.ItemCollection items)
 
     
     item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential ,
-                                Tortevik.LocationManager.Location.Room.Purposes.Infrastructure,
+                                Tortevik.LocationManager.Location.Room.Purposes.Work,
                                 Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Common,
                                 1,1,
-                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Rare,
-                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Standard,
-                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Common);
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+                                Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 	
     items.Add(item);
 }

@@ -1,7 +1,6 @@
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 
 public class ZafehouseScript_Item_Sledgehammer
 {
@@ -9,11 +8,11 @@ public class ZafehouseScript_Item_Sledgehammer
     {
         Item sledgehammer = new Item(
             "Sledgehammer", "Sledgehammers");
-        sledgehammer.ItemValue = Item.GameItemValues.Rare;
+        sledgehammer.ItemValue = Item.GameItemValues.VeryGood;
         sledgehammer.Weight = Item.GameItemWeights.Heavy;
         sledgehammer.Durability = 500;
         sledgehammer.MaxDurability = 500;
-        sledgehammer.NoiseOnUse = Loudness.Screaming;
+        sledgehammer.NoiseOnUse = Loudness.High;
         Item.ToolProperties toolprops = sledgehammer.CreateProperty<Item.ToolProperties>();
         toolprops.DemolitionBonus = new VariableInteger(40, 50);
         Item.WeaponProperties weaponprops = sledgehammer.CreateProperty<Item.WeaponProperties>();
@@ -23,22 +22,22 @@ public class ZafehouseScript_Item_Sledgehammer
         weaponprops.DamageFar = 0;
         weaponprops.DamageNear = 75;
         weaponprops.DamageClose = 100;
-        weaponprops.WieldRating = Item.WeaponProperties.WieldRatings.Bladed;
-        weaponprops.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Bashing;
+        weaponprops.WieldRating = Item.WeaponProperties.WieldRatings.Hard;
+        weaponprops.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         sledgehammer.InternalTextureName = "item_sledgehammer.jpg";
 
         sledgehammer.AddNewDistributionRule(Location.ZoningTypes.Residential,
-            Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Unusual, 0, 1,
+            Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 0, 1,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
             Item.ItemDistributionRule.GameItemVisibilityWeight.High);
         sledgehammer.AddNewDistributionRule(Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Scarce, 1, 1,
+            Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 1, 1,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
             Item.ItemDistributionRule.GameItemVisibilityWeight.High);
         sledgehammer.AddNewDistributionRule(Location.ZoningTypes.Industrial,
-            Location.Room.Purposes.Manufacturing, Item.ItemDistributionRule.Rarity.Rare, 1, 1,
+            Location.Room.Purposes.Produce, Item.ItemDistributionRule.Rarity.Rare, 1, 1,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
             Item.ItemDistributionRule.GameItemVisibilityWeight.High);

@@ -1,17 +1,7 @@
 using Tortevik;
-using Tortevik.ActivityManager;
-using Tortevik.ConversationManager;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
-using Tortevik.InterfaceManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.Maths;
-using Tortevik.ProjectManager;
-using Tortevik.SurvivorManager;
-using Tortevik.Utilities;
-using Tortevik.WorldManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 
 public class ZafehouseScript_Item_Spanner
 {
@@ -22,7 +12,7 @@ public class ZafehouseScript_Item_Spanner
             "Spanners");
 
         mod_item.ItemValue = Item.GameItemValues.Low;
-        mod_item.Weight = Item.GameItemWeights.Low;
+        mod_item.Weight = Item.GameItemWeights.Light;
 
         //Set item durability and maximum durability with change level where 100 = 100%
         mod_item.Durability = 100;
@@ -41,12 +31,12 @@ public class ZafehouseScript_Item_Spanner
         weapon_props.DamageFar = 0;
         weapon_props.DamageNear = 10;
         weapon_props.DamageClose = 10;
-        weapon_props.WieldRating = Item.WeaponProperties.WieldRatings.OneHanded;
-        weapon_props.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        weapon_props.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
+        weapon_props.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         
         //Location
-        mod_item.AddNewDistributionRule(Location.ZoningTypes.OutDoor,
-            Location.Room.Purposes.Garage,
+        mod_item.AddNewDistributionRule(Location.ZoningTypes.Residential,
+            Location.Room.Purposes.Storage,
             Item.ItemDistributionRule.Rarity.Common,
             1,
             1,
@@ -55,7 +45,7 @@ public class ZafehouseScript_Item_Spanner
             Item.ItemDistributionRule.GameItemVisibilityWeight.High);
         
         mod_item.AddNewDistributionRule(Location.ZoningTypes.Residential,
-            Location.Room.Purposes.Garage,
+            Location.Room.Purposes.Storage,
             Item.ItemDistributionRule.Rarity.Uncommon,
             1,
             1,
@@ -64,7 +54,7 @@ public class ZafehouseScript_Item_Spanner
             Item.ItemDistributionRule.GameItemVisibilityWeight.High);
         
         mod_item.AddNewDistributionRule(Location.ZoningTypes.Residential,
-            Location.Room.Purposes.Carpark,
+            Location.Room.Purposes.None,
             Item.ItemDistributionRule.Rarity.Uncommon,
             1,
             1,

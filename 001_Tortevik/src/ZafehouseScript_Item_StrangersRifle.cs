@@ -1,12 +1,7 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.ClothingManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.PlayerCharacter;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
 
 public class ZafehouseScript_Item_StrangersRifle
 {
@@ -15,11 +10,11 @@ public class ZafehouseScript_Item_StrangersRifle
         Item item = new Item("High-powered rifle", "High-powered rifles");
         item.IsSpecial = true;
 
-        item.ItemValue = Item.GameItemValues.valuePriceless;
-        item.Weight = Item.GameItemWeights.weightHeavy;
+        item.ItemValue = Item.GameItemValues.Fantastic;
+        item.Weight = Item.GameItemWeights.Heavy;
         item.Durability = 100;
         item.MaxDurability = 100;
-        item.NoiseOnUse = Loudness.loudnessLoud;
+        item.NoiseOnUse = Loudness.High;
 
         // Weapon properties
         Item.WeaponProperties weaponProperties = item.CreateProperty<Item.WeaponProperties>();
@@ -36,11 +31,11 @@ public class ZafehouseScript_Item_StrangersRifle
 
         weaponProperties.MaxRounds = new VariableInteger(30, 30);
         weaponProperties.Rounds = 30;
-        weaponProperties.AmmunitionType = Item.WeaponProperties.AmmunitionTypes.Military;
-        weaponProperties.FiringMode = Item.WeaponProperties.FiringModes.energyCannon;
-        weaponProperties.Reliability = Item.WeaponProperties.ReliabilityRatings.Superb;
-        weaponProperties.ReloadSpeed = Item.WeaponProperties.ReloadSpeeds.Immediate;
-        weaponProperties.WieldRating = Item.WeaponProperties.WieldRatings.wieldSingleHanded;
+        weaponProperties.AmmunitionType = Item.WeaponProperties.AmmunitionTypes.Rifle;
+        weaponProperties.FiringMode = Item.WeaponProperties.FiringModes.SingleShot;
+        weaponProperties.Reliability = Item.WeaponProperties.ReliabilityRatings.Great;
+        weaponProperties.ReloadSpeed = Item.WeaponProperties.ReloadSpeeds.Fast;
+        weaponProperties.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         // Tool Properties
         Item.ToolProperties toolProperties = item.CreateProperty<Item.ToolProperties>();

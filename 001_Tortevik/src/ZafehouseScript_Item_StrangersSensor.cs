@@ -8,17 +8,17 @@ public class ZafehouseScript_Item_StrangersSensor
 		Items.Item tempItem = new Items.Item("Motion sensor", "Motion sensors");
 
 		tempItem.IsSpecial = true;
-		tempItem.ItemValue = Items.Item.GameItemValues.Amazing;
+		tempItem.ItemValue = Items.Item.GameItemValues.Fantastic;
 		tempItem.Weight = Items.Item.GameItemWeights.Heavy;
 		tempItem.Durability = 100;
 		tempItem.MaxDurability = 100;
 		tempItem.SpecialUse = "Spots all zombies around location. Works remotely.";
-		tempItem.NoiseOnUse = MapManager.Loudness.SpeakingLoudness;
+		tempItem.NoiseOnUse = MapManager.Loudness.Low;
 
 		var tool_properties = tempItem.CreateProperty<Items.Item.ToolProperties>();
 		tool_properties.SpotBonus = 80;
 
-		tempItem.CurrentVisibility = Items.Item.ItemDistributionRule.GameItemVisibility.Visible;
+		tempItem.CurrentVisibility = Items.Item.ItemDistributionRule.GameItemVisibility.Obvious;
 		items.Add(tempItem);
 	}
 }

@@ -16,8 +16,8 @@ public class ZafehouseScript_Item_Tools_Alcohol
 		Tortevik.ItemManager.Item.ItemDistributionRule dist = null;
 		dist = new Tortevik.ItemManager.Item.ItemDistributionRule(
 				Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Da_Club,
-				Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
 				Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare,
 				1, 1, vis);
 
@@ -33,10 +33,10 @@ public class ZafehouseScript_Item_Tools_Alcohol
 		item.SpecialUse = "Takes the edge off a hard day";
 		item.Durability = 10;
 		item.MaxDurability = 10;
-		item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Medium;
-		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Medium;
+		item.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Average;
+		item.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
 		//set up how often the item appears in different places
-		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Suburban, Tortevik.LocationManager.Location.Room.Purposes.Bedroom, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1,
+		item.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Sleep, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1,
 				Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
 					Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low,
 					Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);

@@ -2,15 +2,8 @@ using System.Collections.Generic;
 using System.Linq;
 
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 using System.Windows.Forms;
 
@@ -29,14 +22,14 @@ public class ZafehouseScript_Item_Tools_Chess
 
         var rules0 = new Item.ItemDistributionRule
             (
-            Location.ZoningTypes.Any,
-            Location.Room.PrivacyLevels.LockedUp,
-            Location.Room.Purposes.Recreation,
-            Item.ItemDistributionRule.Rarity.VeryCommon,
+            Location.ZoningTypes.All,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Social,
+            Item.ItemDistributionRule.Rarity.Common,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
             );
 
         rules.Add(rules0);
@@ -60,12 +53,12 @@ public class ZafehouseScript_Item_Tools_Chess
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Residential,
-            Location.Room.Purposes.Exterior,
+            Location.Room.Purposes.None,
             Item.ItemDistributionRule.Rarity.Common,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         items.Add(x);

@@ -30,8 +30,8 @@ using Tortevik;
          weaponp.DamageNear = 5;
          weaponp.DamageClose = 5;
 
-         weaponp.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHandedUnsusable;
-         weaponp.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+         weaponp.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+         weaponp.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
          properties.Add(weaponp);
          
 
@@ -39,24 +39,24 @@ using Tortevik;
          newItem.InternalTextureName = "item_flashlight.jpg";
          newItem.Durability = 10;
          newItem.MaxDurability = 20;
-         newItem.ItemValue = ItemManager.Item.GameItemValues.VeryValuable;
+         newItem.ItemValue = ItemManager.Item.GameItemValues.VeryGood;
          newItem.Weight = ItemManager.Item.GameItemWeights.Heavy;
-         newItem.NoiseOnUse = MapManager.Loudness.Quiet;
-         newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Suburb, Tortevik.LocationManager.Location.Room.Purposes.Industrial, 
+         newItem.NoiseOnUse = MapManager.Loudness.Low;
+         newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Produce, 
                     ItemManager.Item.ItemDistributionRule.Rarity.Common,
                     (int)1,  //min
                     (int)1, //max
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.FlippinAwesome,
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Common,
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.UncommonButNotRare);
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium);
 
-         newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Park, Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
+         newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Sleep,
                     ItemManager.Item.ItemDistributionRule.Rarity.Common,
                     (int)1,  //min
                     (int)1, //max
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.FlippinAwesome,
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Common,
-                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.UncommonButNotRare);
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+                    ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium);
 
          items.Add(newItem);
 

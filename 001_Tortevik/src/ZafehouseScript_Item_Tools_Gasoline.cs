@@ -1,14 +1,7 @@
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.ZombieManager;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.DataStructures;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.MapManager;
-using Tortevik.InterfaceManager;
-using Tortevik.AudioManager;
-using Tortevik.ScriptManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 // This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here
 
@@ -28,10 +21,10 @@ public class ZafehouseScript_Item_Tools_Gasoline
 		props.Add(tool);
 
 		Item.ItemDistributionRule.GameItemVisibilityWeight[] vizRatings = new Item.ItemDistributionRule.GameItemVisibilityWeight[] {
-			Item.ItemDistributionRule.GameItemVisibilityWeight.Rare, Item.ItemDistributionRule.GameItemVisibilityWeight.Absent, Item.ItemDistributionRule.GameItemVisibilityWeight.Common};
+			Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Item.ItemDistributionRule.GameItemVisibilityWeight.High};
 		
-		Item.ItemDistributionRule r = new Item.ItemDistributionRule(Location.ZoningTypes.ZoneHouse,
-			Location.Room.PrivacyLevels.Public, Location.Room.Purposes.Garage,	
+		Item.ItemDistributionRule r = new Item.ItemDistributionRule(Location.ZoningTypes.Residential,
+			Location.Room.PrivacyLevels.PublicRoom, Location.Room.Purposes.Storage,	
 			Item.ItemDistributionRule.Rarity.Common,
 			1, 1, vizRatings);
 		rules.Add(r);
@@ -46,23 +39,23 @@ public class ZafehouseScript_Item_Tools_Gasoline
 		
 		gasoline.Durability = 10;
 		gasoline.MaxDurability = 10;
-		gasoline.ItemValue = Item.GameItemValues.Expensive;
+		gasoline.ItemValue = Item.GameItemValues.VeryGood;
 		gasoline.Weight = Item.GameItemWeights.Heavy;
 
 
-		gasoline.AddNewDistributionRule(Location.ZoningTypes.ZoneIndustrial,
-				Location.Room.Purposes.Workshop,
+		gasoline.AddNewDistributionRule(Location.ZoningTypes.Industrial,
+				Location.Room.Purposes.Work,
 				Item.ItemDistributionRule.Rarity.Uncommon, 1, 3,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon);
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Never,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
-		gasoline.AddNewDistributionRule(Location.ZoningTypes.ZoneLight,
+		gasoline.AddNewDistributionRule(Location.ZoningTypes.Industrial,
 				Location.Room.Purposes.Storage,
 				Item.ItemDistributionRule.Rarity.Rare, 0, 1,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Common,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.Absent,
-				Item.ItemDistributionRule.GameItemVisibilityWeight.VeryCommon);
+				Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.Never,
+				Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		items.Add(gasoline);
 

@@ -1,18 +1,7 @@
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.ActivityManager;
-using Tortevik.ConversationManager;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
-using Tortevik.InterfaceManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.Maths;
-using Tortevik.ProjectManager;
-using Tortevik.SurvivorManager;
-using Tortevik.Utilities;
-using Tortevik.WorldManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Item_Tools_Playingcards
 {
@@ -35,9 +24,9 @@ public class ZafehouseScript_Item_Tools_Playingcards
     
         // Room Accommodation
         ra_office = new Item.ItemDistributionRule(
-            Location.ZoningTypes.Multiple, 
-            Location.Room.PrivacyLevels.Public, 
-            Location.Room.Purposes.Office, 
+            Location.ZoningTypes.All, 
+            Location.Room.PrivacyLevels.PublicRoom, 
+            Location.Room.Purposes.Work, 
             Item.ItemDistributionRule.Rarity.Uncommon, 
             1, 
             1, 
@@ -58,11 +47,11 @@ public class ZafehouseScript_Item_Tools_Playingcards
         mod_item.Durability = 10;
         mod_item.MaxDurability = 10;
         mod_item.ItemValue = Item.GameItemValues.Low;
-        mod_item.Weight = Item.GameItemWeights.VeryLow;
+        mod_item.Weight = Item.GameItemWeights.VeryLight;
 
         //Location
-        mod_item.AddNewDistributionRule(Location.ZoningTypes.Retail,
-            Location.Room.Purposes.Cafe,
+        mod_item.AddNewDistributionRule(Location.ZoningTypes.Commercial,
+            Location.Room.Purposes.Eat,
             Item.ItemDistributionRule.Rarity.Uncommon,
             1,
             1,

@@ -1,8 +1,6 @@
 using System.Collections.Generic;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Item_Tools_Scope
 {
@@ -19,9 +17,9 @@ public class ZafehouseScript_Item_Tools_Scope
         // Scope
         scope.Durability = 2;
         scope.MaxDurability = 2;
-        scope.ItemValue = Item.GameItemValues.Valuable;
+        scope.ItemValue = Item.GameItemValues.Good;
         scope.Weight = Item.GameItemWeights.Light;
-        scope.AddNewDistributionRule(Location.ZoningTypes.Rural,
+        scope.AddNewDistributionRule(Location.ZoningTypes.Residential,
             Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Rare, 2, 2,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
             Item.ItemDistributionRule.GameItemVisibilityWeight.Low,

@@ -1,18 +1,7 @@
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.Item;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.LocationManager.Location;
-using Tortevik.WeatherManager.Weather;
-using Tortevik.UserInterface;
-using Tortevik.EventManager;
-using Tortevik.ZedManager.Zombie;
-using Tortevik.SurvivorManager.Survivor;
-using Tortevik.DiaryManager;
-using Tortevik.ExceptionManager;
-using Tortevik.GameManager;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// Add your items to the game here.
@@ -40,13 +29,13 @@ public class ZafehouseScript_Item_Tools_Scrap
         Item i = new Item("Scrap", "Pieces of scrap", properties, distribution_rules);
 
         i.SpecialUse = "Used in modifying and trap-making";
-        i.ItemValue = Item.GameItemValues.Useful;
-        i.Weight = Item.GameItemWeights.Average;
+        i.ItemValue = Item.GameItemValues.Average;
+        i.Weight = Item.GameItemWeights.Moderate;
 
-        i.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Mundane, 2, 8, Item.ItemDistributionRule.GameItemVisibilityWeight.None, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Mundane, 15, 25, Item.ItemDistributionRule.GameItemVisibilityWeight.None, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Bedroom, Item.ItemDistributionRule.Rarity.Mundane, 15, 25, Item.ItemDistributionRule.GameItemVisibilityWeight.None, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Vehicle, Item.ItemDistributionRule.Rarity.Mundane, 25, 50, Item.ItemDistributionRule.GameItemVisibilityWeight.None, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        i.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Common, 2, 8, Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Common, 15, 25, Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Common, 15, 25, Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        i.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 25, 50, Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
         items.Add(i);
     }

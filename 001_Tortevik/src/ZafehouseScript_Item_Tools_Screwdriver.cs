@@ -1,7 +1,7 @@
 using System.Collections.Generic;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 using ToolProperties = Tortevik.ItemManager.Item.ToolProperties;
 using WeaponProperties = Tortevik.ItemManager.Item.WeaponProperties;
 
@@ -25,22 +25,22 @@ public class ZafehouseScript_Item_Tools_Screwdriver
         weaponProperties.DamageFar = 0;
         weaponProperties.DamageNear = 5;
         weaponProperties.DamageClose = 5;
-		weaponProperties.WieldRating = WeaponProperties.WieldRatings.OneHand;
+		weaponProperties.WieldRating = WeaponProperties.WieldRatings.Easy;
 		itemProperties.Add(weaponProperties);
 		
-        weaponProperties.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Pierce;
+        weaponProperties.MeleeDamageType = WeaponProperties.MeleeDamageTypes.Piercing;
 
 	
 		Item screwdriver = new Item("Screwdriver", "Screwdrivers", itemProperties, itemDistributionRules);
 		screwdriver.Durability = 20;
 		screwdriver.MaxDurability = 20;
-		screwdriver.ItemValue = Item.GameItemValues.Medium;
+		screwdriver.ItemValue = Item.GameItemValues.Average;
 		screwdriver.Weight = Item.GameItemWeights.Light;
 		screwdriver.NoiseOnUse = Loudness.None;
 
-        screwdriver.AddNewDistributionRule(Location.ZoningTypes.ResOrLight, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
-        screwdriver.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.BathToilet, Item.ItemDistributionRule.Rarity.UncommonLow, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
-        screwdriver.AddNewDistributionRule(Location.ZoningTypes.Employment, Location.Room.Purposes.Toolshed, Item.ItemDistributionRule.Rarity.UncommonLow, 2, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.MostlyVisible, Item.ItemDistributionRule.GameItemVisibilityWeight.NearlyHidden);
+        screwdriver.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        screwdriver.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Hygiene, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        screwdriver.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 2, 2, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
 			
 		items.Add(screwdriver);
     }

@@ -1,15 +1,8 @@
 using System.Collections.Generic;
 
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 using System.Windows.Forms;
 
@@ -45,35 +38,35 @@ public class ZafehouseScript_Item_Tools_Spotting
 
         x.AddNewDistributionRule
         (
-            Location.ZoningTypes.Rural,
-            Location.Room.Purposes.Misc,
+            Location.ZoningTypes.Residential,
+            Location.Room.Purposes.None,
             Item.ItemDistributionRule.Rarity.Rare,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Commercial,
-            Location.Room.Purposes.Misc,
+            Location.Room.Purposes.None,
             Item.ItemDistributionRule.Rarity.Common,
             1, 2,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         x.AddNewDistributionRule
         (
             Location.ZoningTypes.Residential,
-            Location.Room.Purposes.Exterior,
-            Item.ItemDistributionRule.Rarity.Medium,
+            Location.Room.Purposes.None,
+            Item.ItemDistributionRule.Rarity.Uncommon,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Easy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryEasy,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHard
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.High,
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
         );
 
         items.Add(x);

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.Effects;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 using Tortevik;
 
 public class ZafehouseScript_Item_Tools_Stereo
@@ -14,10 +13,10 @@ public class ZafehouseScript_Item_Tools_Stereo
         Item.ToolProperties toolProp = new Item.ToolProperties();
         stereoProps.Add(toolProp);
         
-        Item.ItemDistributionRule.GameItemVisibilityWeight[] stereoVis = new Item.ItemDistributionRule.GameItemVisibilityWeight[] { Item.ItemDistributionRule.GameItemVisibilityWeight.Invisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Display };
+        Item.ItemDistributionRule.GameItemVisibilityWeight[] stereoVis = new Item.ItemDistributionRule.GameItemVisibilityWeight[] { Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High };
         Item.ItemDistributionRule stereoRule = null;
         
-        stereoRule = new Item.ItemDistributionRule(Location.ZoningTypes.Other, Location.Room.PrivacyLevels.Any, Location.Room.Purposes.Residential, Item.ItemDistributionRule.Rarity.Common, 1, 1, stereoVis);
+        stereoRule = new Item.ItemDistributionRule(Location.ZoningTypes.All, Location.Room.PrivacyLevels.All, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Common, 1, 1, stereoVis);
         
         stereoRules.Add(stereoRule);
         Item stereo = new Item("Stereo", "Stereos", stereoProps, stereoRules);
@@ -25,10 +24,10 @@ public class ZafehouseScript_Item_Tools_Stereo
         stereo.SpecialUse = "Play music to attract zombies";
         stereo.Durability = 10;
         stereo.MaxDurability = 10;
-        stereo.ItemValue = Item.GameItemValues.HighValue;
-        stereo.Weight = Item.GameItemWeights.Medium;
-        stereo.AddNewDistributionRule(Location.ZoningTypes.BasicCommercial, Location.Room.Purposes.Electrical, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden);
-        stereo.AddNewDistributionRule(Location.ZoningTypes.BasicResidential, Location.Room.Purposes.Residential, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden);
+        stereo.ItemValue = Item.GameItemValues.VeryGood;
+        stereo.Weight = Item.GameItemWeights.Moderate;
+        stereo.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.Work, Item.ItemDistributionRule.Rarity.Rare, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        stereo.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Sleep, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
         items.Add(stereo);
     }
 }

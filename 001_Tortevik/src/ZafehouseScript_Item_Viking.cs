@@ -4,11 +4,11 @@ public class ZafehouseScript_Item_Viking {
     Tortevik.ItemManager.Item broad_axe =
       new Tortevik.ItemManager.Item("Broad axe", "broad axes");
     broad_axe.IsSpecial = true;
-    broad_axe.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Uncommon;
-    broad_axe.Weight = Tortevik.ItemManager.Item.GameItemWeights.Medium;
+    broad_axe.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Good;
+    broad_axe.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
     broad_axe.Durability = 100;
     broad_axe.MaxDurability = 100;
-    broad_axe.NoiseOnUse = Tortevik.MapManager.Loudness.Loud;
+    broad_axe.NoiseOnUse = Tortevik.MapManager.Loudness.High;
 
     Tortevik.ItemManager.Item.WeaponProperties weapon_properties =
       broad_axe.CreateProperty<Tortevik.ItemManager.Item.WeaponProperties>();
@@ -18,7 +18,7 @@ public class ZafehouseScript_Item_Viking {
     weapon_properties.DamageFar    = 0;
     weapon_properties.DamageNear   = 70;
     weapon_properties.DamageClose  = 90;
-    weapon_properties.WieldRating  = global::Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.TwoOnly;
+    weapon_properties.WieldRating  = global::Tortevik.ItemManager.Item.WeaponProperties.WieldRatings.Hard;
     weapon_properties.MeleeDamageType = global::Tortevik.ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slashing;
     items.Add(broad_axe);
 
@@ -26,11 +26,11 @@ public class ZafehouseScript_Item_Viking {
     Tortevik.ItemManager.Item round_shield =
       new Tortevik.ItemManager.Item("Round shield", "Round shields");
     round_shield.IsSpecial = true;
-    round_shield.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Uncommon;
-    round_shield.Weight = Tortevik.ItemManager.Item.GameItemWeights.Medium;
+    round_shield.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Good;
+    round_shield.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
     round_shield.Durability = 100;
     round_shield.MaxDurability = 100;
-    round_shield.WornOnBody = Tortevik.ItemManager.Item.BodyLocations.LeftHand;
+    round_shield.WornOnBody = Tortevik.ItemManager.Item.BodyLocations.Arms;
     round_shield.SpecialUse = "A large protective barrier designed to deflect melee blows and control crowds.";
 
     Tortevik.ItemManager.Item.ToolProperties shield_properties =
@@ -44,11 +44,11 @@ public class ZafehouseScript_Item_Viking {
     Tortevik.ItemManager.Item gambeson =
       new Tortevik.ItemManager.Item("Gambeson", "Gambesons");
     gambeson.IsSpecial = true;
-    gambeson.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Uncommon;
-    gambeson.Weight = Tortevik.ItemManager.Item.GameItemWeights.Medium;
+    gambeson.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Good;
+    gambeson.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
     gambeson.Durability = 100;
     gambeson.MaxDurability = 100;
-    gambeson.WornOnBody = Tortevik.ItemManager.Item.BodyLocations.Torso;
+    gambeson.WornOnBody = Tortevik.ItemManager.Item.BodyLocations.Chest;
     gambeson.SpecialUse = "Provides heavy protection from projectile and melee attacks.";
 
     Tortevik.ItemManager.Item.ToolProperties gambeson_properties =

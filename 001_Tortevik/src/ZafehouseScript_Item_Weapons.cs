@@ -1,9 +1,7 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.CharacterManager;
-using Tortevik.Maths;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
 public class ZafehouseScript_Item_Weapons
 {
 	public static void AddItemsToGame(ref ItemManager.ItemCollection items)
@@ -15,7 +13,7 @@ public class ZafehouseScript_Item_Weapons
 		//BASEBALL BAT
 		Item baseballBat = new Item("Baseball bat", "Baseball bats");
 		baseballBat.ItemValue = Item.GameItemValues.Low;
-        baseballBat.Weight = Item.GameItemWeights.Medium;
+        baseballBat.Weight = Item.GameItemWeights.Moderate;
         baseballBat.Durability = 100;
         baseballBat.MaxDurability = 100;
         baseballBat.NoiseOnUse = Loudness.Medium;
@@ -27,20 +25,20 @@ public class ZafehouseScript_Item_Weapons
         baseballBatProperties.DamageFar = 0;
         baseballBatProperties.DamageNear = 30;
         baseballBatProperties.DamageClose = 30;
-        baseballBatProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		baseballBatProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        baseballBatProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		baseballBatProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
-		baseballBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        baseballBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.AssemblyWildernessArea, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        baseballBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        baseballBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 2, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		baseballBat.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        baseballBat.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        baseballBat.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        baseballBat.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 2, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(baseballBat);
 		
 		//POOL CUE
 		Item poolCue = new Item("Pool cue", "Pool cues");
 		poolCue.ItemValue = Item.GameItemValues.Low;
-        poolCue.Weight = Item.GameItemWeights.Medium;
+        poolCue.Weight = Item.GameItemWeights.Moderate;
         poolCue.Durability = 100;
         poolCue.MaxDurability = 100;
         poolCue.NoiseOnUse = Loudness.Medium;
@@ -52,15 +50,15 @@ public class ZafehouseScript_Item_Weapons
         poolCueProperties.DamageFar = 0;
         poolCueProperties.DamageNear = 10;
         poolCueProperties.DamageClose = 20;
-        poolCueProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		poolCueProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        poolCueProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		poolCueProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
 		items.Add(poolCue);
 		
 		//CRICKET BAT
 		Item cricketBat = new Item("Cricket bat", "Cricket bats");
 		cricketBat.ItemValue = Item.GameItemValues.Low;
-        cricketBat.Weight = Item.GameItemWeights.Medium;
+        cricketBat.Weight = Item.GameItemWeights.Moderate;
         cricketBat.Durability = 100;
         cricketBat.MaxDurability = 100;
         cricketBat.NoiseOnUse = Loudness.Medium;
@@ -72,19 +70,19 @@ public class ZafehouseScript_Item_Weapons
         cricketBatProperties.DamageFar = 0;
         cricketBatProperties.DamageNear = 40;
         cricketBatProperties.DamageClose = 40;
-        cricketBatProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
-		cricketBatProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        cricketBatProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
+		cricketBatProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
-		cricketBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        cricketBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        cricketBat.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 2, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		cricketBat.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        cricketBat.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        cricketBat.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 2, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 		items.Add(cricketBat);
 		
 		//MACHETE
 		Item machete = new Item("Machete", "Machetes");
-		machete.ItemValue = Item.GameItemValues.Medium;
-        machete.Weight = Item.GameItemWeights.Medium;
+		machete.ItemValue = Item.GameItemValues.Average;
+        machete.Weight = Item.GameItemWeights.Moderate;
         machete.Durability = 100;
         machete.MaxDurability = 100;
         machete.NoiseOnUse = Loudness.Medium;
@@ -97,18 +95,18 @@ public class ZafehouseScript_Item_Weapons
         macheteProperties.DamageFar = 0;
         macheteProperties.DamageNear = 50;
         macheteProperties.DamageClose = 50;
-        macheteProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		macheteProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Sharp;
+        macheteProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		macheteProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slashing;
 		
-		machete.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        machete.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		machete.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        machete.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(machete);
 
 		//GOLF CLUB
 		Item golfClub = new Item("Golf club", "Golf clubs");
 		golfClub.ItemValue = Item.GameItemValues.Low;
-        golfClub.Weight = Item.GameItemWeights.Medium;
+        golfClub.Weight = Item.GameItemWeights.Moderate;
         golfClub.Durability = 100;
         golfClub.MaxDurability = 100;
         golfClub.NoiseOnUse = Loudness.Medium;
@@ -120,18 +118,18 @@ public class ZafehouseScript_Item_Weapons
         golfClubProperties.DamageFar = 0;
         golfClubProperties.DamageNear = 20;
         golfClubProperties.DamageClose = 20;
-        golfClubProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		golfClubProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        golfClubProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		golfClubProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
-		golfClub.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        golfClub.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		golfClub.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        golfClub.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(golfClub);
 
 		//BRASS KNUCKLES
 		Item brassKnuckles = new Item("Pair of brass knuckles", "Pairs of brass knuckles");
 		brassKnuckles.ItemValue = Item.GameItemValues.Low;
-        brassKnuckles.Weight = Item.GameItemWeights.Low;
+        brassKnuckles.Weight = Item.GameItemWeights.Light;
         brassKnuckles.Durability = 100;
         brassKnuckles.MaxDurability = 100;
         brassKnuckles.NoiseOnUse = Loudness.Medium;
@@ -143,18 +141,18 @@ public class ZafehouseScript_Item_Weapons
         brassKnucklesProperties.DamageFar = 0;
         brassKnucklesProperties.DamageNear = 10;
         brassKnucklesProperties.DamageClose = 10;
-        brassKnucklesProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		brassKnucklesProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        brassKnucklesProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		brassKnucklesProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
-		brassKnuckles.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        brassKnuckles.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		brassKnuckles.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        brassKnuckles.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(brassKnuckles);
 		
 		//SWITCHBLADE
 		Item switchblade = new Item("Switchblade", "Switchblades");
 		switchblade.ItemValue = Item.GameItemValues.Low;
-        switchblade.Weight = Item.GameItemWeights.Low;
+        switchblade.Weight = Item.GameItemWeights.Light;
         switchblade.Durability = 100;
         switchblade.MaxDurability = 100;
         switchblade.NoiseOnUse = Loudness.Medium;
@@ -166,10 +164,10 @@ public class ZafehouseScript_Item_Weapons
         switchbladeProperties.DamageFar = 0;
         switchbladeProperties.DamageNear = 15;
         switchbladeProperties.DamageClose = 15;
-        switchbladeProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		switchbladeProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Sharp;
+        switchbladeProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		switchbladeProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Slashing;
 		
-		switchblade.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
+		switchblade.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(switchblade);
 		
@@ -179,11 +177,11 @@ public class ZafehouseScript_Item_Weapons
 		
 		//HANDGUN
 		Item handgun = new Item("Handgun", "Handguns");
-		handgun.ItemValue = Item.GameItemValues.Medium;
-        handgun.Weight = Item.GameItemWeights.Medium;
+		handgun.ItemValue = Item.GameItemValues.Average;
+        handgun.Weight = Item.GameItemWeights.Moderate;
         handgun.Durability = 100;
         handgun.MaxDurability = 100;
-        handgun.NoiseOnUse = Loudness.Deafening;
+        handgun.NoiseOnUse = Loudness.VeryHigh;
 		handgun.InternalTextureName = "item_handgun.jpg";
 			
 		ItemManager.Item.WeaponProperties handgunProperties = handgun.CreateProperty<ItemManager.Item.WeaponProperties>();
@@ -195,26 +193,26 @@ public class ZafehouseScript_Item_Weapons
         handgunProperties.DamageClose = 50;
         handgunProperties.MaxRounds = new ItemManager.VariableInteger(7, 15);
         handgunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Pistol;
-        handgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoSingleShot;
-        handgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
+        handgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleShot;
+        handgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
         handgunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Slow;
-        handgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        handgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 		
-		handgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.VeryCommon, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        handgun.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+		handgun.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Common, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        handgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 
 		items.Add(handgun);
 		
 		//SUPPRESSED HANDGUN
 		Item silencedHandgun = new Item("Silenced handgun", "Silenced handguns");
-		silencedHandgun.ItemValue = Item.GameItemValues.Medium;
-        silencedHandgun.Weight = Item.GameItemWeights.Medium;
+		silencedHandgun.ItemValue = Item.GameItemValues.Average;
+        silencedHandgun.Weight = Item.GameItemWeights.Moderate;
         silencedHandgun.Durability = 100;
         silencedHandgun.MaxDurability = 100;
         silencedHandgun.NoiseOnUse = Loudness.Medium;
@@ -230,13 +228,13 @@ public class ZafehouseScript_Item_Weapons
         silencedHandgunProperties.DamageClose = 30;
         silencedHandgunProperties.MaxRounds = new ItemManager.VariableInteger(7, 15);
         silencedHandgunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Pistol;
-        silencedHandgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoSingleShot;
-        silencedHandgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
+        silencedHandgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleShot;
+        silencedHandgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
         silencedHandgunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Slow;
-        silencedHandgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        silencedHandgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 
-		silencedHandgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        silencedHandgun.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.VeryCommon, 0, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		silencedHandgun.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        silencedHandgun.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Common, 0, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(silencedHandgun);
 		
@@ -246,8 +244,8 @@ public class ZafehouseScript_Item_Weapons
 		
 		//CROSSBOW
 		Item crossbow = new Item("Crossbow", "Crossbows");
-		crossbow.ItemValue = Item.GameItemValues.Medium;
-        crossbow.Weight = Item.GameItemWeights.High;
+		crossbow.ItemValue = Item.GameItemValues.Average;
+        crossbow.Weight = Item.GameItemWeights.Heavy;
         crossbow.Durability = 100;
         crossbow.MaxDurability = 100;
         crossbow.NoiseOnUse = Loudness.Medium;
@@ -262,29 +260,29 @@ public class ZafehouseScript_Item_Weapons
         crossbowProperties.DamageNear = 80;
         crossbowProperties.DamageClose = 75;
         crossbowProperties.MaxRounds = new ItemManager.VariableInteger(1, 3);
-        crossbowProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Arrow;
-        crossbowProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoSingleShot;
-        crossbowProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
+        crossbowProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Crossbow;
+        crossbowProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleShot;
+        crossbowProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
         crossbowProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Fast;
-        crossbowProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
+        crossbowProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
 
-		crossbow.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoor, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.RepairFacility, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        crossbow.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+		crossbow.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.Work, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        crossbow.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 		
 		items.Add(crossbow);
 
 		//SHOTGUN
 		Item shotgun = new Item("Shotgun", "Shotguns");
-		shotgun.ItemValue = Item.GameItemValues.Medium;
-        shotgun.Weight = Item.GameItemWeights.High;
+		shotgun.ItemValue = Item.GameItemValues.Average;
+        shotgun.Weight = Item.GameItemWeights.Heavy;
         shotgun.Durability = 100;
         shotgun.MaxDurability = 100;
-        shotgun.NoiseOnUse = Loudness.Sharp;
+        shotgun.NoiseOnUse = Loudness.VeryHigh;
 		shotgun.InternalTextureName = "item_shotgun.jpg";
         
 		ItemManager.Item.WeaponProperties shotgunProperties = shotgun.CreateProperty<ItemManager.Item.WeaponProperties>();
@@ -296,29 +294,29 @@ public class ZafehouseScript_Item_Weapons
         shotgunProperties.DamageNear = 100;
         shotgunProperties.DamageClose = 100;
         shotgunProperties.MaxRounds = new ItemManager.VariableInteger(5, 12);
-        shotgunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Shell;
-        shotgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoSingleShot;
-        shotgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
-        shotgunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Medium;
-        shotgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        shotgunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Shotgun;
+        shotgunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleShot;
+        shotgunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
+        shotgunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Average;
+        shotgunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 		shotgunProperties.MaxTargets = 3;
 		
-		shotgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        shotgun.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.VeryRare, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        shotgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        shotgun.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        shotgun.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        shotgun.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+		shotgun.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        shotgun.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        shotgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        shotgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        shotgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        shotgun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 
 		items.Add(shotgun);
 
 		//BOLT ACTION RIFLE
 		Item boltActionRifle = new Item("Bolt action rifle", "Bolt action rifles");
-		boltActionRifle.ItemValue = Item.GameItemValues.Medium;
-        boltActionRifle.Weight = Item.GameItemWeights.High;
+		boltActionRifle.ItemValue = Item.GameItemValues.Average;
+        boltActionRifle.Weight = Item.GameItemWeights.Heavy;
         boltActionRifle.Durability = 100;
         boltActionRifle.MaxDurability = 100;
-        boltActionRifle.NoiseOnUse = Loudness.Sharp;
+        boltActionRifle.NoiseOnUse = Loudness.VeryHigh;
 		boltActionRifle.InternalTextureName = "item_boltactionrifle.jpg";
         
 		ItemManager.Item.WeaponProperties boltActionRifleProperties = boltActionRifle.CreateProperty<ItemManager.Item.WeaponProperties>();
@@ -331,28 +329,28 @@ public class ZafehouseScript_Item_Weapons
         boltActionRifleProperties.DamageClose = 50;
         boltActionRifleProperties.MaxRounds = new ItemManager.VariableInteger(5, 12);
         boltActionRifleProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Rifle;
-        boltActionRifleProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoSingleShot;
-        boltActionRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
-        boltActionRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Medium;
-        boltActionRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        boltActionRifleProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleShot;
+        boltActionRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
+        boltActionRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Average;
+        boltActionRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 
-		boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.VeryCommon, 1, 10, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);        
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+		boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 0, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low);
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Common, 1, 10, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);        
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        boltActionRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 
 		items.Add(boltActionRifle);
 
 		//SEMI-AUTO RIFLE
 		Item semiAutoRifle = new Item("Semi-automatic rifle", "Semi-automatic rifles");
-		semiAutoRifle.ItemValue = Item.GameItemValues.MediumHigh;
-        semiAutoRifle.Weight = Item.GameItemWeights.VeryHigh;
+		semiAutoRifle.ItemValue = Item.GameItemValues.Good;
+        semiAutoRifle.Weight = Item.GameItemWeights.VeryHeavy;
         semiAutoRifle.Durability = 100;
         semiAutoRifle.MaxDurability = 100;
-        semiAutoRifle.NoiseOnUse = Loudness.Sharp;
+        semiAutoRifle.NoiseOnUse = Loudness.VeryHigh;
         
 		ItemManager.Item.WeaponProperties semiAutoRifleProperties = semiAutoRifle.CreateProperty<ItemManager.Item.WeaponProperties>();
         semiAutoRifleProperties.AccuracyFar = 80;
@@ -364,26 +362,26 @@ public class ZafehouseScript_Item_Weapons
         semiAutoRifleProperties.DamageClose = 80;
         semiAutoRifleProperties.MaxRounds = new ItemManager.VariableInteger(30, 45);
         semiAutoRifleProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Rifle;
-        semiAutoRifleProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAuto;
-        semiAutoRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
-        semiAutoRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Medium;
-        semiAutoRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        semiAutoRifleProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleAuto;
+        semiAutoRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
+        semiAutoRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Average;
+        semiAutoRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 
-        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);        
-        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);        
+        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        semiAutoRifle.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 		
 		items.Add(semiAutoRifle);
 
 		//AUTO RIFLE
 		Item autoRifle = new Item("Automatic rifle", "Automatic rifles");
-		autoRifle.ItemValue = Item.GameItemValues.High;
-        autoRifle.Weight = Item.GameItemWeights.VeryHigh;
+		autoRifle.ItemValue = Item.GameItemValues.VeryGood;
+        autoRifle.Weight = Item.GameItemWeights.VeryHeavy;
         autoRifle.Durability = 100;
         autoRifle.MaxDurability = 100;
-        autoRifle.NoiseOnUse = Loudness.Sharp;
+        autoRifle.NoiseOnUse = Loudness.VeryHigh;
 		autoRifle.InternalTextureName = "item_autorifle.jpg";
         
 		ItemManager.Item.WeaponProperties autoRifleProperties = autoRifle.CreateProperty<ItemManager.Item.WeaponProperties>();
@@ -398,11 +396,11 @@ public class ZafehouseScript_Item_Weapons
         autoRifleProperties.MaxRounds = new ItemManager.VariableInteger(30, 45);
         autoRifleProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Rifle;
         autoRifleProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.Auto;
-        autoRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
-        autoRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Medium;
-        autoRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        autoRifleProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
+        autoRifleProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Average;
+        autoRifleProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 
-        autoRifle.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);        
+        autoRifle.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 3, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);        
 		
 		items.Add(autoRifle);
 
@@ -413,11 +411,11 @@ public class ZafehouseScript_Item_Weapons
 		//MACHINE GUN
 		Item machineGun = new Item("Machine gun", "Machine guns");
 		machineGun.IsSpecial = true;
-		machineGun.ItemValue = Item.GameItemValues.High;
-        machineGun.Weight = Item.GameItemWeights.VeryHigh;
+		machineGun.ItemValue = Item.GameItemValues.VeryGood;
+        machineGun.Weight = Item.GameItemWeights.VeryHeavy;
         machineGun.Durability = 100;
         machineGun.MaxDurability = 100;
-        machineGun.NoiseOnUse = Loudness.Sharp;
+        machineGun.NoiseOnUse = Loudness.VeryHigh;
         
 		ItemManager.Item.WeaponProperties machineGunProperties = machineGun.CreateProperty<ItemManager.Item.WeaponProperties>();
         machineGunProperties.AccuracyFar = 50;
@@ -430,21 +428,21 @@ public class ZafehouseScript_Item_Weapons
         machineGunProperties.MaxTargets = 6;
         machineGunProperties.MaxRounds = new ItemManager.VariableInteger(100, 150);
         machineGunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Rifle;
-        machineGunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoThreeShotBurst;
-        machineGunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.VeryReliable;
+        machineGunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleThreeRoundAuto;
+        machineGunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Great;
         machineGunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Fast;
-        machineGunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.TwoHand;
+        machineGunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Hard;
 		
 		items.Add(machineGun);
 		
 		
 		//SUBMACHINE GUN
 		Item submachineGun = new Item("Submachine gun", "Submachine guns");
-		submachineGun.ItemValue = Item.GameItemValues.MediumHigh;
-        submachineGun.Weight = Item.GameItemWeights.Medium;
+		submachineGun.ItemValue = Item.GameItemValues.Good;
+        submachineGun.Weight = Item.GameItemWeights.Moderate;
         submachineGun.Durability = 100;
         submachineGun.MaxDurability = 100;
-        submachineGun.NoiseOnUse = Loudness.Deafening;
+        submachineGun.NoiseOnUse = Loudness.VeryHigh;
         
 		ItemManager.Item.WeaponProperties submachineGunProperties = submachineGun.CreateProperty<ItemManager.Item.WeaponProperties>();
         submachineGunProperties.AccuracyFar = 5;
@@ -457,18 +455,18 @@ public class ZafehouseScript_Item_Weapons
         submachineGunProperties.MaxTargets = 6;
         submachineGunProperties.MaxRounds = new ItemManager.VariableInteger(30, 45);
         submachineGunProperties.AmmunitionType = ItemManager.Item.WeaponProperties.AmmunitionTypes.Pistol;
-        submachineGunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SemiAutoThreeShotBurst;
-        submachineGunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Reliable;
-        submachineGunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Medium;
-        submachineGunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
+        submachineGunProperties.FiringMode = ItemManager.Item.WeaponProperties.FiringModes.SingleThreeRoundAuto;
+        submachineGunProperties.Reliability = ItemManager.Item.WeaponProperties.ReliabilityRatings.Good;
+        submachineGunProperties.ReloadSpeed = ItemManager.Item.WeaponProperties.ReloadSpeeds.Average;
+        submachineGunProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
 		submachineGunProperties.IsSMG = true;
 		
-		submachineGun.AddNewDistributionRule(Location.ZoningTypes.ResidentialCampus, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.VeryHigh, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        submachineGun.AddNewDistributionRule(Location.ZoningTypes.Business, Location.Room.Purposes.Road, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Guaranteed);
-        submachineGun.AddNewDistributionRule(Location.ZoningTypes.ResidentialRuralPolice, Location.Room.Purposes.PoliceStation);
-        submachineGun.AddNewDistributionRule(Location.ZoningTypes.ResidentialOutdoorPolice, Location.Room.Purposes.Police);
-        submachineGun.AddNewDistributionRule(Location.ZoningTypes.UrbanizedCampusPolice, Location.Room.Purposes.Police);
-        submachineGun.AddNewDistributionRule(Location.ZoningTypes.BusinessPolice, Location.Room.Purposes.Police);
+		submachineGun.AddNewDistributionRule(Location.ZoningTypes.CivicEducation, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        submachineGun.AddNewDistributionRule(Location.ZoningTypes.Commercial, Location.Room.Purposes.None, ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 5, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Low, ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+        submachineGun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        submachineGun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        submachineGun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
+        submachineGun.AddNewDistributionRule(Location.ZoningTypes.GovernmentalLaw, Location.Room.Purposes.Work);
 
 		items.Add(submachineGun);
 		
@@ -479,7 +477,7 @@ public class ZafehouseScript_Item_Weapons
 		//PISTOL BUTT
 		Item pistolButt = new Item("Pistol butt", "Pistol butts");
 		pistolButt.ItemValue = Item.GameItemValues.Low;
-        pistolButt.Weight = Item.GameItemWeights.Medium;
+        pistolButt.Weight = Item.GameItemWeights.Moderate;
         pistolButt.Durability = 100;
         pistolButt.MaxDurability = 100;
         pistolButt.Temporary = true;
@@ -492,15 +490,15 @@ public class ZafehouseScript_Item_Weapons
         pistolButtProperties.DamageFar = 0;
         pistolButtProperties.DamageNear = 10;
         pistolButtProperties.DamageClose = 10;
-        pistolButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneHand;
-		pistolButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        pistolButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Easy;
+		pistolButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
 		items.Add(pistolButt);
 		
 		//RIFLE BUTT
 		Item rifleButt = new Item("Rifle butt", "Rifle butts");
 		rifleButt.ItemValue = Item.GameItemValues.Low;
-        rifleButt.Weight = Item.GameItemWeights.Medium;
+        rifleButt.Weight = Item.GameItemWeights.Moderate;
         rifleButt.Durability = 100;
         rifleButt.MaxDurability = 100;
         rifleButt.Temporary = true;
@@ -513,15 +511,15 @@ public class ZafehouseScript_Item_Weapons
         rifleButtProperties.DamageFar = 0;
         rifleButtProperties.DamageNear = 20;
         rifleButtProperties.DamageClose = 20;
-        rifleButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
-		rifleButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        rifleButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
+		rifleButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
 		items.Add(rifleButt);
 		
 		//SUBMACHINE GUN BUTT
 		Item submachineGunButt = new Item("Submachine gun butt", "Submachine gun butts");
 		submachineGunButt.ItemValue = Item.GameItemValues.Low;
-        submachineGunButt.Weight = Item.GameItemWeights.Medium;
+        submachineGunButt.Weight = Item.GameItemWeights.Moderate;
         submachineGunButt.Durability = 100;
         submachineGunButt.MaxDurability = 100;
         submachineGunButt.Temporary = true;
@@ -534,15 +532,15 @@ public class ZafehouseScript_Item_Weapons
         submachineGunButtProperties.DamageFar = 0;
         submachineGunButtProperties.DamageNear = 10;
         submachineGunButtProperties.DamageClose = 10;
-        submachineGunButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
-		submachineGunButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        submachineGunButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
+		submachineGunButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
 		items.Add(submachineGunButt);
 		
 		//SHOTGUN BUTT
 		Item shotgunButt = new Item("Shotgun butt", "Shotgun butts");
 		shotgunButt.ItemValue = Item.GameItemValues.Low;
-        shotgunButt.Weight = Item.GameItemWeights.Medium;
+        shotgunButt.Weight = Item.GameItemWeights.Moderate;
         shotgunButt.Durability = 100;
         shotgunButt.MaxDurability = 100;
         shotgunButt.Temporary = true;
@@ -555,15 +553,15 @@ public class ZafehouseScript_Item_Weapons
         shotgunButtProperties.DamageFar = 0;
         shotgunButtProperties.DamageNear = 20;
         shotgunButtProperties.DamageClose = 20;
-		shotgunButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
-		shotgunButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
+		shotgunButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
+		shotgunButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
 		
 		items.Add(shotgunButt);
 		
 		//CROSSBOW BUTT
 		Item crossbowButt = new Item("Crossbow butt", "crossbow butts");
 		crossbowButt.ItemValue = Item.GameItemValues.Low;
-        crossbowButt.Weight = Item.GameItemWeights.Medium;
+        crossbowButt.Weight = Item.GameItemWeights.Moderate;
         crossbowButt.Durability = 100;
         crossbowButt.MaxDurability = 100;
         crossbowButt.Temporary = true;
@@ -576,8 +574,8 @@ public class ZafehouseScript_Item_Weapons
         crossbowButtProperties.DamageFar = 0;
         crossbowButtProperties.DamageNear = 20;
         crossbowButtProperties.DamageClose = 20;
-        crossbowButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.OneAndAHalfHand;
-		crossbowButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        crossbowButtProperties.WieldRating = ItemManager.Item.WeaponProperties.WieldRatings.Moderate;
+		crossbowButtProperties.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
 		items.Add(crossbowButt);
 	}

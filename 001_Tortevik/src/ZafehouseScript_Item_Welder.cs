@@ -1,9 +1,7 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.ItemManager.ItemActionEvents;
-using Tortevik.MapManager;
-using Tortevik.LocationManager;
-using Tortevik.CharacterManager;
+using static Tortevik.ItemManager;
+using static Tortevik.MapManager;
+using static Tortevik.LocationManager;
 
 /// <summary>
 /// This script defines the welder.
@@ -20,11 +18,11 @@ public class ZafehouseScript_Item_Welder
 		Item item = new Item("Welder", "Welders");
 
 		//Item data
-		item.ItemValue   = Item.GameItemValues.Expensive;
-		item.Weight      = Item.GameItemWeights.NotVeryHeavy;
+		item.ItemValue   = Item.GameItemValues.VeryGood;
+		item.Weight      = Item.GameItemWeights.Moderate;
 		item.Durability = 100;
 		item.MaxDurability = 100;
-		item.NoiseOnUse = Loudness.Normal;
+		item.NoiseOnUse = Loudness.Medium;
 
 		//Properties
 		Item.ToolProperties toolproperties = item.CreateProperty<Item.ToolProperties>();
@@ -40,12 +38,12 @@ public class ZafehouseScript_Item_Welder
 		weaponproperties.DamageFar       = new VariableInteger(0);
 		weaponproperties.DamageNear      = new VariableInteger(15);
 		weaponproperties.DamageClose     = new VariableInteger(25);
-		weaponproperties.WieldRating     = Item.WeaponProperties.WieldRatings.OneHanded;
-		weaponproperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+		weaponproperties.WieldRating     = Item.WeaponProperties.WieldRatings.Easy;
+		weaponproperties.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
 		//Distribution
-		item.AddNewDistributionRule(Location.ZoningTypes.Agricultural, Location.Room.Purposes.Warehouse, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
-		item.AddNewDistributionRule(Location.ZoningTypes.Agricultural, Location.Room.Purposes.Storage,   Item.ItemDistributionRule.Rarity.Rare,     1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Normal, Item.ItemDistributionRule.GameItemVisibilityWeight.Hidden, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible);
+		item.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		item.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage,   Item.ItemDistributionRule.Rarity.Rare,     1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Medium, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 
 
 		//Add the item to the game

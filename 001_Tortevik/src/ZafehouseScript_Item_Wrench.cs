@@ -1,13 +1,13 @@
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 public class ZafehouseScript_Item_Wrench
 {
     public static void AddItemsToGame(ref ItemCollection items)
 	{
 		Item wrench = new Item("Wrench", "Wrenches");
 		
-		wrench.ItemValue = Item.GameItemValues.LowMediumValue;
-		wrench.Weight = Item.GameItemWeights.Medium;
+		wrench.ItemValue = Item.GameItemValues.Low;
+		wrench.Weight = Item.GameItemWeights.Moderate;
 		wrench.Durability = 100;
 		wrench.MaxDurability = 100;
 		wrench.NoiseOnUse = MapManager.Loudness.Loud;
@@ -22,12 +22,12 @@ public class ZafehouseScript_Item_Wrench
 		weaponStats.DamageFar = 0;
 		weaponStats.DamageNear = 10;
 		weaponStats.DamageClose = 10;
-		weaponStats.WieldRating = Item.WeaponProperties.WieldRatings.OneHand;
-		weaponStats.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.BluntForce;
+		weaponStats.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
+		weaponStats.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 		
-		wrench.AddNewDistributionRule(Location.ZoningTypes.BasicResidential, Location.Room.Purposes.Government, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Invisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Display);
-		wrench.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Government, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Invisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Display);
-		wrench.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Garage, Item.ItemDistributionRule.Rarity.Typical, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Invisible, Item.ItemDistributionRule.GameItemVisibilityWeight.Visible, Item.ItemDistributionRule.GameItemVisibilityWeight.Display);
+		wrench.AddNewDistributionRule(Location.ZoningTypes.Residential, Location.Room.Purposes.Work, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		wrench.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Work, Item.ItemDistributionRule.Rarity.Uncommon, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
+		wrench.AddNewDistributionRule(Location.ZoningTypes.Industrial, Location.Room.Purposes.Storage, Item.ItemDistributionRule.Rarity.Common, 1, 1, Item.ItemDistributionRule.GameItemVisibilityWeight.Low, Item.ItemDistributionRule.GameItemVisibilityWeight.High, Item.ItemDistributionRule.GameItemVisibilityWeight.High);
 		
 		items.Add(wrench);
 	}

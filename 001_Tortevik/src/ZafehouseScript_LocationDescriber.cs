@@ -4,18 +4,10 @@ using System.Linq;
 using System.Windows.Forms;
 
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.GameState;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.GameManager.Descriptions;
-using Tortevik.DiaryManager;
-using Tortevik.LocationManager;
-using Tortevik.DebugManager;
-using Tortevik.PlotManager;
-using Tortevik.PlotManager.GroupEvent;
-using Tortevik.StatusManager;
+using static Tortevik.ItemManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.LocationManager;
+using static Tortevik.DebugManager;
 
 public class ZafehouseScript_LocationDescriber
 {
@@ -128,7 +120,7 @@ public class ZafehouseScript_LocationDescriber
             int hidden_items = 0;
             foreach (Item item in room.Items)
             {
-                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Seen)
+                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Obvious)
                     hidden_items++;
             }
 
@@ -193,19 +185,19 @@ public class ZafehouseScript_LocationDescriber
     {
         // Accessibilities to integers
         Dictionary<Location.Entry.EntryAccessibilities, int> access_to_int = new Dictionary<Location.Entry.EntryAccessibilities, int>
-        { {Location.Entry.EntryAccessibilities.AlwaysAccessible, 5},
-          {Location.Entry.EntryAccessibilities.MostLikelyAccessible, 4},
-          {Location.Entry.EntryAccessibilities.NeverAccessible, 3},
-          {Location.Entry.EntryAccessibilities.MostLikelyInaccessible, 2},
-          {Location.Entry.EntryAccessibilities.NeverInaccessible, 1} };
+        { {Location.Entry.EntryAccessibilities.VeryHard, 5},
+          {Location.Entry.EntryAccessibilities.Hard, 4},
+          {Location.Entry.EntryAccessibilities.Moderate, 3},
+          {Location.Entry.EntryAccessibilities.Easy, 2},
+          {Location.Entry.EntryAccessibilities.VeryEasy, 1} };
 
         // Integers to accessibility strings
         Dictionary<int, string> int_to_access = new Dictionary<int, string>
-        { {access_to_int[Location.Entry.EntryAccessibilities.AlwaysAccessible], "very difficult"},
-          {access_to_int[Location.Entry.EntryAccessibilities.MostLikelyAccessible], "difficult"},
-          {access_to_int[Location.Entry.EntryAccessibilities.NeverAccessible], "slightly difficult"},
-          {access_to_int[Location.Entry.EntryAccessibilities.MostLikelyInaccessible], "easy"},
-          {access_to_int[Location.Entry.EntryAccessibilities.NeverInaccessible], "very easy"} };
+        { {access_to_int[Location.Entry.EntryAccessibilities.VeryHard], "very difficult"},
+          {access_to_int[Location.Entry.EntryAccessibilities.Hard], "difficult"},
+          {access_to_int[Location.Entry.EntryAccessibilities.Moderate], "slightly difficult"},
+          {access_to_int[Location.Entry.EntryAccessibilities.Easy], "easy"},
+          {access_to_int[Location.Entry.EntryAccessibilities.VeryEasy], "very easy"} };
 
         // Average entryway integers
         int total = 0;

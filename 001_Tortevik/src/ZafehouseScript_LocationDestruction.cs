@@ -1,11 +1,9 @@
 using System;
 using System.Linq;
 using Tortevik;
-using Tortevik.Extensions;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.ZombieManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.GameManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
 using System.Collections.Generic;
 using System.Text;
 
@@ -42,15 +40,15 @@ public class ZafehouseScript_LocationDestruction
     //the number of adjacent zombies required to for "invasion" based on fortification level of the location
     static Dictionary<Location.FortificationLevels, int> fortLevelMinZombies = new Dictionary<Location.FortificationLevels, int>
     {
-        {Location.FortificationLevels.Maximum, 50},
-        {Location.FortificationLevels.Average, 40},
-        {Location.FortificationLevels.Minimum, 30}
+        {Location.FortificationLevels.Fortified, 50},
+        {Location.FortificationLevels.Secured, 40},
+        {Location.FortificationLevels.Unsecured, 30}
     };
 
     
     static List<GameModes> allowedModes = new List<GameModes>
     {
-        GameModes.Expert
+        GameModes.Repair
 
     };
 

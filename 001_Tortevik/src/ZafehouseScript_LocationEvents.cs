@@ -4,19 +4,13 @@ using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Functions;
-using Tortevik.GameState;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ZombieManager;
-using Tortevik.AudioManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.ItemManager.Item;
-using Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ZombieManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.TaskManager;
 
 public class ZafehouseScript_LocationEvents
 {
@@ -80,7 +74,7 @@ public class ZafehouseScript_LocationEvents
 
                     if (entry != null)
                     {
-                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(entry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(entry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
                     }
                     else
                     {
@@ -91,14 +85,14 @@ public class ZafehouseScript_LocationEvents
 
                     if (gritEntry != null)
                     {
-                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(gritEntry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(gritEntry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
                     }
 
                     string stabEntry = DoWindowStab(l);
 
                     if (stabEntry != null)
                     {
-                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(stabEntry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                        DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(stabEntry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
                     }
                 }
             }
@@ -111,7 +105,7 @@ public class ZafehouseScript_LocationEvents
     {
         Location.FortificationLevels level = loc.GetFortificationLevel();
 
-        if (level == Location.FortificationLevels.None)
+        if (level == Location.FortificationLevels.Unsecured)
             return null;
 
         int chance = 4;
@@ -131,7 +125,7 @@ public class ZafehouseScript_LocationEvents
         if (windows.Count == 0)
             return null;
 
-        List<Zombie> adjacentZombies = loc.GetAdjacentZombies(Location.ZombieFilters.Walking).ToList();
+        List<Zombie> adjacentZombies = loc.GetAdjacentZombies(Location.ZombieFilters.All).ToList();
 
         if (adjacentZombies.Count == 0)
             return null;
@@ -153,11 +147,11 @@ public class ZafehouseScript_LocationEvents
             return null;
         }
 
-        List<Item.WeaponProperties.MeleeDamageTypes> validDamageTypes = new List<Item.WeaponProperties.MeleeDamageTypes>(new Item.WeaponProperties.MeleeDamageTypes[] { Item.WeaponProperties.MeleeDamageTypes.Bladed, Item.WeaponProperties.MeleeDamageTypes.Heavy });
+        List<Item.WeaponProperties.MeleeDamageTypes> validDamageTypes = new List<Item.WeaponProperties.MeleeDamageTypes>(new Item.WeaponProperties.MeleeDamageTypes[] { Item.WeaponProperties.MeleeDamageTypes.Slashing, Item.WeaponProperties.MeleeDamageTypes.Crushing });
 
         ScoreCollection<Item> weapons = new ScoreCollection<Item>();
 
-        foreach (Item i in loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible))
+        foreach (Item i in loc.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious))
         {
             if (!i.CannotBeJunked && i.ItemTypes.Contains(Item.GameItemTypes.Weapon))
             {
@@ -233,7 +227,7 @@ public class ZafehouseScript_LocationEvents
 
         if (audioFileName != null)
         {
-            AudioManager.Play(audioFileName, AudioManager.VolumeLevels.Less, false, false, false);
+            AudioManager.Play(audioFileName, AudioManager.VolumeLevels.Low, false, false, false);
         }
 
         return entryString;
@@ -246,7 +240,7 @@ public class ZafehouseScript_LocationEvents
         String secure_stat_mod_key = "Feeling secure";
         String fort_stat_mod_key = "Feeling fortified";
 
-        if (level == Location.FortificationLevels.None)
+        if (level == Location.FortificationLevels.Unsecured)
         {
             //Remove all grit modifiers for this feeling.
             foreach (Survivor s in loc.Survivors)
@@ -389,7 +383,7 @@ public class ZafehouseScript_LocationEvents
         bool doScaryEffect = false;
 
         if (loc.Survivors.GetAverageRelationshipScore() <= 3 ||
-            loc.GetAdjacentZombies(Location.ZombieFilters.Floor).Count >= 10)
+            loc.GetAdjacentZombies(Location.ZombieFilters.All).Count >= 10)
         {
             doScaryEffect = true;
         }
@@ -413,23 +407,23 @@ public class ZafehouseScript_LocationEvents
             ItemCollection weaponPool =
                 loc.GetAllItems()
                     .GetItemsOfType(Item.GameItemTypes.Weapon, true)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible);
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
             ItemCollection clothingPool =
                 loc.GetAllItems()
-                    .GetItemsOfType(Item.GameItemTypes.Clothing, true)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible);
+                    .GetItemsOfType(Item.GameItemTypes.Tool, true)
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
             ItemCollection subjectPool =
                 loc.GetAllItems()
-                    .GetItemsOfType(Item.GameItemTypes.SubjectItem, true)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible);
+                    .GetItemsOfType(Item.GameItemTypes.Medicine, true)
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
             ItemCollection resourcePool =
                 loc.GetAllItems()
-                    .GetItemsOfType(Item.GameItemTypes.ResourceItem, true)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible);
+                    .GetItemsOfType(Item.GameItemTypes.Ammunition, true)
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
             ItemCollection foodPool =
                 loc.GetAllItems()
                     .GetItemsOfType(Item.GameItemTypes.Food, true)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.AlwaysVisible);
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
             List<ItemCollection> iCollections = new List<ItemCollection>()
             {
@@ -482,8 +476,8 @@ public class ZafehouseScript_LocationEvents
                 {
                     entryString += " As if things couldn't get any worse, the school bell must have malfunctioned. ";
                     entryString += " The whole town probably heard it. ";
-                    AudioManager.Play("amb_12_school_bell", AudioManager.VolumeLevels.Loud, true, false, false);
-                    loc.MakeMassiveNoise(Loudness.Cranking_Music);
+                    AudioManager.Play("amb_12_school_bell", AudioManager.VolumeLevels.High, true, false, false);
+                    loc.MakeMassiveNoise(Loudness.VeryHigh);
                 }
             }
             else
@@ -514,11 +508,11 @@ public class ZafehouseScript_LocationEvents
 
                 int howMany = 1;
 
-                if (randomTheme == Item.GameItemTypes.ResourceItem)
+                if (randomTheme == Item.GameItemTypes.Ammunition)
                 {
                     howMany *= 5 * loc.Survivors.Count;
                 }
-                else if (randomTheme == Item.GameItemTypes.SubjectItem)
+                else if (randomTheme == Item.GameItemTypes.Medicine)
                 {
                     howMany *= loc.Survivors.Count;
                 }
@@ -604,7 +598,7 @@ public class ZafehouseScript_LocationEvents
 
         foreach (Location.Room r in loc.Rooms)
         {
-            if (r.PrivacyLevel == Location.Room.PrivacyLevels.Private && r.Purpose == Location.Room.Purposes.Storage)
+            if (r.PrivacyLevel == Location.Room.PrivacyLevels.PrivateRoom && r.Purpose == Location.Room.Purposes.Storage)
             {
                 if (r.Name != "Archives" || r.Name != "Storeroom" || r.Name.EndsWith("fiction"))
                 {
@@ -725,7 +719,7 @@ public class ZafehouseScript_LocationEvents
                 }
                 else
                 {
-                    loc.MakeNoise(Loudness.Cranking_Music,false);
+                    loc.MakeNoise(Loudness.VeryHigh,false);
                     scredup.Add(s);
                 }
             }

@@ -13,24 +13,24 @@ using Tortevik;
      public static void AddLocationBuilder(ref LocationManager.Builder _lb)
      {
 		_lb.SetName("Church");	
-		_lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.IndustrySmall);
+		_lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.CivicWorship);
 		_lb.SetZombies(15, 25);
 		_lb.SetIcon("icon_church");
 		
-		_lb.SetEntrances(2, 3, Tortevik.LocationManager.Location.Entry.EntrySizes.CouldTruck, 
-				Tortevik.LocationManager.Location.Entry.EntrySizes.CouldBeFoot, 
-				Tortevik.LocationManager.Location.Entry.EntrySizes.Could4WD, 
+		_lb.SetEntrances(2, 3, Tortevik.LocationManager.Location.Entry.EntrySizes.Large, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.Small, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.Medium, 
 
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Locked, 
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Unlocked,
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Barred);
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Hard, 
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Easy,
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.VeryHard);
 
 		_lb.SetRoom("Main hall",
 				// room size
 				Tortevik.LocationManager.Location.Room.RoomSizes.Large,
 
 				// room access
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.VeryHard,
 
 				// % chance of this room being zombie free
 				100,
@@ -52,7 +52,7 @@ using Tortevik;
 				0,
 
 				// privacy level
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
 
 				// purpose of the room
 				Tortevik.LocationManager.Location.Room.Purposes.Work,
@@ -65,7 +65,7 @@ using Tortevik;
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
 
 				// room access
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.VeryHard,
 
 				// % chance of this room being zombie free
 				100,
@@ -87,7 +87,7 @@ using Tortevik;
 				0,
 
 				// privacy level
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
 
 				// purpose of the room
 				Tortevik.LocationManager.Location.Room.Purposes.Work,
@@ -97,41 +97,41 @@ using Tortevik;
 
 		_lb.SetRoom("Office",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Barred,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard,
 				100,
 				1,
 				2,
 				0,
 				0,
 				1,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.FrivolousLiving,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Social,
 				1);
 
 		_lb.SetRoom("Bathroom",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Unlocked,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Easy,
 				100,
 				1,
 				1,
 				0,
 				0,
 				0,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
 				1);
 		
 		_lb.SetRoom("Storeroom",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Unlocked,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Easy,
 				100,
 				1,
 				1,
 				0,
 				0,
 				0,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.Industrial,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Produce,
 				Tortevik.GameManager.Random.Next(1,2));
 
 

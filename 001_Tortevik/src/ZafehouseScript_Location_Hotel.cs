@@ -1,19 +1,10 @@
 using System;
 
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
+using static Tortevik.LocationManager;
 
 using System.Windows.Forms;
 
-using Tortevik.GameManager;
 
 public class ZafehouseScript_Location_Hotel
     {
@@ -38,8 +29,8 @@ public class ZafehouseScript_Location_Hotel
             frontSize1: Location.Entry.EntrySizes.Medium,
             backSize1: Location.Entry.EntrySizes.Large,
             otherSizes: Location.Entry.EntrySizes.Large,
-            frontAccess1: Location.Entry.EntryAccessibilities.Difficult,
-            backAccess1: Location.Entry.EntryAccessibilities.Standard,
+            frontAccess1: Location.Entry.EntryAccessibilities.Hard,
+            backAccess1: Location.Entry.EntryAccessibilities.Moderate,
             notWindowAccess: Location.Entry.EntryAccessibilities.Easy            
         );
 
@@ -47,12 +38,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Penthouse",
             Location.Room.RoomSizes.Large,
-            Location.Room.RoomAccessibilities.InaccessibleLevel2,
+            Location.Room.RoomAccessibilities.VeryHard,
             50,
             2, 2, 2, 4, 
             0,
-            Location.Room.PrivacyLevels.Secure,
-            Location.Room.Purposes.Sleeping,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Sleep,
             GameManager.Random.Next(1, 2)
         );
 
@@ -60,12 +51,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Suite",
             Location.Room.RoomSizes.Medium,
-            Location.Room.RoomAccessibilities.InaccessibleLocked,
+            Location.Room.RoomAccessibilities.VeryHard,
             100,
             2, 2, 1, 1, 
             0,
-            Location.Room.PrivacyLevels.Secure,
-            Location.Room.Purposes.Sleeping,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Sleep,
             GameManager.Random.Next(8, 12)
         );
 
@@ -73,12 +64,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Kitchen",
             Location.Room.RoomSizes.Large,
-            Location.Room.RoomAccessibilities.Difficult,
+            Location.Room.RoomAccessibilities.Moderate,
             100,
             2, 2, 2, 2, 
             1,
-            Location.Room.PrivacyLevels.Public,
-            Location.Room.Purposes.Kitchen,
+            Location.Room.PrivacyLevels.PublicRoom,
+            Location.Room.Purposes.Eat,
             1
         );
 
@@ -86,12 +77,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Bathroom",
             Location.Room.RoomSizes.Small,
-            Location.Room.RoomAccessibilities.Standard,
+            Location.Room.RoomAccessibilities.Easy,
             100,
             1, 1, 1, 1, 
             0,
-            Location.Room.PrivacyLevels.Secure,
-            Location.Room.Purposes.Bathroom,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Hygiene,
             GameManager.Random.Next(1, 2)
         );
 
@@ -99,12 +90,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Laundry",
             Location.Room.RoomSizes.Large,
-            Location.Room.RoomAccessibilities.Difficult,
+            Location.Room.RoomAccessibilities.Moderate,
             100,
             1, 1, 0, 0, 
             1,
-            Location.Room.PrivacyLevels.Secure,
-            Location.Room.Purposes.Misc,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.None,
             1
         );
 
@@ -112,12 +103,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Storeroom",
             Location.Room.RoomSizes.Small,
-            Location.Room.RoomAccessibilities.InaccessibleLocked,
+            Location.Room.RoomAccessibilities.VeryHard,
             100,
             1, 1, 0, 0, 
             0,
-            Location.Room.PrivacyLevels.Secure,
-            Location.Room.Purposes.Misc,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.None,
             GameManager.Random.Next(1, 2)
         );
 
@@ -129,8 +120,8 @@ public class ZafehouseScript_Location_Hotel
             100,
             2, 4, 2, 4, 
             2,
-            Location.Room.PrivacyLevels.Public,
-            Location.Room.Purposes.Office,
+            Location.Room.PrivacyLevels.PublicRoom,
+            Location.Room.Purposes.Work,
             1
         );
 
@@ -138,12 +129,12 @@ public class ZafehouseScript_Location_Hotel
         (
             "Pool",
             Location.Room.RoomSizes.Large,
-            Location.Room.RoomAccessibilities.InaccessibleLocked,
+            Location.Room.RoomAccessibilities.VeryHard,
             80,
             1, 1, 0, 0, 
             1,
-            Location.Room.PrivacyLevels.Public,
-            Location.Room.Purposes.Recreation,
+            Location.Room.PrivacyLevels.PublicRoom,
+            Location.Room.Purposes.Social,
             1
         );
 

@@ -9,7 +9,7 @@ public class ZafehouseScript_Location_Museum
 public static void AddLocationBuilder(ref Tortevik.LocationManager.Builder _lb)
 {
 	_lb.SetName("Museum");
-    _lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.Civic);
+    _lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.CivicEducation);
     
 	_lb.SetZombies(8, 16);
     _lb.SetIcon("icon_museum");
@@ -19,22 +19,22 @@ public static void AddLocationBuilder(ref Tortevik.LocationManager.Builder _lb)
 +2, +4, // how many entrances minmax
               Tortevik.LocationManager.Location.Entry.EntrySizes.Small,
              Tortevik.LocationManager.Location.Entry.EntrySizes.Medium,   // min and max entry sizes
-             Tortevik.LocationManager.Location.Entry.EntrySizes.Tiny,
+             Tortevik.LocationManager.Location.Entry.EntrySizes.Small,
             Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Moderate,
         Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Easy,  // entry accessibility
-                 Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Free );
+                 Tortevik.LocationManager.Location.Entry.EntryAccessibilities.VeryEasy );
     
  //name,size,access,contam,minhostile,maxhostile,minnoise,maxnoise,ME,secuirty,purpose,count   
     
     _lb.SetRoom("Main lobby",
         Tortevik.LocationManager.Location.Room.RoomSizes.Small,   // size 
-        Tortevik.LocationManager.Location.Room.RoomAccessibilities.Free,     // access
+        Tortevik.LocationManager.Location.Room.RoomAccessibilities.VeryEasy,     // access
         100,                                            //contamination
         2, 8,                                               // zombie count min max
         3, 6,                                           // noise level
         2,                                              // management effectiveness
-        Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,   // security
-        Tortevik.LocationManager.Location.Room.Purposes.Office,                 // first use
+        Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,   // security
+        Tortevik.LocationManager.Location.Room.Purposes.Work,                 // first use
         +1);          
 
     
@@ -43,17 +43,17 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +2, +2, 
 +2, +6,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Office, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 +1);
 
     _lb.SetRoom("Storeroom",
-Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Blocked, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard, 100, 
 +1, +1, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
 
      _lb.SetRoom("Computer room",
@@ -61,8 +61,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +1, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Office, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 +1);
 
     _lb.SetRoom("Cafe",
@@ -70,8 +70,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +2, +2, 
 +2, +2,
 +1, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Residential, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Sleep, 
 +1);
 
     _lb.SetRoom("Main bathroom",
@@ -79,26 +79,26 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Infrastructure, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 +1);
     
      _lb.SetRoom("Staff bathroom",
-Tortevik.LocationManager.Location.Room.RoomSizes.Tiny, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Moderate, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Moderate, 100, 
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Infrastructure, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 +1);
     
     _lb.SetRoom("Archives",
-Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Blocked, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard, 100, 
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
             
@@ -107,8 +107,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
     _lb.SetRoom("14th Century Warfare exhibit",
@@ -116,8 +116,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
     _lb.SetRoom("Dark Ages exhibit",
@@ -125,8 +125,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
              
     _lb.SetRoom("Biblical History exhibit",
@@ -134,25 +134,25 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     _lb.SetRoom("Ancient Mediterranean exhibit",
 Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Easy, 100, 
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
         _lb.SetRoom("History of Science exhibit",
-Tortevik.LocationManager.Location.Room.RoomSizes.Tiny, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Easy, 20, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Easy, 20, 
 +1, +2, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
 				
 }

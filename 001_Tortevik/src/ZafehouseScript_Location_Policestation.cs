@@ -13,24 +13,24 @@ using Tortevik;
      public static void AddLocationBuilder(ref LocationManager.Builder _lb)
      {
 		_lb.SetName("Police Station");	
-		_lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.SingleStoryStores);
+		_lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.GovernmentalLaw);
 		_lb.SetZombies(25, 35);
 		_lb.SetIcon("icon_policestation");
 
-		_lb.SetEntrances(2, 3, Tortevik.LocationManager.Location.Entry.EntrySizes.CouldBeFoot, 
-				Tortevik.LocationManager.Location.Entry.EntrySizes.Could4WD, 
-				Tortevik.LocationManager.Location.Entry.EntrySizes.CouldTruck, 
+		_lb.SetEntrances(2, 3, Tortevik.LocationManager.Location.Entry.EntrySizes.Small, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.Medium, 
+				Tortevik.LocationManager.Location.Entry.EntrySizes.Large, 
 
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Unlocked, 
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Locked,
-				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Barred);
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Easy, 
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Hard,
+				Tortevik.LocationManager.Location.Entry.EntryAccessibilities.VeryHard);
 
 		_lb.SetRoom("Lobby",
 				// room size
-				Tortevik.LocationManager.Location.Room.RoomSizes.Big,
+				Tortevik.LocationManager.Location.Room.RoomSizes.Large,
 
 				// room access
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Barred,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard,
 
 				// % chance of this room being zombie free
 				100,
@@ -52,10 +52,10 @@ using Tortevik;
 				0,
 
 				// privacy level
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
 
 				// purpose of the room
-				Tortevik.LocationManager.Location.Room.Purposes.FrivolousLiving,
+				Tortevik.LocationManager.Location.Room.Purposes.Social,
 
 				// internal weight - set this to 1 for recursion loops of the set
 				 1);
@@ -65,7 +65,7 @@ using Tortevik;
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
 
 				// room access
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Locked,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard,
 
 				// % chance of this room being zombie free
 				100,
@@ -87,7 +87,7 @@ using Tortevik;
 				0,
 
 				// privacy level
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Low,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
 
 				// purpose of the room
 				Tortevik.LocationManager.Location.Room.Purposes.Work,
@@ -97,54 +97,54 @@ using Tortevik;
 
 		_lb.SetRoom("Office",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Barred,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard,
 				100,
 				1,
 				2,
 				0,
 				0,
 				1,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.FrivolousLiving,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Social,
 				GameManager.Random.Next(1,3));
 
 		_lb.SetRoom("Holding cell",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.VeryHard,
 				100,
 				1,
 				1,
 				0,
 				0,
 				0,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
 				Tortevik.LocationManager.Location.Room.Purposes.Storage,
 				Tortevik.GameManager.Random.Next(2,4));
 
 		_lb.SetRoom("Armory",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Small,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Collapsed,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.VeryHard,
 				100,
 				1,
 				1,
 				0,
 				0,
 				0,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.Industrial,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Produce,
 				1);
 
 		_lb.SetRoom("Garage",
 				Tortevik.LocationManager.Location.Room.RoomSizes.Large,
-				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Locked,
+				Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard,
 				50,
 				1,
 				2,
 				0,
 				2,
 				1,
-				Tortevik.LocationManager.Location.Room.PrivacyLevels.Medium,
-				Tortevik.LocationManager.Location.Room.Purposes.Industrial,
+				Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+				Tortevik.LocationManager.Location.Room.Purposes.Produce,
 				1);
 
      }

@@ -1,6 +1,5 @@
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Location_Prison {
 
@@ -9,7 +8,7 @@ public class ZafehouseScript_Location_Prison {
 	) {
 
 		_lb.SetName("Prison");
-		_lb.SetZone(Location.ZoningTypes.Police);
+		_lb.SetZone(Location.ZoningTypes.GovernmentalLaw);
 		_lb.SetIcon("icon_prison");
 
 		_lb.SetEntrances(
@@ -17,39 +16,39 @@ public class ZafehouseScript_Location_Prison {
 			exitCount: 1,
 			entranceSize: Location.Entry.EntrySizes.Large,
 			exitSize: Location.Entry.EntrySizes.Medium,
-			breachSize: Location.Entry.EntrySizes.Undefined,
-			entranceAccessibility: Location.Entry.EntryAccessibilities.Public,
-			exitAccessibility: Location.Entry.EntryAccessibilities.Public,
-			breachAccessibility: Location.Entry.EntryAccessibilities.Public
+			breachSize: Location.Entry.EntrySizes.Medium,
+			entranceAccessibility: Location.Entry.EntryAccessibilities.VeryEasy,
+			exitAccessibility: Location.Entry.EntryAccessibilities.VeryEasy,
+			breachAccessibility: Location.Entry.EntryAccessibilities.VeryEasy
 		);
 
 		// ROOM 1
 		_lb.SetRoom(
 			name: "Visiting area",
 			size: Location.Room.RoomSizes.Large,
-			accessibility: Location.Room.RoomAccessibilities.Type_02,
+			accessibility: Location.Room.RoomAccessibilities.Easy,
 			discoveryChance: 100,
 			maxSurvivors: 2,
 			minSpawnZombies: 4,
 			maxSpawnZombies: 2,
 			minSpawnZombiesAfterGroupAttack: 8,
 			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Private,
-			purpose: Location.Room.Purposes.Living,
+			privacyLevel: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Social,
 			itemSetCount: 1
 		);
 		// ROOM 2
 		_lb.SetRoom(
 			name: "Office",
 			size: Location.Room.RoomSizes.Small,
-			accessibility: Location.Room.RoomAccessibilities.Type_03,
+			accessibility: Location.Room.RoomAccessibilities.Moderate,
 			discoveryChance: 100,
 			maxSurvivors: 1,
 			minSpawnZombies: 2,
 			maxSpawnZombies: 0,
 			minSpawnZombiesAfterGroupAttack: 0,
 			maxSpawnZombiesAfterGroupAttack: 1,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
+			privacyLevel: Location.Room.PrivacyLevels.PrivateRoom,
 			purpose: Location.Room.Purposes.Work,
 			itemSetCount: 1
 		);
@@ -57,15 +56,15 @@ public class ZafehouseScript_Location_Prison {
 		_lb.SetRoom(
 			name: "Cell block",
 			size: Location.Room.RoomSizes.Medium,
-			accessibility: Location.Room.RoomAccessibilities.Type_04,
+			accessibility: Location.Room.RoomAccessibilities.Hard,
 			discoveryChance: 100,
 			maxSurvivors: 1,
 			minSpawnZombies: 1,
 			maxSpawnZombies: 0,
 			minSpawnZombiesAfterGroupAttack: 0,
 			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
-			purpose: Location.Room.Purposes.Sleeping,
+			privacyLevel: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Sleep,
 			itemSetCount: GameManager.Random.Next(4, 8)
 		);
 
@@ -73,15 +72,15 @@ public class ZafehouseScript_Location_Prison {
 		_lb.SetRoom(
 			name: "Armory",
 			size: Location.Room.RoomSizes.Large,
-			accessibility: Location.Room.RoomAccessibilities.Type_04,
+			accessibility: Location.Room.RoomAccessibilities.Hard,
 			discoveryChance: 100,
 			maxSurvivors: 1,
 			minSpawnZombies: 1,
 			maxSpawnZombies: 0,
 			minSpawnZombiesAfterGroupAttack: 0,
 			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
-			purpose: Location.Room.Purposes.Secure,
+			privacyLevel: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Storage,
 			itemSetCount: GameManager.Random.Next(2, 4)
 		);
 

@@ -10,7 +10,7 @@ public class ZafehouseScript_Location_School
 public static void AddLocationBuilder(ref Tortevik.LocationManager.Builder _lb)
 {
 	_lb.SetName("School");
-    _lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.Civic);
+    _lb.SetZone(Tortevik.LocationManager.Location.ZoningTypes.CivicEducation);
     
 	_lb.SetZombies(15, 25);
     _lb.SetIcon("icon_school");
@@ -20,9 +20,9 @@ public static void AddLocationBuilder(ref Tortevik.LocationManager.Builder _lb)
 +6, +12, // how many entrances minmax
               Tortevik.LocationManager.Location.Entry.EntrySizes.Small,
              Tortevik.LocationManager.Location.Entry.EntrySizes.Medium,   // min and max entry sizes
-             Tortevik.LocationManager.Location.Entry.EntrySizes.Tiny,
-            Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Blocked,
-        Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Difficult,  // entry accessibility
+             Tortevik.LocationManager.Location.Entry.EntrySizes.Small,
+            Tortevik.LocationManager.Location.Entry.EntryAccessibilities.VeryHard,
+        Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Hard,  // entry accessibility
                  Tortevik.LocationManager.Location.Entry.EntryAccessibilities.Moderate );
     
  //name,size,access,contam,minhostile,maxhostile,minnoise,maxnoise,ME,secuirty,purpose,count   
@@ -34,8 +34,8 @@ public static void AddLocationBuilder(ref Tortevik.LocationManager.Builder _lb)
         2, 2,                                               // zombie count min max
         4, 10,                                           // noise level
         1,                                              // management effectiveness
-        Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,   // security
-        Tortevik.LocationManager.Location.Room.Purposes.Office,                 // first use
+        Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,   // security
+        Tortevik.LocationManager.Location.Room.Purposes.Work,                 // first use
         Tortevik.GameManager.Random.Next(2, 5));          // count (2-4)
 
     
@@ -44,8 +44,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +1, 
 +0, +1,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Infrastructure, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 Tortevik.GameManager.Random.Next(1, 3));
 
     
@@ -54,28 +54,28 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManage
 +4, +6, 
 +6, +12,
 +2, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
       
     _lb.SetRoom("Storeroom",
-Tortevik.LocationManager.Location.Room.RoomSizes.Tiny, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Blocked, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard, 100, 
 +1, +1, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
     
     _lb.SetRoom("Sick bay",
-Tortevik.LocationManager.Location.Room.RoomSizes.Tiny, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Moderate, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Moderate, 100, 
 +1, +1, 
 +0, +0,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Important,
-Tortevik.LocationManager.Location.Room.Purposes.MedicalCenter, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PrivateRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Treat, 
 +1);
     
     _lb.SetRoom("Cafeteria",
@@ -83,8 +83,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManage
 +4, +6, 
 +4, +12,
 +2, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Residential, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Sleep, 
 +1);
     
         
@@ -93,8 +93,8 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager
 +1, +2, 
 +4, +6,
 +1, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Office, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Work, 
 +1);
     
             
@@ -103,17 +103,17 @@ Tortevik.LocationManager.Location.Room.RoomSizes.Medium, Tortevik.LocationManage
 +2, +4, 
 +4, +6,
 +1, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Commercial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, 
 +1);
     
     _lb.SetRoom("Workshop",
-Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Blocked, 100, 
+Tortevik.LocationManager.Location.Room.RoomSizes.Small, Tortevik.LocationManager.Location.Room.RoomAccessibilities.Hard, 100, 
 +2, +4, 
 +4, +6,
 +0, 
-Tortevik.LocationManager.Location.Room.PrivacyLevels.Standard,
-Tortevik.LocationManager.Location.Room.Purposes.Industrial, 
+Tortevik.LocationManager.Location.Room.PrivacyLevels.PublicRoom,
+Tortevik.LocationManager.Location.Room.Purposes.Produce, 
 +1);
 
     

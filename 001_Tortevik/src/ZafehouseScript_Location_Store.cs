@@ -1,6 +1,6 @@
 using System;
 using Tortevik;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Location_Store
 {
@@ -14,40 +14,40 @@ public class ZafehouseScript_Location_Store
             Location.Entry.EntrySizes.Medium,
             Location.Entry.EntrySizes.Large,
             Location.Entry.EntrySizes.Small,
-            Location.Entry.EntryAccessibilities.Open,
-            Location.Entry.EntryAccessibilities.Restricted,
-            Location.Entry.EntryAccessibilities.Closed);
+            Location.Entry.EntryAccessibilities.VeryEasy,
+            Location.Entry.EntryAccessibilities.Moderate,
+            Location.Entry.EntryAccessibilities.Hard);
 
         _lb.SetRoom("Aisles",
             Location.Room.RoomSizes.Large,
-            Location.Room.RoomAccessibilities.Open,
+            Location.Room.RoomAccessibilities.VeryEasy,
             100, 2, 4, 2, 8, 2,
-            Location.Room.PrivacyLevels.Public,
-            Location.Room.Purposes.Retail,
+            Location.Room.PrivacyLevels.PublicRoom,
+            Location.Room.Purposes.Shopfloor,
             1);
 
         _lb.SetRoom("Storeroom",
             Location.Room.RoomSizes.Small,
-            Location.Room.RoomAccessibilities.Restricted,
+            Location.Room.RoomAccessibilities.Moderate,
             100, 2, 2, 0, 0, 1,
-            Location.Room.PrivacyLevels.Private,
+            Location.Room.PrivacyLevels.PrivateRoom,
             Location.Room.Purposes.Storage,
             GameManager.Random.Next(1, 2));
 
         _lb.SetRoom("Office",
             Location.Room.RoomSizes.Small,
-            Location.Room.RoomAccessibilities.Restricted,
+            Location.Room.RoomAccessibilities.Moderate,
             100, 1, 2, 0, 0, 1,
-            Location.Room.PrivacyLevels.Private,
-            Location.Room.Purposes.Commercial,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Shopfloor,
             1);
 
         _lb.SetRoom("Bathroom",
             Location.Room.RoomSizes.Small,
-            Location.Room.RoomAccessibilities.Closed,
+            Location.Room.RoomAccessibilities.Moderate,
             100, 1, 1, 0, 0, 0,
-            Location.Room.PrivacyLevels.Private,
-            Location.Room.Purposes.Bathroom,
+            Location.Room.PrivacyLevels.PrivateRoom,
+            Location.Room.Purposes.Hygiene,
             1);
     }
 }

@@ -2,9 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
 using static Tortevik.DiaryManager;
 using static Tortevik.DiaryManager.DiaryEntry;
 using static Tortevik.GameManager;
@@ -19,10 +19,10 @@ public class ZafehouseScript_MayorEvents
     private static string knownLocsKey = "locs_known_by_mayor";
     //locations that the mayor has searched - Globals
     private static string searchedLocsKey = "locs_searched_by_mayor";
-    private static List<LocationTypes> discoveryLocTypes = new List<LocationTypes>() { LocationTypes.MANSION, LocationTypes.COMMERCIAL,
-        LocationTypes.BUNKER, LocationTypes.INDUST, LocationTypes.CASUAL, LocationTypes.MEDICAL,
-        LocationTypes.POLICE_SEC, LocationTypes.SCHOOL, LocationTypes.HOUSING,
-        LocationTypes.CONSTRUCT, LocationTypes.FARMHOUSE};
+    private static List<LocationTypes> discoveryLocTypes = new List<LocationTypes>() { LocationTypes.House, LocationTypes.Store,
+        LocationTypes.Compound, LocationTypes.Factory, LocationTypes.Diner, LocationTypes.Hospital,
+        LocationTypes.PoliceStation, LocationTypes.School, LocationTypes.House,
+        LocationTypes.Warehouse, LocationTypes.Farm};
 
     public static void PeriodicEvent_MayorEvents_Initialise(ref DateTime first_trigger_date)
     {
@@ -77,7 +77,7 @@ public class ZafehouseScript_MayorEvents
             var entry = new EntryBuilder(location);
             entry.AddString(mayor.Name + " has intimate knowledge of the " + location.Name.ToLower() + ". " +
                 mayor.HeShe() + " quickly found all concealed and hidden items. The " + location.Name.ToLower() + " is fully searched. ");
-            entry.WriteToDiary(DiaryEntryPriorities.MED);
+            entry.WriteToDiary(DiaryEntryPriorities.None);
         }
     }
 

@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
 using static Tortevik.DiaryManager;
 using static Tortevik.DiaryManager.DiaryEntry;
 using static Tortevik.GameManager;
@@ -19,7 +17,7 @@ public class ZafehouseScript_MuseumDiscovery
     private static bool probabilityApproachesOne = true;
     private static double powerCurve = 7.0;
 
-    private static List<LocationTypes> discoveryLocTypes = new List<LocationTypes>() { LocationTypes.MUSEUM };
+    private static List<LocationTypes> discoveryLocTypes = new List<LocationTypes>() { LocationTypes.Museum };
     private static float baseProbability = 0.01f;
     private static bool searchBoost = true;
     private static List<string> searchTasks = new List<string>() { "SearchRooms", "Explore"};
@@ -81,13 +79,13 @@ public class ZafehouseScript_MuseumDiscovery
         {
             //Discovery event starts here
             //We add a diary entry with an exciting story, and the items they find.
-            AddEntry(discLocation, "museum_discovery.jpg", DX9Renderer.ShaderEffect.TARGET, "");
+            AddEntry(discLocation, "museum_discovery.jpg", DX9Renderer.ShaderEffect.Polaroid, "");
             var entry = new EntryBuilder(discLocation);
 
             var itemSet = ItemSetHelper.DiscoverItemSet();
             var items = itemSet.items;
             entry.AddString(searchingSurvivor.Name + " found an old crate with artifacts for an upcoming exhibit on " + itemSet.description + ". There are a few items in good condition: " + items.ToGroupedString().ToLower() + ". ");
-            entry.WriteToDiary(DiaryEntryPriorities.MED);
+            entry.WriteToDiary(DiaryEntryPriorities.None);
 
             //The items are added to the museum.
             items.ToList().ForEach(i => discLocation.AddItem(i));

@@ -2,12 +2,9 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
-using Tortevik.ZombieManager;
+using static Tortevik.LocationManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ZombieManager;
 
 public class ZafehouseScript_OutdoorTrapEvents {
   private static float baseChanceToFire = 0.01f;

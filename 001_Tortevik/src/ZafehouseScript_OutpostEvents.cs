@@ -91,7 +91,7 @@ public class ZafehouseScript_OutpostEvents
     // Booom!
     else if (hoursToAttack < 1)
     {
-      AudioManager.Play ("military_explosion", AudioManager.VolumeLevels.Ambience);
+      AudioManager.Play ("military_explosion", AudioManager.VolumeLevels.Low);
 
       locationToAttack.Inaccessible = true;
       CompleteAttack();
@@ -129,7 +129,7 @@ public class ZafehouseScript_OutpostEvents
 
         var entry = new EntryBuilder(locationToAttack);
         entry.AddString("The " + locationToAttack.GetNameAndAddress(true) + " has been bombed. " + locationToAttack.Survivors.ToString() + " " + locationToAttack.Survivors.WasWere().ToLower() + " inside at the time. " + locationToAttack.Survivors.HeSheThey() + " had no chance. ");
-        entry.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Important);
+        entry.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.High);
       }
 
       if (locToScheduleInteriorPhotoPrint != null)
@@ -149,14 +149,14 @@ public class ZafehouseScript_OutpostEvents
         if (photoTexture != null)
         {
           var photoOverlay = InterfaceManager.TextureAssets["photo_overlay_destroyed.png"];
-          var processedPhoto = InterfaceManager.CreatePhotoTexture(photoTexture, locationToAttack.Address, DX9Renderer.ShaderEffect.GreyscaleAndDesaturatedTexture, new List<DX9Renderer.TexturePlus>() { photoOverlay }, 220, photoFrameOverlay, -20);
+          var processedPhoto = InterfaceManager.CreatePhotoTexture(photoTexture, locationToAttack.Address, DX9Renderer.ShaderEffect.Grayscale, new List<DX9Renderer.TexturePlus>() { photoOverlay }, 220, photoFrameOverlay, -20);
 
           var locationDiaryEntry = new Tortevik.DiaryManager.PhotoDiaryEntry(processedPhoto, locToScheduleInteriorPhotoPrint);
           Tortevik.DiaryManager.AddEntry(locationDiaryEntry);
         }        
       }
 
-      locationToAttack.Survivors.ToList().ForEach((s) => s.Kill(SurvivorManager.Survivor.DeathCauses.KilledByMilitary, null));
+      locationToAttack.Survivors.ToList().ForEach((s) => s.Kill(SurvivorManager.Survivor.DeathCauses.Injuries, null));
     }
   }
 

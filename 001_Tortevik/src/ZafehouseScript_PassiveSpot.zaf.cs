@@ -20,13 +20,13 @@ public class ZafehouseScript_PassiveSpot
 			if (loc.Survivors.Count > 0)
 				SpotCheck(loc);
 				
-			ItemCollection items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Spotting, false);
+			ItemCollection items = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Tool, false);
 			
 			foreach (var item in items)
 			{
 				if (item.Name == "Motion sensor")
 				{
-					foreach (var zombie in loc.GetAdjacentZombies(Location.ZombieFilters.Admitted))
+					foreach (var zombie in loc.GetAdjacentZombies(Location.ZombieFilters.Spotted))
 					{
 						zombie.Spot();
 					}
@@ -45,8 +45,8 @@ public class ZafehouseScript_PassiveSpot
 		// Factor in fortification
 		switch (loc.GetFortificationLevel())
 		{
-			case Location.FortificationLevels.Moderate: spotChance *= 2; break;
-			case Location.FortificationLevels.Light: spotChance *= 1.5f; break;
+			case Location.FortificationLevels.Fortified: spotChance *= 2; break;
+			case Location.FortificationLevels.Secured: spotChance *= 1.5f; break;
 		}
 		
 		int survivorsCount = loc.Survivors.Count;
@@ -64,7 +64,7 @@ public class ZafehouseScript_PassiveSpot
 			lookoutMultiplier = 0.3F;
 		}
 		
-		int admittedZombieCount = loc.GetAdjacentZombies(Location.ZombieFilters.Admitted).Count;
+		int admittedZombieCount = loc.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count;
 		
 		int numberOfZombiesSpotted = (int)Math.Ceiling(admittedZombieCount * (spotChance * relationshipMultiplier * lookoutMultiplier) * survivorsCount);
 		
@@ -73,7 +73,7 @@ public class ZafehouseScript_PassiveSpot
 		
 		
 		// Fewer zombies visible than should be spotted
-		int zombiesToUnspot = loc.GetAdjacentZombies(Location.ZombieFilters.Visible).Count - numberOfZombiesSpotted;
+		int zombiesToUnspot = loc.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count - numberOfZombiesSpotted;
 		
 		if (zombiesToUnspot < 0)
 		{

@@ -55,7 +55,7 @@ public class ZafehouseScript_RelationshipEvents
 			}
 			eDebug.Add("Is day", GameState.Time.IsDay);
 			
-			if (location.LocationType == LocationManager.LocationTypes.Pub)
+			if (location.LocationType == LocationManager.LocationTypes.Bar)
 			{
 				event_start_chance = event_start_chance * 3;
 				pos_rel_threshold -= 2;
@@ -72,12 +72,12 @@ public class ZafehouseScript_RelationshipEvents
 			}
 			
 			var f_level = location.GetFortificationLevel();
-			if (f_level == LocationManager.Location.FortificationLevels.High)
+			if (f_level == LocationManager.Location.FortificationLevels.Fortified)
 			{
 				pos_rel_threshold -= 1;
 				neg_rel_threshold -= 1;
 			}
-			else if (f_level == LocationManager.Location.FortificationLevels.Medium)
+			else if (f_level == LocationManager.Location.FortificationLevels.Secured)
 			{
 				pos_rel_threshold -= 1;
 			}
@@ -157,7 +157,7 @@ public class ZafehouseScript_RelationshipEvents
 						DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(
 							event_string,
 							location,
-							DiaryManager.DiaryEntry.DiaryEntryPriorities.low));
+							DiaryManager.DiaryEntry.DiaryEntryPriorities.Low));
 					}
 				}
 			}
@@ -381,7 +381,7 @@ public class ZafehouseScript_RelationshipEvents
 		foreach (var r in rooms)
 		{
 			var candidate_items = new ItemManager.ItemCollection();
-			foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Search))
+			foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious))
 			{
 				if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && i.Weight < 4)
 				{
@@ -453,7 +453,7 @@ public class ZafehouseScript_RelationshipEvents
 			else
 			{
 				var candidate_items = new ItemManager.ItemCollection();
-				foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Search))
+				foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious))
 				{
 					if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && i.Weight < 4)
 					{
@@ -740,9 +740,9 @@ public class ZafehouseScript_RelationshipEvents
 	private static Dictionary<GameManager.GameModes, bool> defaultHurtOptions =
 		new Dictionary<GameModes, bool>()
 		{
-			{GameManager.GameModes.GiantZafe, false},
-			{GameManager.GameModes.EasyGameObjectives, true},
-			{GameManager.GameModes.Explorer, true},
+			{GameManager.GameModes.Rescue, false},
+			{GameManager.GameModes.Repair, true},
+			{GameManager.GameModes.Survive, true},
 		}
 	;
 }

@@ -37,7 +37,7 @@ public class ZafehouseScript_Rescue {
 	public static void PeriodicEvent_Rescue_OnTrigger(ref DateTime next_trigger_date)
 	//Called when the object triggers
 	{
-		if (Tortevik.GameState.GameMode != Tortevik.GameManager.GameModes.LivingTheDream) {
+		if (Tortevik.GameState.GameMode != Tortevik.GameManager.GameModes.Rescue) {
 			next_trigger_date = next_trigger_date.AddYears(1);
 			return;
 		}
@@ -142,7 +142,7 @@ public class ZafehouseScript_Rescue {
                 new Tortevik.DiaryManager.StaticDiaryEntry(
                     output,
                     selected_location,
-                    Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Hidden
+                    Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.VeryLow
                 )
             );
 		}

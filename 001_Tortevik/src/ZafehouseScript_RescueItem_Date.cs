@@ -1,7 +1,5 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_Date
 {
@@ -13,7 +11,7 @@ public class ZafehouseScript_RescueItem_Date
         text = "Date";
         padding = new Padding(28, 28, 28, 28);
         textureReference = "tinynote";
-        font = InterfaceManager.GameFonts.FreeHand;
+        font = InterfaceManager.GameFonts.Handwritten;
         rescueGroup = "rescue";
     }
 

@@ -1,7 +1,5 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_DayOrNight
 {
@@ -13,7 +11,7 @@ public class ZafehouseScript_RescueItem_DayOrNight
         text = "DayOrNight";
         padding = new Padding(28, 28, 28, 28);
         textureReference = "tinynote2";
-        font = InterfaceManager.GameFonts.FreeHand;
+        font = InterfaceManager.GameFonts.Handwritten;
         rescueGroup = "rescue";
     }
 

@@ -1,10 +1,4 @@
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_Frequency
 {
@@ -15,7 +9,7 @@ public class ZafehouseScript_RescueItem_Frequency
         text = "Frequency";
         padding = new System.Windows.Forms.Padding(28, 28, 28, 28);
         textureReference = "tinynote3";
-        font = InterfaceManager.GameFonts.FormConversationF3;
+        font = InterfaceManager.GameFonts.HandwrittenSmall;
         rescueGroup = "rescue";
     }
 

@@ -6,11 +6,11 @@ public class ZafehouseScript_RescueItem_Location
 	{
 		//populate the name, rescue item type, text, padding, textureReference, rescueGroup.
 		name = "Location";
-		rescueItemType = Tortevik.RescueItemManager.RescueItemTypes.Appear;
+		rescueItemType = Tortevik.RescueItemManager.RescueItemTypes.Note;
 		text = "Location";
 		padding = new Padding(28, 28, 28, 28);
 		textureReference = "tinynote3";
-		font = Tortevik.InterfaceManager.GameFonts.textfont;
+		font = Tortevik.InterfaceManager.GameFonts.Typewriter;
 		rescueGroup = "rescue";
 	}
 

@@ -1,12 +1,7 @@
 using System.Windows.Forms;
-using Tortevik.ActivityManager;
 using Tortevik;
-using Tortevik.DiaryManager;
-using Tortevik.InterfaceManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.WorldManager;
+using static Tortevik.InterfaceManager;
+using static Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_Radio
 {
@@ -19,11 +14,11 @@ public class ZafehouseScript_RescueItem_Radio
         ref string rescueGroup)
     {
         name = "Radio";
-        rescueItemType = RescueItemTypes.Sound;
+        rescueItemType = RescueItemTypes.Note;
         text = "---------"; //will display info specific to station
         padding = new Padding(153, 95, 0, 0); //doesn't matter for sound
         textureReference = "radio";
-        font = GameFonts.Redo72;
+        font = GameFonts.Digital;
         rescueGroup = "rescue";
     }
 

@@ -1,15 +1,6 @@
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
-using Tortevik.InterfaceManager;
+using static Tortevik.RescueItemManager;
+using static Tortevik.InterfaceManager;
 
 using System.Windows.Forms;
 
@@ -27,11 +18,11 @@ public class ZafehouseScript_RescueItem_RepairMap
         )
         {
         name = "Map";
-        rescueItemType = RescueItemTypes.Map;
+        rescueItemType = RescueItemTypes.Note;
         text = "";
         padding = new Padding(153, 95, 0, 0);
         textureReference = "roadmap";
-        font = GameFonts.InteractionSmall;
+        font = GameFonts.HandwrittenSmall;
         rescueGroup = "repair";
         }
 

@@ -1,10 +1,5 @@
 using Tortevik;
 using System.Windows.Forms;
-using Tortevik.RescueItemManager;
-using Tortevik.ViewManager;
-using Tortevik.InterfaceManager;
-using Tortevik.ContinuityManager;
-using Tortevik.DebugManager;
 
 public class ZafehouseScript_RescueItem_RepairNote
 {
@@ -18,11 +13,11 @@ public class ZafehouseScript_RescueItem_RepairNote
         ref string rescueGroup)
 	{
 		name = "RepairNote";
-		rescueItemType = RescueItemManager.RescueItemTypes.Document;
+		rescueItemType = RescueItemManager.RescueItemTypes.Note;
 		text = "We need to find a vehicle. Once we find it, we can patch it up and get out of here.\n\nIt's a dangerous journey so we'll need to find a map before we leave.\n\nHopefully the scavengers who came before us left us something useful. ";
 		padding = new Padding(28, 28, 28, 28);
 		textureReference = "note1";
-		font = InterfaceManager.GameFonts.DiaryBlue;
+		font = InterfaceManager.GameFonts.Handwritten;
         rescueGroup = "repair";
 	}
 	

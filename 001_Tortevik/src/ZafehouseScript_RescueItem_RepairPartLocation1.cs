@@ -2,13 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.AudioManager;
-using Tortevik.InterfaceManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.ItemManager;
-using Tortevik.RescueItemManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.InterfaceManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.RescueItemManager;
 
 // This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here
 
@@ -23,11 +20,11 @@ public class ZafehouseScript_RescueItem_RepairPartLocation1
     public static void RescueItem_RepairPartLocation1_Initialise(ref string name, ref RescueItemTypes rescueItemType, ref string text, ref Padding padding, ref string textureReference, ref GameFonts font, ref string rescueGroup)
     {
         name = "PartLocation1";
-        rescueItemType = RescueItemTypes.InterfaceNotification;
+        rescueItemType = RescueItemTypes.Note;
         text = "PartLocation1";
         padding = new Padding(28, 28, 28, 28);
         textureReference = "tinynote2";
-        font = GameFonts.SmallCaps;
+        font = GameFonts.HandwrittenSmallBold;
         rescueGroup = "repair";
     }
 

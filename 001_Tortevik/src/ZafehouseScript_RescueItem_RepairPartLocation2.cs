@@ -5,11 +5,11 @@ public class ZafehouseScript_RescueItem_RepairPartLocation2
     public static void RescueItem_RepairPartLocation2_Initialise(ref string name, ref Tortevik.RescueItemManager.RescueItemTypes rescueItemType, ref string text, ref System.Windows.Forms.Padding padding, ref string textureReference, ref Tortevik.InterfaceManager.GameFonts font, ref string rescueGroup)
     {
         name = "PartLocation2";
-        rescueItemType = Tortevik.RescueItemManager.RescueItemTypes.Paper;
+        rescueItemType = Tortevik.RescueItemManager.RescueItemTypes.Note;
         text = "PartLocation2";
         padding = new System.Windows.Forms.Padding(40, 28, 28, 28);
         textureReference = "newnote2";
-        font = Tortevik.InterfaceManager.GameFonts.Yellowpencil;
+        font = Tortevik.InterfaceManager.GameFonts.HandwrittenBold;
         rescueGroup = "repair";
     }
 

@@ -1,7 +1,5 @@
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_RepairPartLocation3
 {
@@ -13,7 +11,7 @@ public class ZafehouseScript_RescueItem_RepairPartLocation3
         text = "PartLocation3";
         padding = new Padding(28, 28, 28, 28);
         textureReference = "newnote1";
-        font = InterfaceManager.GameFonts.FreeHand;
+        font = InterfaceManager.GameFonts.Handwritten;
         rescueGroup = "repair";
     }
 

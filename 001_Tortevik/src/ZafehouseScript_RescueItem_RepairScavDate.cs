@@ -2,9 +2,8 @@ using System;
 using System.Windows.Forms;
 
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.RescueItemManager;
-using Tortevik.InterfaceManager;
+using static Tortevik.RescueItemManager;
+using static Tortevik.InterfaceManager;
 
 public class ZafehouseScript_RescueItem_RepairScavDate {
 
@@ -19,13 +18,13 @@ public class ZafehouseScript_RescueItem_RepairScavDate {
 	) {
 		name = "ScavDate";
 		// Entry
-		rescueItemType = RescueItemManager.RescueItemTypes.Set;
+		rescueItemType = RescueItemManager.RescueItemTypes.Note;
 		// Contents
 		text = "ScavDate";
 		padding = new Padding(28, 28, 28, 28);
 		// Texture
 		textureReference = "tinynote";
-		font = GameFonts.Bold3;
+		font = GameFonts.HandwrittenBold;
 		rescueGroup = "repair";
 	}
 

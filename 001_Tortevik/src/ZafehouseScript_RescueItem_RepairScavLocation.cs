@@ -1,13 +1,6 @@
 using Tortevik;
-using Tortevik.Rooms.Data;
-using Tortevik.ItemManager;
-using Tortevik.RescueItemManager;
-using Tortevik.NoteManager;
-using Tortevik.InterfaceManager;
-using Tortevik.TaskManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.InterfaceManager;
 using System.Windows.Forms;
-using Tortevik.LocationManager;
 
 public class ZafehouseScript_RescueItem_RepairScavLocation
 {
@@ -15,11 +8,11 @@ public class ZafehouseScript_RescueItem_RepairScavLocation
         ref string text, ref Padding padding, ref string textureReference, ref GameFonts font, ref string rescueGroup)
     {
         name = "ScavLocation";
-        rescueItemType = RescueItemManager.RescueItemTypes.PAGE;
+        rescueItemType = RescueItemManager.RescueItemTypes.Note;
         text = "ScavLocation";
         padding = new System.Windows.Forms.Padding(28, 28, 28, 28);
         textureReference = "tinynote";
-        font = GameFonts.HANDNOTE16;
+        font = GameFonts.HandwrittenLarge;
         rescueGroup = "repair";
     }
 

@@ -1,11 +1,5 @@
 using System;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
 
 public class ZafehouseScript_RescueItem_RepairScavTime
 {
@@ -16,7 +10,7 @@ public class ZafehouseScript_RescueItem_RepairScavTime
         text = "ScavTime";
         padding = new System.Windows.Forms.Padding(28, 28, 28, 28);
         textureReference = "tinynote";
-        font = InterfaceManager.GameFonts.FormConversationF3;
+        font = InterfaceManager.GameFonts.HandwrittenSmall;
         rescueGroup = "repair";
     }
 

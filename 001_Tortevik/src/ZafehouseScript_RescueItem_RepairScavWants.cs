@@ -8,7 +8,7 @@ public class ZafehouseScript_RescueItem_RepairScavWants
     public static void RescueItem_RepairScavWants_Initialise(ref string name, ref RescueItemTypes rescueItemType, ref string text, ref Padding padding, ref string textureReference, ref GameFonts font, ref string rescueGroup)
     {
         name = "ScavWants";
-        rescueItemType = RescueItemTypes.Generic;
+        rescueItemType = RescueItemTypes.Note;
         text = "ScavWants";
         padding = new Padding( 28
             , 28
@@ -16,7 +16,7 @@ public class ZafehouseScript_RescueItem_RepairScavWants
             , 28
             );
         textureReference = "tinynote";
-        font = GameFonts._8BITWONDER;
+        font = GameFonts.DigitalSmall;
         rescueGroup = "repair";
     }
 

@@ -1,14 +1,6 @@
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.FormManager;
-using Tortevik.EventManager;
-using Tortevik.LocationManager;
-using Tortevik.ShopManager;
-using Tortevik.ScriptManager;
-using Tortevik.DebugManager;
-using Tortevik.MapManager;
-using Tortevik.RescueItemManager;
-using Tortevik.InterfaceManager;
+using static Tortevik.RescueItemManager;
+using static Tortevik.InterfaceManager;
 
 using System.Windows.Forms;
 using System.Drawing;
@@ -29,9 +21,9 @@ public class ZafehouseScript_RescueItem_RepairVehiclePhoto
         name = "RepairVehiclePhoto";
         text = "";
         padding = new Padding(28, 28, 28, 28);
-        font = GameFonts.InteractionMedium;
+        font = GameFonts.HandwrittenLarge;
         rescueGroup = "repair";
-        rescueItemType = RescueItemTypes.Image;
+        rescueItemType = RescueItemTypes.Photo;
         textureReference = "blank_photo.png";
         }
 

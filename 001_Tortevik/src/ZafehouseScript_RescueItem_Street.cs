@@ -6,11 +6,11 @@ using Tortevik;
      public static void RescueItem_Street_Initialise(ref string name, ref RescueItemManager.RescueItemTypes rescueItemType, ref string text, ref System.Windows.Forms.Padding padding, ref string textureReference, ref InterfaceManager.GameFonts font, ref string rescueGroup)
      {
          name = "Street";
-         rescueItemType = RescueItemManager.RescueItemTypes.FixedTitle;
+         rescueItemType = RescueItemManager.RescueItemTypes.Note;
          text = "Street";
          padding = new System.Windows.Forms.Padding(28, 28, 28, 28);
          textureReference = "tinynote";
-         font = InterfaceManager.GameFonts.FormattedText;
+         font = InterfaceManager.GameFonts.TypewriterBold;
          rescueGroup = "rescue";
      }
 	 #endregion 

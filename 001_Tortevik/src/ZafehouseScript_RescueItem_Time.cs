@@ -1,8 +1,6 @@
 using Tortevik;
-using Tortevik.RescueItemManager;
-using Tortevik.ItemManager;
-using Tortevik.InterfaceManager;
-using Tortevik.GraphicsEffectsManager;
+using static Tortevik.RescueItemManager;
+using static Tortevik.InterfaceManager;
 using System.Windows.Forms;
 
 public class ZafehouseScript_RescueItem_Time
@@ -10,11 +8,11 @@ public class ZafehouseScript_RescueItem_Time
     public static void RescueItem_Time_Initialise(ref string name, ref RescueItemTypes rescueItemType, ref string text, ref Padding padding, ref string textureReference, ref GameFonts font, ref string rescueGroup)
     {
         name = "Time";
-        rescueItemType = RescueItemTypes.DYNAMIC;
+        rescueItemType = RescueItemTypes.Note;
         text = "Time";
         padding = new Padding(28, 28, 28, 28);
         textureReference = "tinynote2";
-        font = GameFonts.SMALLPLAIN;
+        font = GameFonts.HandwrittenSmall;
         rescueGroup = "rescue";
     }
 

@@ -2,21 +2,12 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.TaskManager;
-using  Tortevik.TaskManager.Tasks;
-using Tortevik.SurvivorManager;
-using  Tortevik.SurvivorManager.Behaviours;
-using Tortevik.LocationManager;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
-using Tortevik.DebugManager;
+using static Tortevik.GameManager;
 using EntryPriorities = Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities;
 
 public class ZafehouseScript_ResourceEvents
 {
-    private static List<GameModes> allowedModes = new List<GameModes> {GameModes.Skirmish};
+    private static List<GameModes> allowedModes = new List<GameModes> {GameModes.Survive};
     
     private static string lastFoodProductionKey = "LastFoodProduction";
     private static float foodProduceDelay = 6f;

@@ -10,7 +10,7 @@ public class ZafehouseScript_RumourEvents
 	static int daysBetweenEvents = 1;
 	static int minDaysBeforeFade = RescueVariables.rumourFadeDelayMin;
 	static int maxDaysBeforeFade = RescueVariables.rumourFadeDelayMax;
-	static List<GameManager.GameModes> allowedModes = new List<GameManager.GameModes>() { GameManager.GameModes.Hardcore, GameManager.GameModes.Rescue, GameManager.GameModes.Story };
+	static List<GameManager.GameModes> allowedModes = new List<GameManager.GameModes>() { GameManager.GameModes.Repair, GameManager.GameModes.Rescue, GameManager.GameModes.Survive };
 
 	public static void PeriodicEvent_RumourEvents_Initialise (ref DateTime first_trigger_date)
 	{

@@ -1,24 +1,11 @@
 using System;
-using Tortevik.SurvivorManager;
-using Tortevik.GameManager;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.GameManager;
+using static Tortevik.DiaryManager;
 using System.Collections.Generic;
-using Tortevik.RescueItemManager;
 using System.Windows.Forms;
-using Tortevik.InterfaceManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.BuildingManager;
-using Tortevik.VehicleManager;
-using Tortevik.ItemManager.DatabaseEntryParents;
-using Tortevik.GameImplement;
-using Tortevik.ActionManager;
 using System.Linq;
-using Tortevik.NoiseManager;
-using Tortevik.ItemManager.DatabaseEntries;
 using Tortevik;
-using Tortevik.BattleManager;
 
 /*
  * Helper class for ZafehouseRumourScripts. A mess of Rumour_'s.
@@ -91,7 +78,7 @@ public class ZafehouseScript_Rumour_Activism
         }
 
         eb.AddString(impact_string);
-        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.DiaryPriority);
+        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
     }
 
     private static string RetrieveFinalRumourString(Survivor s, Dictionary<string, string> choices)

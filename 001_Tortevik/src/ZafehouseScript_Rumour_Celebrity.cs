@@ -187,9 +187,9 @@ public class ZafehouseScript_Rumour_Celebrity
 
         Dictionary<Tortevik.SurvivorManager.WealthLevels, string> wealthRemap = new Dictionary<Tortevik.SurvivorManager.WealthLevels, string>
         {
-            { Tortevik.SurvivorManager.WealthLevels.Middle, "middle-class" },
+            { Tortevik.SurvivorManager.WealthLevels.MiddleClass, "middle-class" },
             { Tortevik.SurvivorManager.WealthLevels.Poor, "poor" },
-            { Tortevik.SurvivorManager.WealthLevels.Wealthy, "wealthy" }
+            { Tortevik.SurvivorManager.WealthLevels.Rich, "wealthy" }
         };
 
         if (genderRemap.ContainsValue(attribute))

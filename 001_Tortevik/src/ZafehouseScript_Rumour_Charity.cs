@@ -1,9 +1,8 @@
 using System;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
-using Tortevik.SurvivorManager;
+using static Tortevik.DebugManager;
+using static Tortevik.SurvivorManager;
 
 using EntryPriorities = Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities;
 public class ZafehouseScript_Rumour_Charity
@@ -58,7 +57,7 @@ public class ZafehouseScript_Rumour_Charity
             }
 
             entry.AddString(impactString);
-            entry.WriteToDiary(EntryPriorities.Never);
+            entry.WriteToDiary(EntryPriorities.VeryLow);
             
         }
 
@@ -158,19 +157,19 @@ public class ZafehouseScript_Rumour_Charity
         {
             //age
             Dictionary<Ages, string> ages_dict = new Dictionary<Ages, string>();
-            ages_dict.Add(Ages.MiddleAge, "the middle-aged");
-            ages_dict.Add(Ages.Senior, "the elderly");
-            ages_dict.Add(Ages.Young, "young people");
+            ages_dict.Add(Ages.MiddleAgedPeople, "the middle-aged");
+            ages_dict.Add(Ages.OlderPeople, "the elderly");
+            ages_dict.Add(Ages.YoungerPeople, "young people");
 
             //education
             Dictionary<EducationLevels, string> education_levels_dict = new Dictionary<EducationLevels, string>();
 
-            education_levels_dict.Add(EducationLevels.AtRiskKids, "uneducated");
-            education_levels_dict.Add(EducationLevels.NoEducation, "uneducated");
-            education_levels_dict.Add(EducationLevels.SomeEducation, "uneducated");
+            education_levels_dict.Add(EducationLevels.Uneducated, "uneducated");
+            education_levels_dict.Add(EducationLevels.PrimarySchool, "uneducated");
+            education_levels_dict.Add(EducationLevels.HighSchool, "uneducated");
 
-            education_levels_dict.Add(EducationLevels.StemEducated, "educated");
-            education_levels_dict.Add(EducationLevels.FineArtsEducated, "educated");
+            education_levels_dict.Add(EducationLevels.Tertiary, "educated");
+            education_levels_dict.Add(EducationLevels.University, "educated");
 
             //sexual orientation
             Dictionary<SexualOrientations, string> sexual_orientations_dict = new Dictionary<SexualOrientations, string>();
@@ -185,8 +184,8 @@ public class ZafehouseScript_Rumour_Charity
             //wealth
             Dictionary<WealthLevels, string> wealth_levels_dict = new Dictionary<WealthLevels, string>();
             wealth_levels_dict.Add(WealthLevels.MiddleClass, "middle-class");
-            wealth_levels_dict.Add(WealthLevels.Penniless, "poor");
-            wealth_levels_dict.Add(WealthLevels.WellOff, "wealthy");
+            wealth_levels_dict.Add(WealthLevels.Poor, "poor");
+            wealth_levels_dict.Add(WealthLevels.Rich, "wealthy");
 
             if (ages_dict.ContainsValue(attribute))
             {
@@ -354,13 +353,13 @@ public class ZafehouseScript_Rumour_Charity
 
         private static bool IsRacist(Survivor s)
             {
-                if (s.IsPrejudiceAgainst(Ancestries.Afro))
+                if (s.IsPrejudiceAgainst(Ancestries.African))
                     return true;
 
-                if (s.IsPrejudiceAgainst(Ancestries.Asian))
+                if (s.IsPrejudiceAgainst(Ancestries.EastAsian))
                     return true;
 
-                if (s.IsPrejudiceAgainst(Ancestries.Hispanic))
+                if (s.IsPrejudiceAgainst(Ancestries.CentralAndSouthAsian))
                     return true;
 
                 if (s.IsPrejudiceAgainst(Ancestries.MiddleEastern))
@@ -369,7 +368,7 @@ public class ZafehouseScript_Rumour_Charity
                 if (s.IsPrejudiceAgainst(Ancestries.NativeAmerican))
                     return true;
 
-                if (s.IsPrejudiceAgainst(Ancestries.Caucasian))
+                if (s.IsPrejudiceAgainst(Ancestries.European))
                     return true;
 
                 return false;

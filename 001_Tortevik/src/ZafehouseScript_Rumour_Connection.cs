@@ -209,11 +209,11 @@ using static Tortevik.SurvivorManager;
 			ps.ApplyNegativeExperience(5);
 
 			foreach (Survivor s in s_s) {
-				if (GetPrejudiceDirection(s, cousin) == PrejudiceDirection.Superiority && GetPrejudiceDirection(s, rumoured_s) != PrejudiceDirection.Superiority) {
+				if (GetPrejudiceDirection(s, cousin) == PrejudiceDirection.FirstToSecond && GetPrejudiceDirection(s, rumoured_s) != PrejudiceDirection.FirstToSecond) {
 					SurvivorCollection r1 = new SurvivorCollection(){s, rumoured_s};
 					r1.ApplyPositiveExperience(2);
 					sups1.Add(s);
-				} else if (GetPrejudiceDirection(s, rumoured_s) == PrejudiceDirection.Superiority && GetPrejudiceDirection(s, cousin) != PrejudiceDirection.Superiority) {
+				} else if (GetPrejudiceDirection(s, rumoured_s) == PrejudiceDirection.FirstToSecond && GetPrejudiceDirection(s, cousin) != PrejudiceDirection.FirstToSecond) {
 					SurvivorCollection r1 = new SurvivorCollection(){s, cousin};
 					r1.ApplyPositiveExperience(2);
 					sups2.Add(s);
@@ -235,11 +235,11 @@ using static Tortevik.SurvivorManager;
 			SurvivorCollection nsups2 = new SurvivorCollection();
 
 			foreach (Survivor s in s_s) {
-				if (GetPrejudiceDirection(s, cousin) == PrejudiceDirection.Superiority && GetPrejudiceDirection(s, rumoured_s) != PrejudiceDirection.Superiority) {
+				if (GetPrejudiceDirection(s, cousin) == PrejudiceDirection.FirstToSecond && GetPrejudiceDirection(s, rumoured_s) != PrejudiceDirection.FirstToSecond) {
 					SurvivorCollection r1 = new SurvivorCollection(){s, rumoured_s};
 					r1.ApplyNegativeExperience(2);
 					nsups1.Add(s);
-				} else if (GetPrejudiceDirection(s, rumoured_s) == PrejudiceDirection.Superiority && GetPrejudiceDirection(s, cousin) != PrejudiceDirection.Superiority) {
+				} else if (GetPrejudiceDirection(s, rumoured_s) == PrejudiceDirection.FirstToSecond && GetPrejudiceDirection(s, cousin) != PrejudiceDirection.FirstToSecond) {
 					SurvivorCollection r1 = new SurvivorCollection(){s, cousin};
 					r1.ApplyNegativeExperience(2);
 					nsups2.Add(s);

@@ -3,19 +3,8 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Media;
 using Tortevik;
-using Tortevik.AudioManager;
-using Tortevik.ActivityManager;
-using Tortevik.ConversationManager;
-using Tortevik.DebugManager;
-using Tortevik.DiaryManager;
-using Tortevik.InterfaceManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.RescueItemManager;
-using Tortevik.Utilities;
-using Tortevik.WorldManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.SurvivorManager;
 
 public class ZafehouseScript_Rumour_Crime
 {
@@ -75,7 +64,7 @@ public class ZafehouseScript_Rumour_Crime
         
         eb.AddString(final);
         
-        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
     }
     
     
@@ -205,11 +194,11 @@ public class ZafehouseScript_Rumour_Crime
     private static bool Demographics(string attribute, Survivor s, bool check_prejudices)
     {
         var education = new Dictionary<EducationLevels, string>();
-		education.Add(EducationLevels.NoFurtherEducation, "uneducated");
-		education.Add(EducationLevels.HighSchoolEducated, "uneducated");
-		education.Add(EducationLevels.UniversityEducated, "uneducated");
-		education.Add(EducationLevels.CollegeEducated, "educated");
-		education.Add(EducationLevels.MastersEducated, "educated");
+		education.Add(EducationLevels.Uneducated, "uneducated");
+		education.Add(EducationLevels.PrimarySchool, "uneducated");
+		education.Add(EducationLevels.HighSchool, "uneducated");
+		education.Add(EducationLevels.Tertiary, "educated");
+		education.Add(EducationLevels.University, "educated");
 
         var orientation = new Dictionary<SexualOrientations, string>();
         orientation.Add(SexualOrientations.Gay, "gay");
@@ -222,7 +211,7 @@ public class ZafehouseScript_Rumour_Crime
         var wealth = new Dictionary<WealthLevels, string>();
         wealth.Add(WealthLevels.MiddleClass, "middle-class");
         wealth.Add(WealthLevels.Poor, "poor");
-        wealth.Add(WealthLevels.Wealthy, "wealthy");
+        wealth.Add(WealthLevels.Rich, "wealthy");
 
         if(education.ContainsValue(attribute))
         {  
@@ -419,32 +408,32 @@ public class ZafehouseScript_Rumour_Crime
     
     private static bool IsRacist(Survivor s)
     {
-        if(s.IsPrejudiceAgainst(Ancestries.APandacian))
+        if(s.IsPrejudiceAgainst(Ancestries.African))
         {
             return true;
         }
         
-        if(s.IsPrejudiceAgainst(Ancestries.InuitPygmy))
+        if(s.IsPrejudiceAgainst(Ancestries.NativeAmerican))
         {
             return true;
         }
         
-        if(s.IsPrejudiceAgainst(Ancestries.SapiensCelt))
+        if(s.IsPrejudiceAgainst(Ancestries.European))
         {
             return true;
         }
         
-        if(s.IsPrejudiceAgainst(Ancestries.SapiensMarmottian))
+        if(s.IsPrejudiceAgainst(Ancestries.MiddleEastern))
         {
             return true;
         }
         
-        if(s.IsPrejudiceAgainst(Ancestries.SemaiChinese))
+        if(s.IsPrejudiceAgainst(Ancestries.EastAsian))
         {
             return true;
         }
         
-        if(s.IsPrejudiceAgainst(Ancestries.SemaiJapanese))
+        if(s.IsPrejudiceAgainst(Ancestries.CentralAndSouthAsian))
         {
             return true;
         }

@@ -1,15 +1,10 @@
 using System;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using  Tortevik.SurvivorManager.Behaviours;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
-using Tortevik.DebugManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
 using EntryPriorities = Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities;
 
 public class ZafehouseScript_SelfMedicate
@@ -46,7 +41,7 @@ public class ZafehouseScript_SelfMedicate
                 var painKillers = l.GetAllItems()
                     .GetItemsOfType(Item.GameItemTypes.Medicine)
                     .GetItemsOfType(Item.GameItemTypes.Medicine)
-                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Scavenger);
+                    .GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
                 foreach(var item in painKillers) 
                 {
@@ -56,7 +51,7 @@ public class ZafehouseScript_SelfMedicate
                         medicineItems.Add(item);
                         s.Treat(item);
 
-                        if (s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.NotInfected)
+                        if (s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.None)
                         {
                             if (!infectionLocationPairs.ContainsKey(l))
                             {

@@ -63,12 +63,12 @@ public class ZafehouseScript_Task_BarricadeEntrances
          * can be set to value two personalities higher than others, or just one. To do this in a task script:
         */
         personalityRequirements = new SurvivorManager.SurvivorPersonality(
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Primary,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Secondary,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Tertiary,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Tertiary,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Tertiary,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Practical);            
+            SurvivorManager.SurvivorPersonality.RIASECPriority.High,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.None);            
             
         /*
          * statisticsRequirements specify the SURVIVOR stat requirements needed to carry out this task.
@@ -98,7 +98,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
         isIdleTask = false;
         extraParameters.Add("Gerund", "Barricading entrances"); // Describes what's happening to impartial observers. The task name is "Scavenging" by default.        
         extraParameters.Add("ConditionsText", "Requires barricades or enough furniture to be converted into barricades.");
-        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.High);
+        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.Large);
     }
 
     public static bool Task_BarricadeEntrances_Conditions(ref Task _t)
@@ -283,10 +283,10 @@ public class ZafehouseScript_Task_BarricadeEntrances
         var loc = _t.Location;
 
         string barricade_strategy = _t.GetDynamicVariableObject<string>("barricade_strategy");   
-        MapManager.Loudness defaultLoudness = MapManager.Loudness.Noteworthy;
+        MapManager.Loudness defaultLoudness = MapManager.Loudness.Medium;
 
         if (barricade_strategy == "slow")
-            defaultLoudness = MapManager.Loudness.Faint;
+            defaultLoudness = MapManager.Loudness.VeryLow;
         
         if (!_t.Location.CustomValues.ContainsKey("last_tick"))
             _t.Location.CustomValues.Add("last_tick", 1);
@@ -324,7 +324,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
 
                 s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tool, "BarricadingBonus", defaultLoudness);
 
-                var barricadingTools = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Barricade).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible);
+                var barricadingTools = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Barricade).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
                 if(barricadingTools.Count > 0)
                 {
@@ -352,7 +352,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
                             }
                         }
                     }
-                    else if (currentEntrance.BarricadeQuality != Tortevik.LocationManager.Location.Entrance.EntryBarricadeQualities.ExtremelyFortified)
+                    else if (currentEntrance.BarricadeQuality != Tortevik.LocationManager.Location.Entrance.EntryBarricadeQualities.Fortified)
                     {
                         int requiredQualityRemaining = currentEntrance.BarricadeQualityUpgradeRequirement - currentEntrance.BarricadeQualityUpgradeLevel;
 
@@ -429,7 +429,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
                         summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.Fabric, 0);
                         summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.Glass, 0);
                         summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.Metal, 0);
-                        summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.None, 0);
+                        summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.Plastic, 0);
                         summaryReport.Add(Item.FurnitureProperties.FurnitureMaterials.Wood, 0);                        
 
                         foreach (Item barricadePiece in demolitionProduce)
@@ -440,7 +440,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
                                 summaryReport[barricadePiece.GetProperty<Item.BarricadeProperties>().Material] += 1;
                         }
 
-                        summaryReport.Sort(GameManager.Collections.SortModes.SortByScoreDescending);
+                        summaryReport.Sort(GameManager.Collections.SortModes.Descending);
 
                         String materialsStr = "";
                         String materialsStr2 = "";
@@ -647,19 +647,19 @@ public class ZafehouseScript_Task_BarricadeEntrances
                 
                 switch (entrance.Accessibility)
                 {
-                    case LocationManager.Location.Entrance.EntryAccessibilities.Disabled:
+                    case LocationManager.Location.Entrance.EntryAccessibilities.VeryEasy:
                         score += 10000;
                         break;
-                    case LocationManager.Location.Entrance.EntryAccessibilities.HardToBarricade:
+                    case LocationManager.Location.Entrance.EntryAccessibilities.Easy:
                         score += 1000;
                         break;
-                    case LocationManager.Location.Entrance.EntryAccessibilities.Restricted:
+                    case LocationManager.Location.Entrance.EntryAccessibilities.Moderate:
                         score += 100;
                         break;
-                    case LocationManager.Location.Entrance.EntryAccessibilities.Unlocked:
+                    case LocationManager.Location.Entrance.EntryAccessibilities.Hard:
                         score += 10;
                         break;
-                    case LocationManager.Location.Entrance.EntryAccessibilities.Open:
+                    case LocationManager.Location.Entrance.EntryAccessibilities.VeryHard:
                         score += 5;
                         break;                        
                 }
@@ -688,25 +688,25 @@ public class ZafehouseScript_Task_BarricadeEntrances
                 // Factor in the quality of the barricades. The lower the quality, the higher the score.
                 switch (entrance.BarricadeQuality)
                 {        
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.NoBarricade:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.None:
                         score += 7;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Pitiful:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Weak:
                         score += 6;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Minimal:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Light:
                         score += 5;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Decent:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Moderate:
                         score += 4;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.ReasonablyRestricting:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Heavy:
                         score += 3;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.PrettyFortified:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Reinforced:
                         score += 2;
                         break;
-                    case LocationManager.Location.Entrance.EntryBarricadeQualities.ExtremelyFortified:
+                    case LocationManager.Location.Entrance.EntryBarricadeQualities.Fortified:
                         score += 1;
                         break;
                 }
@@ -739,7 +739,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
 
         effectiveness += effectiveness * (survivorPoints / 100f);
 
-        if (_t.Location.LocationType == LocationManager.LocationTypes.SchoolOffice)
+        if (_t.Location.LocationType == LocationManager.LocationTypes.School)
         {
             effectiveness = effectiveness * 1.5f;
         }
@@ -788,11 +788,11 @@ public class ZafehouseScript_Task_BarricadeEntrances
                         foreach (var toolItem in sounds)
                         {
                             if(item.Name.ToLower().Contains(toolItem.Key))
-                                AudioManager.Play(sounds[toolItem.Key], AudioManager.VolumeLevels.Noteworthy, true);
+                                AudioManager.Play(sounds[toolItem.Key], AudioManager.VolumeLevels.Medium, true);
                         }
                         
                         if(property_type == "DemolitionBonus")
-                            AudioManager.Play(sounds["demolition"], AudioManager.VolumeLevels.Noteworthy, true);                        
+                            AudioManager.Play(sounds["demolition"], AudioManager.VolumeLevels.Medium, true);                        
 
 
                         _t.Location.MakeNoise(item.NoiseOnUse, true);
@@ -806,7 +806,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
     {
         if (frequency > GameManager.Random.Next(0, 100))
         {
-            _t.Location.MakeNoise(MapManager.Loudness.Faint, true);
+            _t.Location.MakeNoise(MapManager.Loudness.VeryLow, true);
         }
     }
 

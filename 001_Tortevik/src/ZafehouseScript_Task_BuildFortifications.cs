@@ -28,19 +28,19 @@ public class ZafehouseScript_Task_BuildFortifications
         tickInterval = 1 * 60;
 
         personalityRequirements = new SurvivorManager.SurvivorPersonality(
-            SurvivorManager.SurvivorPersonality.RIASECPriority.DISLIKE,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.INDIFFERENT,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.LIKE,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.LIKE,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.LIKE,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.STRONGLY_LIKE);
+            SurvivorManager.SurvivorPersonality.RIASECPriority.None,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.High);
 
         statisticsRequirements = new SurvivorManager.Survivor.SurvivorStatistics(3, 2, 2, 1, null);
 
         isIdleTask = false;
         extraParameters.Add("Gerund", "Building fortifications");
         extraParameters.Add("ConditionsText", "Requires a fortified location and enough furniture to be converted into fortification materials.");
-        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.High);
+        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.Large);
     }
 
     public static bool Task_BuildFortifications_Conditions(ref TaskManager.Task _t)
@@ -59,7 +59,7 @@ public class ZafehouseScript_Task_BuildFortifications
         if (incompleteFortifications.Count == 0)
             return false;
 
-        if (l.DiscoveryState == LocationManager.DiscoveryStates.Explored && l.Survivors.Count > 0 && l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.High)
+        if (l.DiscoveryState == LocationManager.DiscoveryStates.Investigated && l.Survivors.Count > 0 && l.GetFortificationLevel() == LocationManager.Location.FortificationLevels.Fortified)
         {
             if (l.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Furniture).Count > 0
                 || ItemManager.GetValidBarricadeFurnitureFromLocation(l).Count > 0)
@@ -128,7 +128,7 @@ public class ZafehouseScript_Task_BuildFortifications
     {
         EntryBuilder e = new EntryBuilder(_t.Location);
         e.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.LOW);
+        e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low);
     }
 
     public static bool Task_BuildFortifications_OnSimulationTick(ref TaskManager.Task _t)
@@ -171,7 +171,7 @@ public class ZafehouseScript_Task_BuildFortifications
         {
             EntryBuilder e = new EntryBuilder(_t.Location);
             e.AddString(_t.AssignedSurvivors.ToString() + " have completed all available fortification upgrades. ");
-            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.LOW);
+            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low);
             _t.AssignedSurvivors.Clear();
             return false;
         }
@@ -211,7 +211,7 @@ public class ZafehouseScript_Task_BuildFortifications
             }
 
             //Do we have furniture available to barricade?
-            ItemManager.ItemCollection furnitureAvailableToBarricade = _t.Location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Furniture).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Visible);
+            ItemManager.ItemCollection furnitureAvailableToBarricade = _t.Location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Furniture).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
             if (furnitureAvailableToBarricade.Count == 0)
             {
@@ -222,7 +222,7 @@ public class ZafehouseScript_Task_BuildFortifications
                 {
                     EntryBuilder e = new EntryBuilder(_t.Location);
                     e.AddString("There's nothing left to break down, so " + _t.AssignedSurvivors.ToString() + " stopped building fortifications.");
-                    e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.LOW);
+                    e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low);
                     _t.AssignedSurvivors.Clear();
                     SetFortTypeBeingWorkedOn(_t.Location, FortificationManager.FortificationTypes.NONE);
                     return false;
@@ -234,7 +234,7 @@ public class ZafehouseScript_Task_BuildFortifications
                 {
                     ItemManager.Item furnitureBroken = new ItemManager.Item();
 
-                    furnitureBroken = ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, MapManager.Loudness.Maximum);
+                    furnitureBroken = ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, MapManager.Loudness.VeryHigh);
 
                     MakeBarricadingNoise(_t, "DemolitionBonus");
 
@@ -261,7 +261,7 @@ public class ZafehouseScript_Task_BuildFortifications
                         }
                     }
 
-                    furnitureAvailableToBarricade = _t.Location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Furniture).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Visible); //Get available furniture again
+                    furnitureAvailableToBarricade = _t.Location.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Furniture).GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious); //Get available furniture again
                 }
                 else
                 {
@@ -271,7 +271,7 @@ public class ZafehouseScript_Task_BuildFortifications
 
             neverBrokeFurniture = false;
 
-            s.AssignItemWithBestProperty(_t, ItemManager.Item.GameItemTypes.Tool, bestToolPropertyKey, MapManager.Loudness.Maximum);
+            s.AssignItemWithBestProperty(_t, ItemManager.Item.GameItemTypes.Tool, bestToolPropertyKey, MapManager.Loudness.VeryHigh);
 
             int numFurnitureToBarricade = (int)Math.Ceiling((_t.TickInterval / 60f * demolitionAttemptsPerHour));
 
@@ -318,7 +318,7 @@ public class ZafehouseScript_Task_BuildFortifications
             EntryBuilder e = new EntryBuilder(_t.Location);
             e.AddString(_t.AssignedSurvivors.ToString() + " tried unsuccessfully to break furniture down into fortification materials. ");
 
-            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.LOW);
+            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low);
         }
         else
         {
@@ -430,7 +430,7 @@ public class ZafehouseScript_Task_BuildFortifications
             EntryBuilder e = new EntryBuilder(_t.Location);
             e.AddString(s_broke);
             e.AddString(s_made);
-            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.LOW);
+            e.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Low);
         }
 
         if (GetFortTypeBeingWorkedOn(_t.Location) == FortificationManager.FortificationTypes.NONE)
@@ -535,7 +535,7 @@ public class ZafehouseScript_Task_BuildFortifications
     {
         if (frequency > GameManager.Random.Next(0, 100))
         {
-            _t.Location.MakeNoise(MapManager.Loudness.Searching);
+            _t.Location.MakeNoise(MapManager.Loudness.Low);
         }
     }
 
@@ -565,11 +565,11 @@ public class ZafehouseScript_Task_BuildFortifications
         ItemManager.ItemCollection returnvalue = ItemManager.FurnitureToBarricadesAndScrapForTask(furniture, _t);
 
         Tortevik.GameManager.Collections.ScoreCollection<ItemManager.Item.FurnitureProperties.FurnitureMaterials> materialCount = new Tortevik.GameManager.Collections.ScoreCollection<ItemManager.Item.FurnitureProperties.FurnitureMaterials>();
-        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.FABRIC, 0);
-        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.GLASS, 0);
-        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.METAL, 0);
-        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.UNSPECIFIED, 0);
-        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.WOOD, 0);
+        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.Fabric, 0);
+        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.Glass, 0);
+        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.Metal, 0);
+        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.Plastic, 0);
+        materialCount.Add(ItemManager.Item.FurnitureProperties.FurnitureMaterials.Wood, 0);
 
         foreach (ItemManager.Item chunk in returnvalue.Where(chunk => chunk.PrimaryItemType == ItemManager.Item.GameItemTypes.Furniture))
         {

@@ -1,13 +1,11 @@
 using System;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.TaskManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 using System.Linq;
-using Tortevik.DiaryManager;
-using Tortevik.DebugManager;
+using static Tortevik.DiaryManager;
 
 /// <summary>
 /// This class initialises the task and defines run logic.
@@ -60,14 +58,14 @@ class ZafehouseScript_Task_CollectIngredients
 
 
         // display properties.
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Low);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Small);
         extraParameters.Add("ConditionsText", "Requires a location capable of producing ingredients, and new ingredients ready to collected. ");
         extraParameters.Add("Gerund", "Collecting ingredients");
 
         extraParameters.Add( "AlwaysCheckConditions", true );
 
         List<GameManager.GameModes> validGameModes = new List<GameManager.GameModes>( );
-        validGameModes.Add( GameManager.GameModes.Mode6 );
+        validGameModes.Add( GameManager.GameModes.Survive );
         extraParameters.Add( "ValidGameModes", validGameModes );
     }
 
@@ -150,7 +148,7 @@ class ZafehouseScript_Task_CollectIngredients
 
             foreach( Survivor s in _t.AssignedSurvivors.ToList( ) ) {
                 // make some noise
-                _t.Location.MakeNoise( MapManager.Loudness.Loud );
+                _t.Location.MakeNoise( MapManager.Loudness.High );
 
                 // make odds calculations
                 TaskCalculator calculator = new TaskCalculator( _t, injuryPenalty, 95, 1 );
@@ -196,7 +194,7 @@ class ZafehouseScript_Task_CollectIngredients
 
                 String text = null;
 
-                SurvivorCollection survivors = _t.AssignedSurvivors.SortBy(SurvivorManager.SurvivorCollection.SortMethods.Stealth, _t);
+                SurvivorCollection survivors = _t.AssignedSurvivors.SortBy(SurvivorManager.SurvivorCollection.SortMethods.Capability, _t);
                 if (survivors.Count <= 2)
                 {
                     SurvivorCollection scc = new SurvivorCollection();
@@ -212,7 +210,7 @@ class ZafehouseScript_Task_CollectIngredients
 
                     text,
                     _t.Location,
-                    DiaryEntry.DiaryEntryPriorities.Medium
+                    DiaryEntry.DiaryEntryPriorities.None
 
                 ) );
                 
@@ -240,7 +238,7 @@ class ZafehouseScript_Task_CollectIngredients
     public static void createIngredients(int collectedThisTick, Tortevik.LocationManager.Location loc){
         // create food set
         IEnumerable<Item> ingredientList = ItemManager.ItemDatabase.Where( item => item.PrimaryItemType == Item.GameItemTypes.Food &&
-            item.GetProperty<Item.FoodProperties>( ).FoodType == Item.FoodProperties.FoodTypes.CookingIngredient );
+            item.GetProperty<Item.FoodProperties>( ).FoodType == Item.FoodProperties.FoodTypes.Ingredient );
 
         for( Int32 i = 0; i < collectedThisTick; i++ ) {
             loc.AddItem( ingredientList.Random( ).Clone( true ) );

@@ -12,7 +12,7 @@ using Loudness = Tortevik.MapManager.Loudness;
 using Math = System.Math;
 using PersonalityList = Tortevik.SurvivorManager.SurvivorPersonality;
 using PRIORITY = Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority;
-using Random = Tortevik.GameManager.Random;
+using static Tortevik.GameManager;
 using Statistics = Tortevik.SurvivorManager.Survivor.SurvivorStatistics;
 using SurvivorManager = Tortevik.SurvivorManager;
 using Task = Tortevik.TaskManager.Task;
@@ -26,7 +26,7 @@ internal class ZafehouseScript_Task_Cook
 	public static void Task_Cook_Initialise(ref int tickInterval, ref PersonalityList personalityRequirements, ref Statistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters)
     {
         tickInterval = 5;
-		personalityRequirements = new PersonalityList(PRIORITY.High, PRIORITY.Lowest, PRIORITY.Low, PRIORITY.Lowest, PRIORITY.Highest, PRIORITY.Lowest);
+		personalityRequirements = new PersonalityList(PRIORITY.High, PRIORITY.None, PRIORITY.Low, PRIORITY.None, PRIORITY.High, PRIORITY.None);
 		statisticsRequirements = new Statistics(-1, 1, 1, 1, null);
 		isIdleTask = false;
 		extraParameters.Add("Gerund", "Preparing a meal");
@@ -48,7 +48,7 @@ internal class ZafehouseScript_Task_Cook
 		GetPossibleMeals(ref _t);
 		var enough_small = (bool)_t.Location.CustomValues["enough_for_small"];
 
-		if (_t.Location.DiscoveryState == Locations.DiscoveryStates.Explored)
+		if (_t.Location.DiscoveryState == Locations.DiscoveryStates.Investigated)
         {		
 			if (enough_small)
             {
@@ -155,7 +155,7 @@ internal class ZafehouseScript_Task_Cook
 
         entry.AddString(pre);
 		entry.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-		entry.WriteToDiary(DiaryEntries.DiaryEntryPriorities.Default);
+		entry.WriteToDiary(DiaryEntries.DiaryEntryPriorities.None);
 
 		GetPossibleMeals(ref _t);
 	}
@@ -265,7 +265,7 @@ internal class ZafehouseScript_Task_Cook
 
 		Items.Item produced_meal = new Items.Item();
 		var meals = Items.ItemDatabase.Where(item => item.PrimaryItemType == Items.Item.GameItemTypes.Food).Where
-		(item => item.GetProperty<Items.Item.FoodProperties>().FoodType == Items.Item.FoodProperties.FoodTypes.Cooked).OrderBy(item => Random.Next()).ToList();
+		(item => item.GetProperty<Items.Item.FoodProperties>().FoodType == Items.Item.FoodProperties.FoodTypes.Meal).OrderBy(item => Random.Next()).ToList();
 
 		if (food_type == "small")
         {
@@ -332,20 +332,20 @@ internal class ZafehouseScript_Task_Cook
 
 	private static void AssignTools(Task _t, SurvivorManager.Survivor s, string tool_property)
     {
-		s.AssignItemWithBestProperty(_t, Items.Item.GameItemTypes.Tool, tool_property, Loudness.MinorLoudness);
+		s.AssignItemWithBestProperty(_t, Items.Item.GameItemTypes.Tool, tool_property, Loudness.Low);
 	}
 
 
 	private static ItemCollection GatherIngredients(Task _t, int ingredients_needed = 0)
 	{
-		var ingredients = _t.Location.GetAllItems().GetItemsOfType(Items.Item.GameItemTypes.Food, checkBulk: true).GetItemsOfVisibility(Items.Item.ItemDistributionRule.GameItemVisibility.Visible);
+		var ingredients = _t.Location.GetAllItems().GetItemsOfType(Items.Item.GameItemTypes.Food, checkBulk: true).GetItemsOfVisibility(Items.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 		var cooking_items = new ItemCollections();
 
 		foreach (var item in ingredients)
 		{
 			var item_properties = item.GetProperty<Items.Item.FoodProperties>();
 
-			if (item_properties.FoodType == Items.Item.FoodProperties.FoodTypes.Raw)
+			if (item_properties.FoodType == Items.Item.FoodProperties.FoodTypes.Ingredient)
 			{
 				cooking_items.Add(item);
 			}

@@ -13,7 +13,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
 	{
 		tickInterval = 60;
 		
-		personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Highest, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Normal, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._High);
+		personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High);
 		
 		statisticsRequirements = new Tortevik.SurvivorManager.Survivor.SurvivorStatistics(1, 0, 0, 2);
 		
@@ -30,7 +30,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
         tracker = Trackers.GetTaskTracker(_t);
         foreach (string s in initial_tracker_variables) tracker.IncrementTaskVariable(s, 0);
         
-        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates._Explored && HelperFunctions.TotalCorpsesAtLocation(_t.Location) > 0)
+        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Investigated && HelperFunctions.TotalCorpsesAtLocation(_t.Location) > 0)
         {
             return true;
         }
@@ -46,7 +46,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
 	{ 
         EntryBuilder eb = new EntryBuilder(_t.Location);
         eb.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        eb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities._Normal);
+        eb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
     }
 	
 	public static bool Task_CorpseCleanup_OnSimulationTick(ref Tortevik.TaskManager.Task _t) 
@@ -178,7 +178,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
         
         if (_t.Location.ZombiesKilledInTrapsWhileAbsent > 0) DoTrapKilledZombiesEvent(_t);
         
-        sb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities._Normal);
+        sb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         
         return false; 
     }
@@ -220,7 +220,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
     {
         Tortevik.LocationManager.Location loc = _t.Location;
         Tortevik.GameManager.Collections.ScoreCollection<Tortevik.SurvivorManager.Survivor> winner = new Tortevik.GameManager.Collections.ScoreCollection<Tortevik.SurvivorManager.Survivor>();
-        winner.SortMode = Tortevik.GameManager.Collections.SortModes._Descending;
+        winner.SortMode = Tortevik.GameManager.Collections.SortModes.Descending;
         
         foreach (Tortevik.SurvivorManager.Survivor s in _t.AssignedSurvivors)
         {
@@ -247,7 +247,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
 
     static void AssignTools(Tortevik.TaskManager.Task _t, string tool_property)
     {
-		foreach(Tortevik.SurvivorManager.Survivor s in _t.AssignedSurvivors) s.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.Tool, tool_property, Tortevik.MapManager.Loudness._5_Screaming);
+		foreach(Tortevik.SurvivorManager.Survivor s in _t.AssignedSurvivors) s.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.Tool, tool_property, Tortevik.MapManager.Loudness.VeryHigh);
     }
 
     public static Tortevik.ItemManager.ItemCollection GetCorpseLoot(Tortevik.TaskManager.Task _t, Tortevik.SurvivorManager.Survivor s)
@@ -264,7 +264,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
 
             if (Tortevik.GameManager.Random.Next(0, 5) == 0)
             {
-                type = Tortevik.ItemManager.Item.GameItemTypes.Medical;
+                type = Tortevik.ItemManager.Item.GameItemTypes.Medicine;
                 quant = 0.25f;
             }
 
@@ -274,7 +274,7 @@ internal class ZafehouseScript_Task_CorpseCleanup
             {
                 if (i.PrimaryItemType == type)
                 {
-                    if (i.PrimaryItemType == Tortevik.ItemManager.Item.GameItemTypes.Medical)
+                    if (i.PrimaryItemType == Tortevik.ItemManager.Item.GameItemTypes.Medicine)
                     {
                         if (i.Name != "Packet of painkillers" && i.Name != "Dose of antibiotics") bag.Add(i.Name);
                     }

@@ -3,18 +3,13 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.AudioManager;
-using Tortevik.DiaryManager;
-using Tortevik.LogManager;
-using Tortevik.InterfaceManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
-using Tortevik.RescueItemManager;
-using Tortevik.MapManager;
-using Tortevik.ZombieManager;
-using Tortevik.ScriptManager;
+using static Tortevik.AudioManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
+using static Tortevik.MapManager;
 
 // This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here
 
@@ -46,7 +41,7 @@ internal class ZafehouseScript_Task_CreateDistraction
 		
 		extraParameters.Add("Gerund", "Creating a distraction");
 		extraParameters.Add("ConditionsText", "Making noise is always possible; playing music requires a stereo; starting a bonfire requires gasoline and 10 items of furniture.");
-		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Standard);
+		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Moderate);
 		extraParameters.Add("Knowledge", new Dictionary<string, float>() { { "Musician", 3.0f } });
 	}
 
@@ -62,7 +57,7 @@ internal class ZafehouseScript_Task_CreateDistraction
 		for (int c = 0; c < initial_task_variables.Length; c++)
 			tracker.IncrementTaskVariable(initial_task_variables[c], 0);
 		
-		if (_t.Location.DiscoveryState == DiscoveryStates.FullyDiscovered && _t.Location.Survivors.Count > 0)
+		if (_t.Location.DiscoveryState == DiscoveryStates.Investigated && _t.Location.Survivors.Count > 0)
 			return true;
 		else
 			return false;
@@ -130,7 +125,7 @@ internal class ZafehouseScript_Task_CreateDistraction
 		
 		if (distractionType == "medium")
 		{
-			Item stereo = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Found).Where((item) => item.Name == "Stereo").FirstOrDefault();		
+			Item stereo = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).Where((item) => item.Name == "Stereo").FirstOrDefault();		
 			if (stereo != null) 
 			{
 				entry += _t.AssignedSurvivors.ToString() + " turned up the stereo to a deafening level. It will probably attract zombies from a few blocks away";
@@ -152,8 +147,8 @@ internal class ZafehouseScript_Task_CreateDistraction
 		else if (distractionType == "large") 
 		{
 			// take items
-			IEnumerable<Item> furniture = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.FurnitureAppliance).ToList().Take(10);
-			Item gasoline = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Found).Where((item) => item.Name == "Can of gasoline").FirstOrDefault();
+			IEnumerable<Item> furniture = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Furniture).ToList().Take(10);
+			Item gasoline = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).Where((item) => item.Name == "Can of gasoline").FirstOrDefault();
 
 			if (furniture.Count() >= 10 && gasoline != null)
 			{
@@ -168,7 +163,7 @@ internal class ZafehouseScript_Task_CreateDistraction
 				}
 				else {
 					entry += ". ";
-					_t.Location.MakeMassiveNoise(Loudness.Excessive);
+					_t.Location.MakeMassiveNoise(Loudness.VeryHigh);
 				}
 				PlayDistractionSound(_t, "amb_19_bonfire_distract");
 				foreach (Item keeled in furniture)
@@ -248,7 +243,7 @@ internal class ZafehouseScript_Task_CreateDistraction
 		if (_t.Location.CustomValues.ContainsKey("enough_for_large_distraction") == false)
 			_t.Location.CustomValues.Add("enough_for_large_distraction", false);
 
-		ItemCollection tools = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Tool).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Found);
+		ItemCollection tools = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Tool).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 		foreach (Item tool in tools)
 		{
 			if (tool.Name == "Stereo")
@@ -257,14 +252,14 @@ internal class ZafehouseScript_Task_CreateDistraction
 				_t.Location.CustomValues["enough_for_large_distraction"] = true;
 		}
 
-		ItemCollection furniture = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.FurnitureAppliance);
+		ItemCollection furniture = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Furniture);
 		if (furniture.Count < 10)
 			_t.Location.CustomValues["enough_for_large_distraction"] = false;
 	}
 
 	private static void PlayDistractionSound(Task _t, string sound_effect_name)
 	{
-		VolumeLevels volume = VolumeLevels.Normal;
+		VolumeLevels volume = VolumeLevels.Medium;
 		if (_t.Location != GameState.Locations.SelectedLocation)
 			volume = VolumeLevels.Low;
 		

@@ -30,7 +30,7 @@ internal class ZafehouseScript_Task_CreateMedicine
 	{
 		tickInterval = 60;
 		
-		personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Highest, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Normal, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority._Low);
+		personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low);
 		
 		statisticsRequirements = new Tortevik.SurvivorManager.Survivor.SurvivorStatistics(1, 4, 4, -1);
 		
@@ -40,7 +40,7 @@ internal class ZafehouseScript_Task_CreateMedicine
 		extraParameters.Add("ConditionsText", "Requires a location capable of producing medicine. ");
 		extraParameters.Add("Gerund", "Creating medicine");
 		extraParameters.Add("AlwaysCheckConditions", true);
-		extraParameters.Add("ValidGameModes", new List<Tortevik.GameManager.GameModes> { Tortevik.GameManager.GameModes._Bullet } );
+		extraParameters.Add("ValidGameModes", new List<Tortevik.GameManager.GameModes> { Tortevik.GameManager.GameModes.Survive } );
 	}
 
     public static bool Task_CreateMedicine_Conditions(ref Tortevik.TaskManager.Task _t)
@@ -91,7 +91,7 @@ internal class ZafehouseScript_Task_CreateMedicine
 	{ 
         EntryBuilder eb = new EntryBuilder(_t.Location);
         eb.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        eb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities._Normal);
+        eb.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
     }
 	
 	public static bool Task_CreateMedicine_OnSimulationTick(ref Tortevik.TaskManager.Task _t)
@@ -106,7 +106,7 @@ internal class ZafehouseScript_Task_CreateMedicine
 
 		foreach (Survivor s in _t.AssignedSurvivors.ToList())
 		{
-			_t.Location.MakeNoise(Loudness._2_Talkative);
+			_t.Location.MakeNoise(Loudness.Low);
 			
             TaskCalculator infill = new TaskCalculator(_t, defBonus, 95, 1f);
             infill.AddSurvivorEffectivenessBonus(s);
@@ -130,7 +130,7 @@ internal class ZafehouseScript_Task_CreateMedicine
             ItemCollection output = createMedicine(produced, 
                 strategy, _t.Location);
             string post = null;
-            SurvivorCollection suggestedSurvivors = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Submitted, _t, SurvivorCollection.SortOrders.Descending);
+            SurvivorCollection suggestedSurvivors = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Motivation, _t, SurvivorCollection.SortOrders.Descending);
             
             if (suggestedSurvivors.Count <= 2)
             {
@@ -143,7 +143,7 @@ internal class ZafehouseScript_Task_CreateMedicine
                 post += "We created " + output.ToGroupedString().ToLower() + ". ";
             }
             
-            DiaryManager.AddEntry(new Tortevik.DiaryManager.StaticDiaryEntry(post, _t.Location, Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities._Normal));
+            DiaryManager.AddEntry(new Tortevik.DiaryManager.StaticDiaryEntry(post, _t.Location, Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
         }
 
         tracker.IncrementTaskVariable(tracker_key_items_found, produced);

@@ -2,11 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
 internal class ZafehouseScript_Task_DinnerParty
 {
@@ -23,7 +23,7 @@ internal class ZafehouseScript_Task_DinnerParty
       ref Dictionary<string, object> extraParameters)
     {
         tickInterval = 5;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Negative, SurvivorPersonality.RIASECPriority.Ignore, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.Medium);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.None, SurvivorPersonality.RIASECPriority.None, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.Medium);
         statisticsRequirements = new Survivor.SurvivorStatistics(0, 0, 0, 0);
         isIdleTask = false;
         extraParameters.Add("Gerund", "Feasting");
@@ -39,7 +39,7 @@ internal class ZafehouseScript_Task_DinnerParty
             tracker.IncrementTaskVariable(initial_tracker_variables[i], 0);
         }
         int mealCount = GetLargeMeals(_t).Count;
-        if (_t.Location.DiscoveryState == DiscoveryStates.Clear && _t.Location.Survivors.Count == GameState.Survivors.LivingSurvivors.Count && mealCount >= 1 && !GameState.Time.IsDay)
+        if (_t.Location.DiscoveryState == DiscoveryStates.Investigated && _t.Location.Survivors.Count == GameState.Survivors.LivingSurvivors.Count && mealCount >= 1 && !GameState.Time.IsDay)
         {
             return true;
         }
@@ -96,12 +96,12 @@ internal class ZafehouseScript_Task_DinnerParty
             if (_t.AssignedSurvivors.Count > 2)
             {
                 diaryText += "\n\nThe noise will probably attract a mob of zombies, but at least we have food in our bellies and we're getting along. ";
-                _t.Location.MakeNoise(Loudness.Deafening);
+                _t.Location.MakeNoise(Loudness.VeryHigh);
             }
             _t.AssignedSurvivors.Clear();
             tracker.IncrementTaskVariable(tracker_key_feasts, 1);
             DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(
-                diaryText, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Scheduled));
+                diaryText, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
         }
         else // have to cancel because ran out of meals
         {
@@ -122,7 +122,7 @@ internal class ZafehouseScript_Task_DinnerParty
     static ItemManager.Item GetBottleOfVodka(TaskManager.Task _t)
     {
         foreach (Item item in _t.Location.GetAllItems())
-            if (item.Name == "Bottle of spirits" && item.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Discovered)
+            if (item.Name == "Bottle of spirits" && item.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious)
                 return item;
         return null;
     }
@@ -131,7 +131,7 @@ internal class ZafehouseScript_Task_DinnerParty
     {
         ItemManager.ItemCollection MealItems = new ItemManager.ItemCollection();
         foreach (Item item in _t.Location.GetAllItems())
-            if (item.Name == "Large meal" && item.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Discovered)
+            if (item.Name == "Large meal" && item.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious)
                 MealItems.Add(item);
         return MealItems;
     }

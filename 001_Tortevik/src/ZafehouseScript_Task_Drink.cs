@@ -35,7 +35,7 @@ internal class ZafehouseScript_Task_Drink
 
     public static bool Task_Drink_Conditions(ref Tortevik.TaskManager.Task _t)
     {
-        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Explored
+        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Investigated
             && _t.Location.Survivors.Count > 1
             && DrinkCooldownPassed(_t))
         {
@@ -43,7 +43,7 @@ internal class ZafehouseScript_Task_Drink
             {
                 if(
                     i.Name == "Bottle of spirits"
-                    && i.CurrentVisibility == Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Exposed
+                    && i.CurrentVisibility == Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious
                     && !Tortevik.GameState.Time.IsDay
                     && _t.Location.GetZombieCount() == 0)
                 {
@@ -310,7 +310,7 @@ internal class ZafehouseScript_Task_Drink
         foreach(Tortevik.ItemManager.Item i in _t.Location.GetAllItems())
         {
             if(i.Name == "Bottle of spirits"
-                && i.CurrentVisibility == Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Exposed)
+                && i.CurrentVisibility == Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious)
             {
                 return i;
             }

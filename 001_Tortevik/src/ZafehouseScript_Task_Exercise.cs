@@ -1,17 +1,14 @@
 using Extensions;
-using LinqBridge;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.DiaryManager;
-using Tortevik.GameState;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
 class ZafehouseScript_Task_Exercise
 {
@@ -20,13 +17,13 @@ class ZafehouseScript_Task_Exercise
         // This event occurs when the task is loaded into the game.
 
         tickInterval = 60;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.NotApplicable, SurvivorPersonality.RIASECPriority.Enjoys, SurvivorPersonality.RIASECPriority.Enjoys, SurvivorPersonality.RIASECPriority.Okay, SurvivorPersonality.RIASECPriority.AvoidsIfPossible, SurvivorPersonality.RIASECPriority.Enjoys);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.None, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.High);
         statisticsRequirements = new Survivor.SurvivorStatistics(
             3, 1, 0, 2, null
             );
         isIdleTask = true;
         extraParameters.Add("Gerund", "Exercising");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.ActiveIntense);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
     }
 
     // Return true if conditions are met.
@@ -36,7 +33,7 @@ class ZafehouseScript_Task_Exercise
         // This event occurs when the game is checking to see if a task's conditions are - 
         // - met. Use this event to return true / false on demand.
 
-        if(_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Explored && 
+        if(_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated && 
             _t.Location.Survivors.Count > 1 &&
             _t.Location.GetZombieCount() == 0)
         {
@@ -87,7 +84,7 @@ class ZafehouseScript_Task_Exercise
         float athleteBonus = 1;
 
         ItemCollection tools = new ItemCollection(_t.Location.GetAllItems().Where(
-            tool => tool.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Visible &&
+            tool => tool.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious &&
             tool.ItemTypes.Contains(Item.GameItemTypes.Tool) &&
             tool.GetProperty<Item.ToolProperties>().ExerciseBonus > 0
             ).OrderBy(tool => GameManager.Random.Next()).ThenByDescending(tool => tool.GetProperty<Item.ToolProperties>().ExerciseBonus).Take(_t.AssignedSurvivors.Count));
@@ -211,7 +208,7 @@ class ZafehouseScript_Task_Exercise
             eb.AddString(message);
         }
 
-        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Daily);
+        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
 
         _t.AssignedSurvivors.Clear(); // We're done
         SetDelay(_t, 4); // ...for now anyway

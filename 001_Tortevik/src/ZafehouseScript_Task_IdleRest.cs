@@ -14,7 +14,7 @@ public class ZafehouseScript_Task_IdleRest
 
     public static bool Task_IdleRest_Conditions(ref Tortevik.TaskManager.Task _t)
     {
-        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Explored && _t.Location.LocationType != Tortevik.LocationManager.LocationTypes.HotelSuite)
+        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Investigated && _t.Location.LocationType != Tortevik.LocationManager.LocationTypes.Hotel)
         {
             return true;
         }
@@ -41,7 +41,7 @@ public class ZafehouseScript_Task_IdleRest
         string diaryEntry = null;
         if (survivorsRested.Count > 0)
         {
-            if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.HotelSuite)
+            if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.Hotel)
             {
                 diaryEntry = survivorsRested.ToString() + " rested soundly in one of the hotel suites. ";
             }
@@ -73,7 +73,7 @@ public class ZafehouseScript_Task_IdleRest
             if (s.Stamina < s.MaxStamina)
             {
                 float staminaRatio = s.MaxStamina / defaultRestTime / (60 / _t.TickInterval);
-                if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.HotelSuite)
+                if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.Hotel)
                 {
                     staminaRatio *= 2.0f; // the hotel suite rests people much better!
                 }

@@ -4,16 +4,12 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.TaskManager;
-using Tortevik.DiaryManager;
-using Tortevik.AudioManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
+using static Tortevik.GameManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
-using WindowsHelpers = Tortevik.GameManager.WindowsHelpers;
 
 internal class ZafehouseScript_Task_LeaveTown {
 
@@ -31,12 +27,12 @@ internal class ZafehouseScript_Task_LeaveTown {
 
 		// Set the personality testing values
 		personalityRequirements = new SurvivorPersonality(
-			SurvivorPersonality.RIASECPriority.HighlyUndesired,			// Realistic
-			SurvivorPersonality.RIASECPriority.Average,					// Investigative
-			SurvivorPersonality.RIASECPriority.Average,					// Artistic
-			SurvivorPersonality.RIASECPriority.Undesired,				// Social
-			SurvivorPersonality.RIASECPriority.Average,					// Enterprising
-			SurvivorPersonality.RIASECPriority.Desired					// Conventional
+			SurvivorPersonality.RIASECPriority.None,			// Realistic
+			SurvivorPersonality.RIASECPriority.Medium,					// Investigative
+			SurvivorPersonality.RIASECPriority.Medium,					// Artistic
+			SurvivorPersonality.RIASECPriority.Low,				// Social
+			SurvivorPersonality.RIASECPriority.Medium,					// Enterprising
+			SurvivorPersonality.RIASECPriority.High					// Conventional
 		);
 		// Set the statistics testing values
 		statisticsRequirements = new Survivor.SurvivorStatistics(
@@ -51,10 +47,10 @@ internal class ZafehouseScript_Task_LeaveTown {
 		// Additional key-value pairs, utilised by this task only
 		extraParameters.Add("Gerund", "Leaving town");
 		extraParameters.Add("ConditionsText", "Requires a repaired vehicle, a map and at least one survivor at the location.");
-		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Tough);
+		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
 		extraParameters.Add("AllowRestingSurvivors", true);
 		extraParameters.Add("AssignAllOnly", true);
-		extraParameters.Add("ValidGameModes", new List<GameManager.GameModes>() { GameManager.GameModes.MundaneEnd });
+		extraParameters.Add("ValidGameModes", new List<GameManager.GameModes>() { GameManager.GameModes.Repair });
 
 	}
 
@@ -120,7 +116,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 		foreach (Survivor s in _t.AssignedSurvivors) {
 			liabilities.Add(s, new Dictionary<string, int>() {
 				{ "Injuries", s.GetInjuriesOrderedByMagnitude(true).Count },
-				{ "Infected", (s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.NonInfected ? 40 : 0) }
+				{ "Infected", (s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.None ? 40 : 0) }
 			});
 			if (liabilities[s].Sum(liability => liability.Value) > 10) {
 				if (drop == null) {
@@ -164,7 +160,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 
 				Item weap = left_ss[0].Items.GetItemsWithPositiveProperty(Item.GameItemTypes.Weapon, "AccuracyFar")[0];
 				string bltString = "bullet";
-				if (weap.GetProperty<Item.WeaponProperties>() != null && weap.GetProperty<Item.WeaponProperties>().AmmunitionType == Item.WeaponProperties.AmmunitionTypes.Bows) {
+				if (weap.GetProperty<Item.WeaponProperties>() != null && weap.GetProperty<Item.WeaponProperties>().AmmunitionType == Item.WeaponProperties.AmmunitionTypes.Crossbow) {
 					bltString = "quarrel";
 				}
 				CombatHelpers.PlaySnipingWeaponSound(ref _t, weap);
@@ -199,7 +195,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 			} else {
 
 				Item weap = null;
-				foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered).ToList().Shuffled()) {
+				foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).ToList().Shuffled()) {
 					if (item.ItemWeight > Item.ItemWeights.VeryLight && item.ItemWeight < Item.ItemWeights.Heavy) {
 						weap = item;
 					}
@@ -256,7 +252,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 			str5 += "All is lost. ";
 			b.AddString(str5);
 			b.WriteToDiary();
-			GameManager.SetEndGameText(b.GetCompleteEntryAsString(), GameManager.GameVictoryStates.LoseScrollUp);
+			GameManager.SetEndGameText(b.GetCompleteEntryAsString(), GameManager.GameVictoryStates.Lost);
 			// Force bigger height...
 			GameManager.MaximumEndGameTextRenderingHeight = 400;
 			GameManager.LoseGame();
@@ -265,8 +261,8 @@ internal class ZafehouseScript_Task_LeaveTown {
 
 		string str8 = null;
 		str8 += s_asm.ToString() + " made it out of the town. ";
-		int food = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered).ToList().Where(f => f.GetProperty<Item.FoodProperties>().FoodType == Item.FoodProperties.FoodTypes.Ration).ToList().Count;
-		int gas = _t.Location.GetItemsByName("Can of Gasoline").GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered).Count;
+		int food = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Food).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).ToList().Where(f => f.GetProperty<Item.FoodProperties>().FoodType == Item.FoodProperties.FoodTypes.Meal).ToList().Count;
+		int gas = _t.Location.GetItemsByName("Can of Gasoline").GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).Count;
 		bool insufficientFood = food < s_asm.Count ? true : false;
 		bool sufficientFuel = gas < (5) ? false : true;
 		if (s_asm.Count > 0) {
@@ -304,7 +300,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 		b.WriteToDiary();
 		_t.AssignedSurvivors.Clear();
 
-		GameManager.SetEndGameText(b.GetCompleteEntryAsString(), GameManager.GameVictoryStates.WinScrollUp);
+		GameManager.SetEndGameText(b.GetCompleteEntryAsString(), GameManager.GameVictoryStates.Won);
 		// Force bigger height...
 		GameManager.MaximumEndGameTextRenderingHeight = 400;
 		GameManager.WinGame();
@@ -324,9 +320,9 @@ internal class ZafehouseScript_Task_LeaveTown {
 
 	public static bool GetFirearm(Task _t, Survivor s) {
 		ScoreCollection<Item> scores = new ScoreCollection<Item>();
-		foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered).GetItemsOfType(Item.GameItemTypes.Weapon)) {
+		foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Item.GameItemTypes.Weapon)) {
 			Item.WeaponProperties w = item.GetProperty<Item.WeaponProperties>();
-			if (!(w.IsMelee) && BattleManager.SufficientAmmoForWeapon(item, 1, _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Discovered))) {
+			if (!(w.IsMelee) && BattleManager.SufficientAmmoForWeapon(item, 1, _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious))) {
 				scores.Add(item, w.AccuracyFar);
 			}
 		}

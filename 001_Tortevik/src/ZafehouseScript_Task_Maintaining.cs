@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.TaskManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.MapManager;
+using static Tortevik.TaskManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.MapManager;
 
 public class ZafehouseScript_Task_Maintaining
 {
@@ -15,16 +15,16 @@ public class ZafehouseScript_Task_Maintaining
     public static void Task_Maintaining_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters)
     {
         tickInterval = 30;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.LOW, SurvivorPersonality.RIASECPriority.HIGH, SurvivorPersonality.RIASECPriority.HIGH, SurvivorPersonality.RIASECPriority.HIGH, SurvivorPersonality.RIASECPriority.MEDIUM, SurvivorPersonality.RIASECPriority.NONE);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.None);
         statisticsRequirements = new Survivor.SurvivorStatistics(3, 2, 1, 0, null);
         isIdleTask = true;
         extraParameters.Add("Gerund", "Maintaining barricades");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.MODERATE);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Moderate);
     }
 
     public static bool Task_Maintaining_Conditions(ref Task _t)
     {
-        if (_t.Location.DiscoveryState == DiscoveryStates.EXPLORED && _t.Location.Survivors.Count > 0 && _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.BARRICADE, false).Count > 0 && IncompleteEntranceAvailable(_t.Location) && _t.Location.GetFortificationLevel() == Location.FortificationLevels.NONE)
+        if (_t.Location.DiscoveryState == DiscoveryStates.Investigated && _t.Location.Survivors.Count > 0 && _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Barricade, false).Count > 0 && IncompleteEntranceAvailable(_t.Location) && _t.Location.GetFortificationLevel() == Location.FortificationLevels.Unsecured)
         {
             return true;
         }
@@ -74,26 +74,26 @@ public class ZafehouseScript_Task_Maintaining
             {
                 if (!entrance.IsFullyBarricaded)
                 {
-                    if (entrance.BarricadeStrength > 0 || entrance.BarricadeQuality != Location.Entry.EntryBarricadeQualities.PERFECT)
+                    if (entrance.BarricadeStrength > 0 || entrance.BarricadeQuality != Location.Entry.EntryBarricadeQualities.Fortified)
                     {
                         SortableEntrance candidate = new SortableEntrance();
                         candidate.Entry = entrance;
 
                         switch (entrance.Accessibility)
                         {
-                            case Location.Entry.EntryAccessibilities.PUBLIC:
+                            case Location.Entry.EntryAccessibilities.VeryEasy:
                                 candidate.Score += 10000;
                                 break;
-                            case Location.Entry.EntryAccessibilities.RESTRICTED:
+                            case Location.Entry.EntryAccessibilities.Easy:
                                 candidate.Score += 1000;
                                 break;
-                            case Location.Entry.EntryAccessibilities.EMPLOYEES:
+                            case Location.Entry.EntryAccessibilities.Moderate:
                                 candidate.Score += 100;
                                 break;
-                            case Location.Entry.EntryAccessibilities.KEYREQUIRED:
+                            case Location.Entry.EntryAccessibilities.Hard:
                                 candidate.Score += 10;
                                 break;
-                            case Location.Entry.EntryAccessibilities.INACCESSIBLE:
+                            case Location.Entry.EntryAccessibilities.VeryHard:
                                 candidate.Score += 5;
                                 break;
                         }
@@ -126,25 +126,25 @@ public class ZafehouseScript_Task_Maintaining
 
                         switch (entrance.BarricadeQuality)
                         {
-                            case Location.Entry.EntryBarricadeQualities.NONE:
+                            case Location.Entry.EntryBarricadeQualities.None:
                                 candidate.Score += 7;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.TERRIBLE:
+                            case Location.Entry.EntryBarricadeQualities.Weak:
                                 candidate.Score += 6;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.POOR:
+                            case Location.Entry.EntryBarricadeQualities.Light:
                                 candidate.Score += 5;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.AVERAGE:
+                            case Location.Entry.EntryBarricadeQualities.Moderate:
                                 candidate.Score += 4;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.GOOD:
+                            case Location.Entry.EntryBarricadeQualities.Heavy:
                                 candidate.Score += 3;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.EXCELLENT:
+                            case Location.Entry.EntryBarricadeQualities.Reinforced:
                                 candidate.Score += 2;
                                 break;
-                            case Location.Entry.EntryBarricadeQualities.PERFECT:
+                            case Location.Entry.EntryBarricadeQualities.Fortified:
                                 candidate.Score += 1;
                                 break;
                         }
@@ -183,7 +183,7 @@ public class ZafehouseScript_Task_Maintaining
                 return false;
             }
 
-            ItemCollection barricades = location.GetAllItems().GetItemsOfType(Item.GameItemTypes.BARRICADE, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.VISIBLE);
+            ItemCollection barricades = location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Barricade, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
             if (barricades.Count > 0)
             {
                 if (target.BarricadeStrength < target.MaxBarricadeStrength)
@@ -211,7 +211,7 @@ public class ZafehouseScript_Task_Maintaining
                     AdjustBarricadeBonuses(_t, ref bestPiece);
                     target.ApplyBarricade(bestPiece);
                 }
-                else if (target.BarricadeQuality != Location.Entry.EntryBarricadeQualities.PERFECT)
+                else if (target.BarricadeQuality != Location.Entry.EntryBarricadeQualities.Fortified)
                 {
                     if (target.MaxBarricadeStrength == 0)
                     {
@@ -275,7 +275,7 @@ public class ZafehouseScript_Task_Maintaining
     {
         if (frequency > GameManager.Random.Next(0, 100))
         {
-            _t.Location.MakeNoise(Loudness.MODERATE, true);
+            _t.Location.MakeNoise(Loudness.Medium, true);
         }
     }
 

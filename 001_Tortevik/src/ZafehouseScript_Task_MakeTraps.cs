@@ -35,12 +35,12 @@ internal class ZafehouseScript_Task_MakeTraps
 
         //Personality bias, use with [new SurvivorPersonality()]
         personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality( // R, I, A, S, E, C 
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.NONE,
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.MEDIUM,
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.LOW,
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.HIGH,
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.HIGH,
-                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.HIGH);
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.None,
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High,
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High,
+                                                                                      Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High);
 
         //Statistics bias, use with [new SurvivorStatistics()]
         statisticsRequirements = new Tortevik.SurvivorManager.Survivor.SurvivorStatistics(1, 2, 2, -1, null);
@@ -51,7 +51,7 @@ internal class ZafehouseScript_Task_MakeTraps
         //Extra task parameters
         extraParameters.Add("Gerund", "Making traps");
         extraParameters.Add("ConditionsText", "Requires a free trap slot and scrap; furniture may be converted to scrap.");
-        extraParameters.Add("ExertionLevel", Tortevik.SurvivorManager.Survivor.ExertionLevels.HIGH);
+        extraParameters.Add("ExertionLevel", Tortevik.SurvivorManager.Survivor.ExertionLevels.Large);
     }
 
     /// <summary>
@@ -66,13 +66,13 @@ internal class ZafehouseScript_Task_MakeTraps
         foreach(var key in initial_tracker_variables)
             tracker.IncrementTaskVariable(key, 0);
 
-        Tortevik.ItemManager.ItemCollection seen_items = _t.Location.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.SEEN),
-            scraps = seen_items.GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.SCRAP, false),
-            furniture = seen_items.GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.FURNITURE, false);
+        Tortevik.ItemManager.ItemCollection seen_items = _t.Location.GetAllItems().GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious),
+            scraps = seen_items.GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Scrap, false),
+            furniture = seen_items.GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Furniture, false);
         int num_scrap_furniture = scraps.Count + furniture.Count;
 
         //First condition: The location must be discovered
-        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.DISCOVERED)
+        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Discovered)
             //Second condition: There must be some seen scrap or furniture to build traps from
      
                 if (num_scrap_furniture > 0)
@@ -210,7 +210,7 @@ internal class ZafehouseScript_Task_MakeTraps
         //Add any assignation changes
         entBuilder.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
         entBuilder.AddString(TaskRelationshipReporter.ModifyTaskDifficulty(_t, "trap_task_difficulty_modifier"));
-        entBuilder.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.NONE);
+        entBuilder.WriteToDiary(Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
 
         ResetTickProgress(_t);
     }
@@ -278,7 +278,7 @@ internal class ZafehouseScript_Task_MakeTraps
         {
             TaskCalculator roller = new TaskCalculator(_t, baseDifficulty, 95f, 1f);
 
-            if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.FACTORY)
+            if (_t.Location.LocationType == Tortevik.LocationManager.LocationTypes.Factory)
                 roller.AddCustomModifier("In a factory", 0.5f);
 
             roller.AddSurvivorEffectivenessBonus(s, 0f);
@@ -340,12 +340,12 @@ internal class ZafehouseScript_Task_MakeTraps
             //Create a trap finished?
             if ((int)_t.Location.CustomValues["!trap"] >= 100)
             {
-                Tortevik.AudioManager.Play("amb_11_trap", Tortevik.AudioManager.VolumeLevels.MEDIUM, true, false, false);
+                Tortevik.AudioManager.Play("amb_11_trap", Tortevik.AudioManager.VolumeLevels.Medium, true, false, false);
 
                 string new_trap = SetTrap(_t);
                 progress_made = ProgressStates.FINISHED;
 
-                Tortevik.DiaryManager.AddEntry(new Tortevik.DiaryManager.StaticDiaryEntry(new_trap, _t.Location, Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.NONE));
+                Tortevik.DiaryManager.AddEntry(new Tortevik.DiaryManager.StaticDiaryEntry(new_trap, _t.Location, Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
 
                 //Clear any trap progress for any other surviors who are making this trap. The first one to finish a trap will "win"
                 ClearTrap(_t);
@@ -371,7 +371,7 @@ internal class ZafehouseScript_Task_MakeTraps
     private static void AssignTools(Tortevik.TaskManager.Task _t, string tool_property)
     {
         foreach(var s in _t.AssignedSurvivors)
-                s.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.TOOL, tool_property, Tortevik.MapManager.Loudness.HIGH);
+                s.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.Tool, tool_property, Tortevik.MapManager.Loudness.High);
     }
 
     /// <summary>
@@ -382,7 +382,7 @@ internal class ZafehouseScript_Task_MakeTraps
     /// <returns>An item collection containg all the scrap for use in creating other items.</returns>
     private static Tortevik.ItemManager.ItemCollection GatherScrap(Tortevik.TaskManager.Task _t, int required_scrap)
     {
-        Tortevik.ItemManager.ItemCollection scraps = _t.Location.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.SCRAP, false).GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.SEEN);
+        Tortevik.ItemManager.ItemCollection scraps = _t.Location.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Scrap, false).GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
         int found_scrap = 0;
 
         foreach(var i in scraps.ToList())
@@ -408,10 +408,10 @@ internal class ZafehouseScript_Task_MakeTraps
     /// <param name="s">Survivor</param>
     private static void CreateScrap(Tortevik.TaskManager.Task _t, Tortevik.SurvivorManager.Survivor s)
     {
-        if (_t.Location.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.FURNITURE, false).GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.SEEN).Count > 0)
+        if (_t.Location.GetAllItems().GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Furniture, false).GetItemsOfVisibility(Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious).Count > 0)
         {
             //Get a piece of furniture
-            Tortevik.ItemManager.Item furniture = Tortevik.ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, Tortevik.MapManager.Loudness.HIGH);
+            Tortevik.ItemManager.Item furniture = Tortevik.ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, Tortevik.MapManager.Loudness.High);
             if (furniture != null)
             {
                 Tortevik.DebugManager.Log.Write("Scrapping " + furniture.Name, false);
@@ -492,8 +492,8 @@ internal class ZafehouseScript_Task_MakeTraps
         float effectiveness = total_effectiveness / _t.AssignedSurvivors.Count;
         string trap_name = "";
 
-        Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.NONE;
-        Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.NONE;
+        Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.None;
+        Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.None;
         int use = 1;
 
         if (trap_type == "regular traps" || trap_type == "outdoor traps")
@@ -501,24 +501,24 @@ internal class ZafehouseScript_Task_MakeTraps
             //set status based on effectiveness
             if (effectiveness < 0.3f)
             {
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.LOW;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.LOW;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Low;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slight;
             }
             else if (effectiveness < 0.6f)
             {
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.LOW;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.MEDIUM;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Low;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slow;
             }
             else if (effectiveness < 0.8f)
             {
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.MEDIUM;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.HIGH;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Medium;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VerySlow;
             }
             else
             {
                 use += 1;
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.HIGH;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VERY_HIGH;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.High;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Immobile;
             }
 
             //Tracking
@@ -533,26 +533,26 @@ internal class ZafehouseScript_Task_MakeTraps
             effectiveness = (effectiveness * effectiveness) * (Tortevik.GameManager.Random.Next(50, 150) / 100f);
             if (effectiveness < 0.3f)
             {
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.LOW;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.LOW;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Low;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slight;
             }
             else if (effectiveness < 0.6f)
             {
                 use += Tortevik.GameManager.Random.Next(1, 10);
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.MEDIUM;
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.LOW;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slow;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Low;
             }
             else if (effectiveness < 1)
             {
                 use += Tortevik.GameManager.Random.Next(5, 10);
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.MEDIUM;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.HIGH;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Medium;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VerySlow;
             }
             else
             {
                 use += Tortevik.GameManager.Random.Next(10, 20);
-                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.HIGH;
-                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VERY_HIGH;
+                dmg = Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.High;
+                slowdown = Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Immobile;
             }
 
             trap_name = "Experimental ";
@@ -561,13 +561,13 @@ internal class ZafehouseScript_Task_MakeTraps
 
         trap_name = trap_name + GetDamageTrapName(dmg) + " and " + GetImmobiliserTrapName(slowdown);
 
-        int tool_bonus = _t.AssignedSurvivors.GetAllTotalItemBonusesForProperty(Tortevik.ItemManager.Item.GameItemTypes.TOOL, "BuildingBonus");
+        int tool_bonus = _t.AssignedSurvivors.GetAllTotalItemBonusesForProperty(Tortevik.ItemManager.Item.GameItemTypes.Tool, "BuildingBonus");
         //A chance for 2 x or 3 x the strikes handled depending on tools used
         use += use * (int)System.Math.Ceiling((float)(tool_bonus / 50f));
 
         //Strikes
         bool best_is_num = false;
-        int more_than_fifty = 50 + _t.Location.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.ALL).Count;
+        int more_than_fifty = 50 + _t.Location.GetAdjacentZombies(Tortevik.LocationManager.Location.ZombieFilters.All).Count;
         int outdoor_strikes = Tortevik.GameManager.Random.Next(5, 10);
         if (Tortevik.GameManager.Random.Next(1, 100) < more_than_fifty)
         {
@@ -654,19 +654,19 @@ internal class ZafehouseScript_Task_MakeTraps
     private static string GetDamageTrapName(Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude damage)
     {
         var trap_names = new System.Collections.Generic.Dictionary<Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude, string[]>() {
-            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.LOW, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Low, new string[] {
                 "Cutlery",
                 "Block",
                 "Firework"
             } },
-            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.MEDIUM, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.Medium, new string[] {
                 "Knife",
                 "Nail",
                 "Glass",
                 "Boiling oil",
                 "Stake"
             } },
-            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.HIGH, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapDamageMagnitude.High, new string[] {
                 "Spike",
                 "Guillotine"
             } }
@@ -677,21 +677,21 @@ internal class ZafehouseScript_Task_MakeTraps
     private static string GetImmobiliserTrapName(Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude slowdown)
     {
         var trap_names = new System.Collections.Generic.Dictionary<Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude, string[]>() {
-            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.LOW, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slight, new string[] {
                 "Fishing line",
                 "Blanket",
                 "Glue"
             } },
-            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.MEDIUM, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slow, new string[] {
                 "Net",
                 "Rope"
             } },
-            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.HIGH, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VerySlow, new string[] {
                 "Clamp",
                 "Piano wire",
                 "Chain"
             } },
-            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VERY_HIGH, new string[] {
+            { Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Immobile, new string[] {
                 "Cage"
             } }
         };
@@ -701,10 +701,10 @@ internal class ZafehouseScript_Task_MakeTraps
     private static string GetSpeedString(Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude slowdown)
     {
         var slowdownStr = new System.Collections.Generic.Dictionary<Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude, string>() {
-            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.LOW, "slightly slow a zombie down"},
-            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.MEDIUM, "slow a zombie down"},
-            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.HIGH, "considerably slow a zombie down"},
-            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VERY_HIGH, "make a zombie immobile"},
+            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slight, "slightly slow a zombie down"},
+            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Slow, "slow a zombie down"},
+            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.VerySlow, "considerably slow a zombie down"},
+            {Tortevik.LocationManager.Location.Room.Trap.TrapImmobilisationMagnitude.Immobile, "make a zombie immobile"},
         };
         return slowdownStr[slowdown];
     }

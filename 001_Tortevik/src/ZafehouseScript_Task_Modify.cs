@@ -4,18 +4,12 @@ using System.Linq;
 using System.Windows.Forms;
 
 using Tortevik;
-using Tortevik.DiaryManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
-using ZafehouseDiaries.Managers.HelperExtensions;
-using ZafehouseDiaries.Managers.Loggers;
-using ZafehouseDiaries.Managers.TaskAssignmentCalculator;
-using ZafehouseDiaries.Managers.TaskRelationshipReporter;
-using ZafehouseDiaries.Managers.TrackerManager;
 
 internal class ZafehouseScript_Task_Modify {
 
@@ -117,13 +111,13 @@ internal class ZafehouseScript_Task_Modify {
     public static void Task_Modify_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters) {
 
         tickInterval = 20;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Very_High, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Normal, SurvivorPersonality.RIASECPriority.Normal, SurvivorPersonality.RIASECPriority.Normal);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Medium);
         statisticsRequirements = new Survivor.SurvivorStatistics(1, 2, 2, -1);
         isIdleTask = false;
 
         extraParameters.Add("Gerund", "Modifying items");
         extraParameters.Add("ConditionsText", "Requires an unmodified weapon or tool and scrap materials; furniture can also be converted to scrap.");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.High);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
         extraParameters.Add("Knowledge", new Dictionary<string, float>() { { "Engineer", 3.0f } });
     }
 
@@ -283,7 +277,7 @@ internal class ZafehouseScript_Task_Modify {
                     if (ItemManager.GetValidBarricadeFurnitureFromLocation(_t.Location).Count > 0) {
 
                         // let's try it!
-                        Item furniture = ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, Loudness.Loud);
+                        Item furniture = ItemManager.AttemptDemolitionOfFurnitureItemsForTask(_t, Loudness.High);
                         if (furniture != null) {
 
                             DebugManager.Log.Write(s.Name + " is scrapping " + furniture.Name, false);
@@ -401,13 +395,13 @@ internal class ZafehouseScript_Task_Modify {
 
             ItemCollection all_modifiables = GetModifiableItems(_t.Location);
             ItemCollection weapons = all_modifiables.GetItemsOfType(Item.GameItemTypes.Weapon, true);
-            ItemCollection tools = all_modifiables.GetItemsOfType(Item.GameItemTypes.Miscellaneous);
+            ItemCollection tools = all_modifiables.GetItemsOfType(Item.GameItemTypes.Tool);
 
             // add the items in order
             ItemCollection valid_modifiables = new ItemCollection();
             valid_modifiables.AddRange(weapons.GetItemsWithPositiveProperty(Item.GameItemTypes.Weapon, target_property));
             valid_modifiables.AddRange(tools.GetItemsWithPositiveProperty(Item.GameItemTypes.Weapon, target_property));
-            valid_modifiables.AddRange(tools.GetItemsWithPositiveProperty(Item.GameItemTypes.Miscellaneous, target_property));
+            valid_modifiables.AddRange(tools.GetItemsWithPositiveProperty(Item.GameItemTypes.Tool, target_property));
 
 
             // choose the first available
@@ -461,7 +455,7 @@ internal class ZafehouseScript_Task_Modify {
 
         // get tool value
         float tool_sum = 0.0f;
-        foreach (Item tool in s.Items.GetItemsOfType(Item.GameItemTypes.Miscellaneous)) {
+        foreach (Item tool in s.Items.GetItemsOfType(Item.GameItemTypes.Tool)) {
             Item.ToolProperties tp = tool.GetProperty<Item.ToolProperties>();
             tool_sum += tp.BuildingBonus;
         }
@@ -535,13 +529,13 @@ internal class ZafehouseScript_Task_Modify {
             // keep the item being modified no matter what
             items_to_keep.Add(s.GetCustomTaskValue<Item>(_t, "!augment_item", null));
 
-            s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Miscellaneous, tool_property, items_to_keep, Loudness.Loud);
+            s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tool, tool_property, items_to_keep, Loudness.High);
         }
     }
 
     private static ItemCollection GatherScrap(Task _t, int required_scrap) {
         // gets uncontained scrap
-        ItemCollection job_scrap = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Scrap).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible);
+        ItemCollection job_scrap = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Scrap).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         int scrap_sum = 0;
 
@@ -566,7 +560,7 @@ internal class ZafehouseScript_Task_Modify {
 
     private static void SetValueList(Item item, ValueList<string, int> valueList) {
 
-        if (item.PrimaryItemType == Item.GameItemTypes.Miscellaneous) {
+        if (item.PrimaryItemType == Item.GameItemTypes.Tool) {
             item.GetProperty<Item.ToolProperties>().SetAllPropertyValues(valueList);
         } else if (item.PrimaryItemType == Item.GameItemTypes.Weapon) {
             item.GetProperty<Item.WeaponProperties>().SetAllPropertyValues(valueList);
@@ -653,11 +647,11 @@ internal class ZafehouseScript_Task_Modify {
     public static ItemCollection GetModifiableItems(Location loc) {
         List<Item.GameItemTypes> modifiable_types = new List<Item.GameItemTypes>() {
             Item.GameItemTypes.Weapon,
-            Item.GameItemTypes.Miscellaneous
+            Item.GameItemTypes.Tool
         };
 
         ItemCollection item_collection = new ItemCollection(loc.GetAllItems()
-            .Where(item => item.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Visible &&
+            .Where(item => item.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious &&
                            modifiable_types.Contains(item.PrimaryItemType) && !item.Modified &&
                            CheckForModifiableItemValues(item, strategy_dict)
                   )
@@ -701,7 +695,7 @@ internal class ZafehouseScript_Task_Modify {
         if (item.ItemTypes.Contains(Item.GameItemTypes.Weapon)) {
             all_properties.Add(item.GetProperty<Item.WeaponProperties>().GetAllPropertyValues());
         }
-        if (item.ItemTypes.Contains(Item.GameItemTypes.Miscellaneous)) {
+        if (item.ItemTypes.Contains(Item.GameItemTypes.Tool)) {
             all_properties.Add(item.GetProperty<Item.ToolProperties>().GetAllPropertyValues());
         }
 

@@ -2,11 +2,10 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.DiaryManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ZombieManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ZombieManager;
 
 internal class ZafehouseScript_Task_Patrol
 {
@@ -28,7 +27,7 @@ internal class ZafehouseScript_Task_Patrol
             SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
             SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
             SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.Normal,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
             SurvivorManager.SurvivorPersonality.RIASECPriority.Medium);
 
         statisticsRequirements = new Survivor.SurvivorStatistics(1, 2, -1, 3, (Survivor)null);
@@ -36,11 +35,11 @@ internal class ZafehouseScript_Task_Patrol
         isIdleTask = false;
         extraParameters.Add("ConditionsText", "No special requirements.");
         extraParameters.Add("Gerund", "Patrolling outside");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Mediumhigh);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
     }
     public static bool Task_Patrol_Conditions(ref Tortevik.TaskManager.Task _t)
     {
-        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Explored)
+        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Investigated)
         {
             return true;
         }
@@ -89,7 +88,7 @@ internal class ZafehouseScript_Task_Patrol
 
         EntryBuilder narrative_ty = new EntryBuilder(_t.Location);
         narrative_ty.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.RedAlert);
+        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
     }
     public static bool Task_Patrol_OnSimulationTick(ref Tortevik.TaskManager.Task _t)
     {
@@ -480,7 +479,7 @@ internal class ZafehouseScript_Task_Patrol
     }
     static int PatrolSpotCheck(TaskManager.Task _t, SurvivorCollection s_s)
     {
-        var adjacent_zombies = _t.Location.GetAdjacentZombies(Location.ZombieFilters.AllHidden);
+        var adjacent_zombies = _t.Location.GetAdjacentZombies(Location.ZombieFilters.Unspotted);
         int new_spot_count = 0;
 
         if (adjacent_zombies.Count == 0)
@@ -557,7 +556,7 @@ internal class ZafehouseScript_Task_Patrol
         }
         outputText += "during " + woh_ty + " patrol. ";
 
-        outputText += "Right now we can see " + Utility.ToWord(_t.Location.GetAdjacentZombies(Location.ZombieFilters.Seen).Count).ToLower() + ". ";
+        outputText += "Right now we can see " + Utility.ToWord(_t.Location.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count).ToLower() + ". ";
 
         _t.Location.CustomValues["!patrol_spot_result"] = 0; //Reset counter
 
@@ -653,7 +652,7 @@ internal class ZafehouseScript_Task_Patrol
             narrative_ty.AddString(battleresult_ty);
         }
 
-        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.RedAlert);
+        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
         return;
     }
 }

@@ -5,11 +5,9 @@ using System.CodeDom.Compiler;
 using System.Linq;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.TaskManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.CampaignManager;
-using Tortevik.Misc;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
 class ZafehouseScript_Task_PlayChess
 {
@@ -22,9 +20,9 @@ class ZafehouseScript_Task_PlayChess
         tickInterval = 5;
 
         personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.High,    // BIG-1 : Language
-                                                              SurvivorPersonality.RIASECPriority.No,      // BIG-2 : Skink
+                                                              SurvivorPersonality.RIASECPriority.None,      // BIG-2 : Skink
                                                               SurvivorPersonality.RIASECPriority.High,    // BIG-3 : Social
-                                                              SurvivorPersonality.RIASECPriority.Moderate, // BIG-4 : Social
+                                                              SurvivorPersonality.RIASECPriority.Medium, // BIG-4 : Social
 
 
                                                               // DMV
@@ -46,7 +44,7 @@ class ZafehouseScript_Task_PlayChess
 
         // Is there a chess set at the location?
 
-        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Scavenged
+        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated
             && _t.Location.Survivors.Count > 1
             && _t.Location.GetZombieCount() == 0
             && ChessCooldownPassed(_t))
@@ -101,7 +99,7 @@ class ZafehouseScript_Task_PlayChess
                 HatesEveryoneAtLocation(_t, _t.AssignedSurvivors[0]);
 
                 // Log report
-                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(report, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(report, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
                 
                 // Task done.
                 _t.AssignedSurvivors.Clear();
@@ -114,7 +112,7 @@ class ZafehouseScript_Task_PlayChess
         {
             _t.Location.CustomValues.Remove("!game_progress");
             string report = _t.AssignedSurvivors.ToString() + " wanted to play chess but lost their chess set. ";
-            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(report, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(report, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
             
             // Task done.
             _t.AssignedSurvivors.Clear();
@@ -132,7 +130,7 @@ class ZafehouseScript_Task_PlayChess
         if (GameCounter(_t) >= 4)
         {
             _t.Location.CustomValues.Remove("!game_progress");
-            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(WinReport(_t), _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(WinReport(_t), _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
             
             // Task done.
             _t.AssignedSurvivors.Clear();

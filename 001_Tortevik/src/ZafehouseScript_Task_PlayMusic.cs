@@ -1,12 +1,8 @@
 using Tortevik;
-using Tortevik.DiaryManager;
-using Tortevik.ItemManager;
-using Tortevik.TaskManager;
-using Tortevik.SurvivorManager;
-using Tortevik.MapManager;
-using Tortevik.HordeManager;
-using Tortevik.OccupationManager;
-using ZafehouseScript;
+using static Tortevik.ItemManager;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.MapManager;
 using System.Linq;
 
 using System;
@@ -18,12 +14,12 @@ class ZafehouseScript_Task_PlayMusic
     public static void Task_PlayMusic_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters)
     {
         tickInterval = 45;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Interest, SurvivorPersonality.RIASECPriority.Toleration, SurvivorPersonality.RIASECPriority.Aversion, SurvivorPersonality.RIASECPriority.Toleration, SurvivorPersonality.RIASECPriority.Indifference, SurvivorPersonality.RIASECPriority.Toleration);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.None, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.Medium);
         statisticsRequirements = new Survivor.SurvivorStatistics(2, 3, 0, 1);
         isIdleTask = true;
 
         extraParameters.Add("Gerund", "Playing music");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Light);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Small);
         extraParameters.Add("ConditionsText", "Requires a musician, a guitar and an audience of at least two others.");
         extraParameters.Add("Knowledge", new Dictionary<string, float>() { { "Musician", 5f } });
     }
@@ -39,7 +35,7 @@ class ZafehouseScript_Task_PlayMusic
         if (_t.AssignedSurvivors.Count > 0 && _t.AssignedSurvivors[0].Occupation.Name != "Musician")
             return false;
 
-        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Surface).GetItemsOfType(Item.GameItemTypes.Tool))
+        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Item.GameItemTypes.Tool))
         {
             if (item.GetProperty<Item.ToolProperties>().MusicBonus > 0)
                 return true;
@@ -110,21 +106,21 @@ class ZafehouseScript_Task_PlayMusic
                 listener.Statistics.Grit.AddModifier("Song in " + listener.HisHer().ToLower() + " heart", 180, (int)Math.Ceiling(listener.Statistics.Grit.BaseValue * (averageMood / 2)));
             }
 
-            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(audience.ToString() + " " + audience.WasWere().ToLower() + " motivated by " + player.Name + "'s tune. ", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
-            AudioManager.Play("guitarmusic1", AudioManager.VolumeLevels.Altruistic);
+            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(audience.ToString() + " " + audience.WasWere().ToLower() + " motivated by " + player.Name + "'s tune. ", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
+            AudioManager.Play("guitarmusic1", AudioManager.VolumeLevels.Medium);
             _t.Location.Survivors.ApplyPositiveExperience(1.0F, null);
         }
         else if (leastTolerant != null)
         {
-            AudioManager.Play("amb_22_guitar_fail", AudioManager.VolumeLevels.Altruistic);
+            AudioManager.Play("amb_22_guitar_fail", AudioManager.VolumeLevels.Medium);
             if (ZafehouseScript_RelationshipEvents.SurvivorsCanHurtEachOther())
             {
                 string injuryResult = HelperFunctions.CauseInjury(player, null, "Task | Killed after being hit by guitar");
-                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(player.Name + "'s performance was cut short when " + leastTolerant.Name + " snatched the guitar and hit " + player.HimHer().ToLower() + " with it. " + player.Name + " has " + injuryResult.ToLower() + ". ", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(player.Name + "'s performance was cut short when " + leastTolerant.Name + " snatched the guitar and hit " + player.HimHer().ToLower() + " with it. " + player.Name + " has " + injuryResult.ToLower() + ". ", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
             }
             else
             {
-                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(player.Name + "'s performance was cut short when " + leastTolerant.Name + " snatched the guitar and smashed it against the wall.", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(player.Name + "'s performance was cut short when " + leastTolerant.Name + " snatched the guitar and smashed it against the wall.", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
             }
 
             if (!player.Dead)
@@ -157,7 +153,7 @@ class ZafehouseScript_Task_PlayMusic
     {
         foreach (Survivor s in survivors.ToList())
         {
-            if (s.Occupation.Name != "Musician" || !s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tool,"MusicBonus", Loudness.Cacophony))
+            if (s.Occupation.Name != "Musician" || !s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tool,"MusicBonus", Loudness.High))
             {
                 _t.AssignedSurvivors.Remove(s);
             }

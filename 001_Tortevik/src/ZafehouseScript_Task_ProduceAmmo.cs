@@ -1,18 +1,15 @@
 using Extensions;
-using LinqBridge;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.BattleManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameState;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
 class ZafehouseScript_Task_ProduceAmmo
 {
@@ -31,16 +28,16 @@ class ZafehouseScript_Task_ProduceAmmo
 
     public static void Task_ProduceAmmo_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters) {
         tickInterval = 30;
-        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.AvoidsIfPossible, SurvivorPersonality.RIASECPriority.NotApplicable, SurvivorPersonality.RIASECPriority.Okay, SurvivorPersonality.RIASECPriority.Enjoys, SurvivorPersonality.RIASECPriority.Enjoys, SurvivorPersonality.RIASECPriority.Enjoys);
+        personalityRequirements = new SurvivorPersonality(SurvivorPersonality.RIASECPriority.Low, SurvivorPersonality.RIASECPriority.None, SurvivorPersonality.RIASECPriority.Medium, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High, SurvivorPersonality.RIASECPriority.High);
         statisticsRequirements = new Survivor.SurvivorStatistics(1, 1, 1, -1, null);
         isIdleTask = false;
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.ResistanceTraining);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
         extraParameters.Add("ConditionsText", "Requires a location capable of producing ammunition. ");
         extraParameters.Add("Gerund", "Producing ammunition");
         extraParameters.Add("AlwaysCheckConditions", true);
         extraParameters.Add("ValidGameModes", new List<GameManager.GameModes>
         {
-                GameManager.GameModes.ExtremeRoleplay
+                GameManager.GameModes.Survive
         });
     }
 
@@ -118,7 +115,7 @@ class ZafehouseScript_Task_ProduceAmmo
     public static void Task_ProduceAmmo_OnTurnTick(ref Task _t) {
         EntryBuilder entryBuilder = new EntryBuilder(_t.Location);
         entryBuilder.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        entryBuilder.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Daily);
+        entryBuilder.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
     }
 
     // Ticks by each day.
@@ -138,7 +135,7 @@ class ZafehouseScript_Task_ProduceAmmo
         foreach (Survivor survivor in _t.AssignedSurvivors.ToList())
         {
             // Setoff some noises to keep the zombies interested in the area
-            _t.Location.MakeNoise(Loudness.Loud);
+            _t.Location.MakeNoise(Loudness.High);
 
             TaskCalculator taskCalculator = new TaskCalculator(_t, successChallenge, 95, 1);
             taskCalculator.AddSurvivorEffectivenessBonus(survivor);
@@ -189,7 +186,7 @@ class ZafehouseScript_Task_ProduceAmmo
         if (producedAmmoString != null)
         {
             string successMessage = null;
-            SurvivorCollection leaders = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Intelligence, _t, SurvivorCollection.SortOrders.Descending);
+            SurvivorCollection leaders = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Capability, _t, SurvivorCollection.SortOrders.Descending);
 
             if (leaders.Count <= 2)
             {
@@ -261,7 +258,7 @@ class ZafehouseScript_Task_ProduceAmmo
     {
         foreach(Item i in itemColl)
         {           
-            if(i.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Visible 
+            if(i.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious 
                 && i.PrimaryItemType == Item.GameItemTypes.Ammunition
                 && i.GetProperty<Item.AmmunitionProperties>().WeaponType == ammoType)
             {

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Tortevik.External.Extensions;
-using ZafehouseDiaries;
 
 internal class ZafehouseScript_Task_RepairVehicle
 {
@@ -23,7 +21,7 @@ internal class ZafehouseScript_Task_RepairVehicle
         // Task requires relatively minor tick intervals
         tickInterval = 20;
 
-        personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.None, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Highest, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Highest, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Highest);
+        personalityRequirements = new Tortevik.SurvivorManager.SurvivorPersonality(Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Low, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.None, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High, Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority.High);
 
         // Statistics requirements are fairly simple
         statisticsRequirements = new Tortevik.SurvivorManager.Survivor.SurvivorStatistics(1, 3, 3, -1);
@@ -33,9 +31,9 @@ internal class ZafehouseScript_Task_RepairVehicle
         // Add additional custom parameters
         extraParameters.Add("Gerund", "Repairing a vehicle");
         extraParameters.Add("ConditionsText", "Requires a vehicle in need of repair and at least one required part.");
-        extraParameters.Add("ExertionLevel", Tortevik.SurvivorManager.Survivor.ExertionLevels.Extremely);
+        extraParameters.Add("ExertionLevel", Tortevik.SurvivorManager.Survivor.ExertionLevels.Extreme);
         extraParameters.Add("Knowledge", new Dictionary<String, Single> { { "Engineer", 1.0f }, { "Mechanic", 2.0f } });
-        extraParameters.Add("ValidGameModes", new List<Tortevik.GameManager.GameModes>() { Tortevik.GameManager.GameModes.GM3Weeks });
+        extraParameters.Add("ValidGameModes", new List<Tortevik.GameManager.GameModes>() { Tortevik.GameManager.GameModes.Repair });
     }
 
     public static Boolean Task_RepairVehicle_Conditions(ref Tortevik.TaskManager.Task _t)
@@ -117,7 +115,7 @@ internal class ZafehouseScript_Task_RepairVehicle
             if (VehicleVictoryHelpers.PartProgress(current_part) < 100)
             {
                 // Assign best available building tool automatically
-                survivor.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.Tool, "BuildingBonus", Tortevik.MapManager.Loudness.Normal);
+                survivor.AssignItemWithBestProperty(_t, Tortevik.ItemManager.Item.GameItemTypes.Tool, "BuildingBonus", Tortevik.MapManager.Loudness.Medium);
                 
                 // Perform an effectiveness challenge
                 float challenge_rating = 100f;

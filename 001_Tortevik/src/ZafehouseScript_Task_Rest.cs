@@ -4,15 +4,9 @@ using System.Linq;
 using System.Windows.Forms;
 using Extensions;
 using Tortevik;
-using Tortevik.DebugManager;
-using Tortevik.TaskManager;
-using Tortevik.InventoryManager;
-using Tortevik.ItemManager;
-using Tortevik.SurvivorManager;
-using Tortevik.VehicleManager;
-using Tortevik.MapManager;
-using Tortevik.LocationManager;
-using Tortevik.Creation;
+using static Tortevik.DebugManager;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
 
 public class ZafehouseScript_Task_Rest
 {
@@ -24,13 +18,13 @@ public class ZafehouseScript_Task_Rest
 
 		extraParameters.Add("Gerund", "Resting");
 		extraParameters.Add("ConditionsText", "Survivors will rest when they feel like it. To order them to rest, survivors must be at a hotel. ");
-		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Low);
+		extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Small);
 	}
 
 	//  These are optional conditions required for the task to be possible.  If it's not specified, the task is assumed to be available at any time.
 	public static bool Task_Rest_Conditions(ref Task _t)
 	{
-		if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Searched && _t.Location.LocationType == LocationManager.LocationTypes.Hotel)
+		if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated && _t.Location.LocationType == LocationManager.LocationTypes.Hotel)
 		{
 			return true;
 		}

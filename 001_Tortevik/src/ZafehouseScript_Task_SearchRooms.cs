@@ -2,21 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager.Location;
-using Tortevik.LocationManager;
-using Tortevik.TaskManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.MapManager;
-using Tortevik.InterfaceManager;
-using Tortevik.SoundManager;
-using Tortevik.DebugManager;
-using Tortevik.ContinuityManager;
-using Tortevik.ObjectiveManager;
-using ZScriptUtils.Tasks;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager.Location;
+using static Tortevik.LocationManager;
+using static Tortevik.TaskManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.MapManager;
 
 class ZafehouseScript_Task_SearchRooms
 {
@@ -28,11 +20,11 @@ class ZafehouseScript_Task_SearchRooms
 
     static Dictionary<ItemManager.Item.GameItemTypes, string> strategy_dictionary = new Dictionary<ItemManager.Item.GameItemTypes, string>()
     {
-        { ItemManager.Item.GameItemTypes.Weapon_Melee, "weapons" },
-        { ItemManager.Item.GameItemTypes.Weapon_Ranged, "weapons" }, 
-        { ItemManager.Item.GameItemTypes.Meds, "meds" },
+        { ItemManager.Item.GameItemTypes.Weapon, "weapons" },
+        { ItemManager.Item.GameItemTypes.Weapon, "weapons" }, 
+        { ItemManager.Item.GameItemTypes.Medicine, "meds" },
         { ItemManager.Item.GameItemTypes.Food, "food" },
-        { ItemManager.Item.GameItemTypes.Tools, "tools" }
+        { ItemManager.Item.GameItemTypes.Tool, "tools" }
     };
 
     static Dictionary<LocationManager.LocationTypes, List<string>> special_occupation_bonuses = new Dictionary<LocationManager.LocationTypes, List<string>>()
@@ -47,10 +39,10 @@ class ZafehouseScript_Task_SearchRooms
     static Dictionary<string, List<ItemManager.Item.GameItemTypes>> occupation_focus_items = new Dictionary<string, List<ItemManager.Item.GameItemTypes>>()
     {
         { "Chef", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Food } },
-        { "Surgeon", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Meds } },
-        { "Mechanic", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tools } },
-        { "Carpenter", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tools } },
-        { "Engineer", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tools } }     
+        { "Surgeon", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Medicine } },
+        { "Mechanic", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tool } },
+        { "Carpenter", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tool } },
+        { "Engineer", new List<ItemManager.Item.GameItemTypes>() { ItemManager.Item.GameItemTypes.Tool } }     
     }; 
 
     public static void Task_SearchRooms_Initialise(ref int tickInterval, ref SurvivorPersonality personalityRequirements, ref Survivor.SurvivorStatistics statisticsRequirements, ref bool isIdleTask, ref Dictionary<string, object> extraParameters)
@@ -71,7 +63,7 @@ class ZafehouseScript_Task_SearchRooms
 
         isIdleTask = false;
 
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.High);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Large);
         extraParameters.Add("ConditionsText", "Requires a location with rooms that have not been completely searched. ");
         extraParameters.Add("Gerund", "Searching the location");
         extraParameters.Add("AlwaysCheckConditions", true);
@@ -86,13 +78,13 @@ class ZafehouseScript_Task_SearchRooms
             tracker.IncrementTaskVariable(initial_tracker_variables[i], 0);
         }
 
-        if (Tortevik.GameState.Locations.SelectedLocation.DiscoveryState == DiscoveryStates.Visited )
+        if (Tortevik.GameState.Locations.SelectedLocation.DiscoveryState == DiscoveryStates.Investigated )
         {
             foreach (Room room in Tortevik.GameState.Locations.SelectedLocation.Rooms)
             {
                 foreach (Item item in room.Items)
                 {
-                    if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Visible)
+                    if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Obvious)
                     {
                         return true;
                     }
@@ -146,7 +138,7 @@ class ZafehouseScript_Task_SearchRooms
     {
         // get all items
         ItemCollection all_items = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Hidden);
-        all_items.AddRange(_t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obscured));
+        all_items.AddRange(_t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Concealed));
 
         if (!_t.Location.CustomValues.ContainsKey("reported"))
         {
@@ -159,7 +151,7 @@ class ZafehouseScript_Task_SearchRooms
         if (_t.AssignedSurvivors.Count == 0) { priority_survivor = null; }
         else
         {
-            priority_survivor = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.RoomCondition, _t)[0];
+            priority_survivor = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Effectiveness, _t)[0];
             ZafehouseEditorProjects.FiveRooms.HelperFunctions.OutputShowerCountEntry(priority_survivor, _t.Location);
 
             label = priority_survivor.Name + " says ";
@@ -274,7 +266,7 @@ class ZafehouseScript_Task_SearchRooms
         foreach (Survivor s in _t.AssignedSurvivors.ToList())
         {
             // noise. oh noes!
-            _t.Location.MakeNoise(Loudness.Normal, true);
+            _t.Location.MakeNoise(Loudness.Medium, true);
 
 
             // the matching routine is simple - as soon as a priority item is found, that becomes the room to search.
@@ -343,7 +335,7 @@ class ZafehouseScript_Task_SearchRooms
                 // roll the dice for that item
                 if (calc.Roll())
                 {
-                    item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Visible;
+                    item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Obvious;
 
                     // mark item discovery
                     item.MarkAsFound(_t.Location);
@@ -390,7 +382,7 @@ class ZafehouseScript_Task_SearchRooms
         {
             string label = null;
 
-            var sorted_survivors = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.RoomCondition, _t);
+            var sorted_survivors = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Effectiveness, _t);
 
             if (sorted_survivors.Count <= 2)
             {
@@ -498,7 +490,7 @@ class ZafehouseScript_Task_SearchRooms
         // give each survivor the tool with the best value for the property
         foreach (Survivor s in _t.AssignedSurvivors.ToList())
         {
-            s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tools, tool_property);
+            s.AssignItemWithBestProperty(_t, Item.GameItemTypes.Tool, tool_property);
         }
     }
 
@@ -551,7 +543,7 @@ class ZafehouseScript_Task_SearchRooms
         {
             foreach (Item item in room.Items)
             {
-                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Visible)
+                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Obvious)
                 {
                     unfound_room_items.DumbAdd(item);
                 }
@@ -612,10 +604,10 @@ class ZafehouseScript_Task_SearchRooms
         {
             if (search_strategy == "weapons")
             {
-                if (item.ItemTypes.Contains(Item.GameItemTypes.Weapon_Ranged)) { sorted_unfound_items.Add(item, 2f); }
-                else if (item.ItemTypes.Contains(Item.GameItemTypes.Weapon_Melee)) { sorted_unfound_items.Add(item, 1f); }
+                if (item.ItemTypes.Contains(Item.GameItemTypes.Weapon)) { sorted_unfound_items.Add(item, 2f); }
+                else if (item.ItemTypes.Contains(Item.GameItemTypes.Weapon)) { sorted_unfound_items.Add(item, 1f); }
             }
-            else if (search_strategy == "meds" && item.ItemTypes.Contains(Item.GameItemTypes.Meds))
+            else if (search_strategy == "meds" && item.ItemTypes.Contains(Item.GameItemTypes.Medicine))
             {
                 sorted_unfound_items.Add(item, 2f);
             }
@@ -623,7 +615,7 @@ class ZafehouseScript_Task_SearchRooms
             {
                 sorted_unfound_items.Add(item, 2f);
             }
-            else if (search_strategy == "tools" && (item.ItemTypes.Contains(Item.GameItemTypes.Tools) || item.ItemTypes.Contains(Item.GameItemTypes.Scrap)))
+            else if (search_strategy == "tools" && (item.ItemTypes.Contains(Item.GameItemTypes.Tool) || item.ItemTypes.Contains(Item.GameItemTypes.Scrap)))
             {
                 sorted_unfound_items.Add(item, 2f);
             }

@@ -2,10 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.TaskManager;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 internal class ZafehouseScript_Task_Shower {
     public static void Task_Shower_Initialise(
         ref int tickInterval,
@@ -15,15 +14,15 @@ internal class ZafehouseScript_Task_Shower {
         ref Dictionary<string, object> extraParameters
     ) {
         tickInterval = 60;
-        personalityRequirements = new SurvivorManager.SurvivorPersonality(SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.Disregard, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.Low);
+        personalityRequirements = new SurvivorManager.SurvivorPersonality(SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.None, SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.Low);
         statisticsRequirements = new Survivor.SurvivorStatistics(1, 1, 1, 1, null);
         isIdleTask = true;
         extraParameters.Add("Gerund", "Showering");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Sedentary);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Tiny);
     }
 
     public static bool Task_Shower_Conditions(ref Task _t) {
-        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Explored && _t.Location.Survivors.Count > 0 && _t.Location.GetZombieCount() == 0) {
+        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated && _t.Location.Survivors.Count > 0 && _t.Location.GetZombieCount() == 0) {
             foreach (Survivor s in _t.Location.Survivors) {
                 if (CanShower(s, _t)) return true;
             }
@@ -43,10 +42,10 @@ internal class ZafehouseScript_Task_Shower {
         }
         if (_t.AssignedSurvivors.Count == 0) return;
 
-        var availableShowers = _t.Location.GetAllItems().Where(furniture => furniture.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Default)
+        var availableShowers = _t.Location.GetAllItems().Where(furniture => furniture.CurrentVisibility == Item.ItemDistributionRule.GameItemVisibility.Obvious)
                                                         .Where(furniture => furniture.ItemTypes.Contains(Item.GameItemTypes.Furniture))
                                                         .Where(furniture => furniture.Name == "Shower");        
-        var availableSoap     = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Default)
+        var availableSoap     = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious)
                                                         .Where(tool => tool.ItemTypes.Contains(Item.GameItemTypes.Tool))
                                                         .Where(tool => tool.GetProperty<Item.ToolProperties>().ShowerBonus > 0);
         EntryBuilder eb = new EntryBuilder(_t.Location);

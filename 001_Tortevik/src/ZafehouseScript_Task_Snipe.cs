@@ -30,9 +30,9 @@ internal class ZafehouseScript_Task_Snipe
 
         // The personality requirements.
         personalityRequirements = new SurvivorManager.SurvivorPersonality(SurvivorManager.SurvivorPersonality.RIASECPriority.Low,
-                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.Any,
-                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.Any,
-                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.Any,
+                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.None,
+                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.None,
+                                                                          SurvivorManager.SurvivorPersonality.RIASECPriority.None,
                                                                           SurvivorManager.SurvivorPersonality.RIASECPriority.High,
                                                                           SurvivorManager.SurvivorPersonality.RIASECPriority.Medium);
 
@@ -49,7 +49,7 @@ internal class ZafehouseScript_Task_Snipe
         extraParameters.Add("Gerund", "Sniping zombies");
 
         // The exertion level of the task.
-        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.Active);
+        extraParameters.Add("ExertionLevel", SurvivorManager.Survivor.ExertionLevels.Moderate);
     }
 
     public static bool Task_Snipe_Conditions(ref Task _t)
@@ -100,7 +100,7 @@ internal class ZafehouseScript_Task_Snipe
     public static void DynamicVariablePopulator(ref Task _t, ref Dictionary<string, object> options)
     {
         // Let's find all locations that are 0 size (the same as the current building).
-        List<Location> near_locations = LocationManager.GetRandomLocationsFromLocationByDistance(_t.Location, LocationManager.LocationSearchDistance.Same).ToList();
+        List<Location> near_locations = LocationManager.GetRandomLocationsFromLocationByDistance(_t.Location, LocationManager.LocationSearchDistance.Neighbour).ToList();
 
         // Add an option for sniping around the current location.
         options.Add("around this location", _t.Location);
@@ -186,7 +186,7 @@ internal class ZafehouseScript_Task_Snipe
                 }
             }
 
-            possible_zs.SortMode = SortModes.ByScore;
+            possible_zs.SortMode = SortModes.Descending;
 
             debugger.Add("Zombies in pool", possible_zs.Count);
 
@@ -262,9 +262,9 @@ internal class ZafehouseScript_Task_Snipe
                     Loudness noise_on_use = weapon.NoiseOnUse;
 
                     // Sniper nests also cap the noise on use to location
-                    if (fortifications.Contains(FortificationManager.FortificationTypes.SNIPERNEST) && noise_on_use > Loudness.ExtremeQuiet)
+                    if (fortifications.Contains(FortificationManager.FortificationTypes.SNIPERNEST) && noise_on_use > Loudness.VeryLow)
                     {
-                        noise_on_use = Loudness.ExtremeQuiet;
+                        noise_on_use = Loudness.VeryLow;
                     }
 
                     // Make some noise
@@ -338,7 +338,7 @@ internal class ZafehouseScript_Task_Snipe
     public static bool AssignWeapons(Task _t, Survivor s, string weapon_property)
     {
         // Get items at this location
-        ItemCollection all_weapons = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.DefinitelyPresent);
+        ItemCollection all_weapons = _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         Item cur_weapon = s.GetCustomTaskValue<Item>(_t, "!sniping_weapon");
 
@@ -390,7 +390,7 @@ internal class ZafehouseScript_Task_Snipe
 
     private static Zombie ChooseNewTarget(Task _t, Survivor s)
     {
-        ZombieCollection zs = _t.Location.GetAdjacentZombies(Location.ZombieFilters.Alive);
+        ZombieCollection zs = _t.Location.GetAdjacentZombies(Location.ZombieFilters.All);
         Zombie new_target = zs[GameManager.Random.Next(0, zs.Count - 1)];
 
         s.SetCustomTaskValue(_t, "!target", new_target);
@@ -421,7 +421,7 @@ internal class ZafehouseScript_Task_Snipe
         // Coup de grace
         foreach (var limb in z.GetLatestDamageResult().AffectedLimbs)
         {
-            if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Total)
+            if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large)
             {
                 if (limb.Detached)
                 {
@@ -463,7 +463,7 @@ internal class ZafehouseScript_Task_Snipe
 
         foreach (var limb in z.GetLatestDamageResult().AffectedLimbs)
         {
-            if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Total)
+            if (limb.DamageMagnitude == BattleManager.DamageResult.LimbDamageResult.LimbDamageMagnitude.Large)
             {
                 if (limb.Detached)
                 {
@@ -573,7 +573,7 @@ internal class ZafehouseScript_Task_Snipe
     private static bool CanSnipe(Task _t)
     {
         // Let's get the current location's items
-        ItemCollection items = GameState.Locations.SelectedLocation.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.DefinitelyPresent);
+        ItemCollection items = GameState.Locations.SelectedLocation.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         // Let's get all the weapons at the location
         ItemCollection weapons = items.GetItemsOfType(Item.GameItemTypes.Weapon);

@@ -18,9 +18,9 @@ internal class ZafehouseScript_Task_Solitaire
 	
 	public static bool Task_Solitaire_Conditions (ref TaskManager.Task _t)
 	{
-		if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Explored && _t.Location.Survivors.Count > 1 && _t.Location.GetZombieCount () == 0 && SolitaireCooldownPassed(_t))
+		if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated && _t.Location.Survivors.Count > 1 && _t.Location.GetZombieCount () == 0 && SolitaireCooldownPassed(_t))
 		{
-			foreach (var itm in _t.Location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Anywhere))
+			foreach (var itm in _t.Location.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious))
 			{
 				if (itm.Name == "Deck of playing cards")
 				{
@@ -136,7 +136,7 @@ internal class ZafehouseScript_Task_Solitaire
 	static ItemManager.Item GetNewDeckOfCards(TaskManager.Task _t)
 	{
 		foreach(var i in _t.Location.GetAllItems())
-			if(i.Name == "Deck of playing cards" && i.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Anywhere)
+			if(i.Name == "Deck of playing cards" && i.CurrentVisibility == ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious)
 				return i;
 
 		return null;

@@ -3,18 +3,11 @@ using System.Collections.Generic;
 using System.Linq;
 
 using Tortevik;
-using Tortevik.DebugManager;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.RandomManager;
-using Tortevik.RelationshipManager;
-using Tortevik.TaskManager;
-using Tortevik.ZombieManager;
-using Tortevik.DiaryManager;
-using Tortevik.GameManager.Collections;
-using Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ZombieManager;
+using static Tortevik.GameManager.Collections;
+using static Tortevik.SurvivorManager;
 
 class ZafehouseScript_Task_Spot
 {
@@ -25,9 +18,9 @@ class ZafehouseScript_Task_Spot
         tickInterval = 5;
 
         personalityRequirements = new SurvivorManager.SurvivorPersonality(
-            SurvivorManager.SurvivorPersonality.RIASECPriority.PRIMARY, SurvivorManager.SurvivorPersonality.RIASECPriority.SECONDARY,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.SECONDARY, SurvivorManager.SurvivorPersonality.RIASECPriority.SECONDARY,
-            SurvivorManager.SurvivorPersonality.RIASECPriority.TERTIARY, SurvivorManager.SurvivorPersonality.RIASECPriority.NONE);
+            SurvivorManager.SurvivorPersonality.RIASECPriority.High, SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Medium, SurvivorManager.SurvivorPersonality.RIASECPriority.Medium,
+            SurvivorManager.SurvivorPersonality.RIASECPriority.Low, SurvivorManager.SurvivorPersonality.RIASECPriority.None);
 
         statisticsRequirements = new SurvivorManager.Survivor.SurvivorStatistics(-1, 2, 1, -1);
 
@@ -39,7 +32,7 @@ class ZafehouseScript_Task_Spot
 
     public static bool Task_Spot_Conditions(ref Task _t)
     {
-        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.CLEARED)
+        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Investigated)
             return true;
 
         return false;
@@ -47,7 +40,7 @@ class ZafehouseScript_Task_Spot
 
     public static string Task_Spot_Status(ref Task _t)
     {
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus)
+        if (GameState.GameMode == GameManager.GameModes.Survive)
             return "Watch for zombies %attract_option%.";
 
         return "Watch for zombies.";
@@ -56,7 +49,7 @@ class ZafehouseScript_Task_Spot
     public static void Task_Spot_DynamicVariable_Custom(ref string tag, ref Task.DynamicOption handler,
         ref Task.DynamicOptionPopulator populator, ref string defaultValue, ref object defaultObject)
     {
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus)
+        if (GameState.GameMode == GameManager.GameModes.Survive)
         {
             tag = "attract_option";
             defaultValue = "and report";
@@ -68,7 +61,7 @@ class ZafehouseScript_Task_Spot
 
     public static void DynamicVariablePopulator(ref Task _t, ref Dictionary<string, object> options)
     {
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus)
+        if (GameState.GameMode == GameManager.GameModes.Survive)
         {
             options.Add("and report", "report");
 
@@ -84,7 +77,7 @@ class ZafehouseScript_Task_Spot
 
     public static void DynamicVariableHandler(ref Task _t, ref object data, ref string newValue)
     {
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus)
+        if (GameState.GameMode == GameManager.GameModes.Survive)
         {
             string val = (string)data;
 
@@ -101,7 +94,7 @@ class ZafehouseScript_Task_Spot
         ConfigureSpotVariables(ref _t);
 
         var previous_zombie_count = _t.Location.CustomValues["last_spotted_zs"];
-        var current_zs = _t.Location.GetAdjacentZombies(LocationManager.Location.ZombieFilters.ALL);
+        var current_zs = _t.Location.GetAdjacentZombies(LocationManager.Location.ZombieFilters.All);
         var reporter = (Survivor)_t.Location.CustomValues["reporter"];
 
         if (reporter != null && !reporter.Dead)
@@ -182,9 +175,9 @@ class ZafehouseScript_Task_Spot
             LocationManager.Location.FortificationLevels fort_level = _t.Location.GetFortificationLevel();
             switch (fort_level)
             {
-                case LocationManager.Location.FortificationLevels.COMPLETE:
+                case LocationManager.Location.FortificationLevels.Fortified:
                     spot_radius *= 3; break;
-                case LocationManager.Location.FortificationLevels.PARTIAL:
+                case LocationManager.Location.FortificationLevels.Secured:
                     spot_radius *= 1.5f; break;
                 default:
                     break;
@@ -196,7 +189,7 @@ class ZafehouseScript_Task_Spot
 
             ScoreCollection<Zombie> zombies_in_range = _t.Location.GetZombiesInRadiusAroundLocation(spot_radius);
 
-            zombies_in_range.SortMode = SortModes.DISTANCE;
+            zombies_in_range.SortMode = SortModes.Ascending;
             ScoreCollection<Zombie> spotted_zombies = _t.Location.GetZombiesInRadiusAroundLocation(spot_radius);
 
             foreach (Zombie zombie in zombies_in_range)
@@ -271,7 +264,7 @@ class ZafehouseScript_Task_Spot
         }
 
         //for each survivor there is a 0.5% chance per tick of attracting a survivor. Beacons 5%, Flashlights 2.5%.
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus && _t.AssignedSurvivors.Count > 0)
+        if (GameState.GameMode == GameManager.GameModes.Survive && _t.AssignedSurvivors.Count > 0)
         {
             string attract_method = _t.GetDynamicVariableObject<string>("attract_option");
             float chance = 0.005f;
@@ -304,12 +297,12 @@ class ZafehouseScript_Task_Spot
         // give everyone, who will get it, the tool
         foreach (Survivor s in _t.AssignedSurvivors)
         {
-            s.AssignItemWithBestProperty(_t, ItemManager.Item.GameItemTypes.TASK, tool_property, MapManager.Loudness.MEDIUM);
+            s.AssignItemWithBestProperty(_t, ItemManager.Item.GameItemTypes.Tool, tool_property, MapManager.Loudness.Medium);
 
             var tools = GetAttractionTools(_t.Location);
         } 
 
-        if (GameState.GameMode == GameManager.GameModes.ClearOutPlus)
+        if (GameState.GameMode == GameManager.GameModes.Survive)
         {
             var survivors_with_no_tools = new SurvivorCollection();
             foreach (Survivor s in _t.AssignedSurvivors.ToList())
@@ -386,7 +379,7 @@ class ZafehouseScript_Task_Spot
     {
         if (!_t.Location.CustomValues.ContainsKey("last_spotted_zs"))
             _t.Location.CustomValues.Add("last_spotted_zs",
-                _t.Location.GetAdjacentZombies(LocationManager.Location.ZombieFilters.ALL).Count);
+                _t.Location.GetAdjacentZombies(LocationManager.Location.ZombieFilters.All).Count);
 
         if (!_t.Location.CustomValues.ContainsKey("reporter"))
         {
@@ -437,9 +430,9 @@ class ZafehouseScript_Task_Spot
         }
 
         LocationManager.Location.FortificationLevels fort_level = _t.Location.GetFortificationLevel();
-        if (fort_level == LocationManager.Location.FortificationLevels.COMPLETE)
+        if (fort_level == LocationManager.Location.FortificationLevels.Fortified)
             ret += "The fortifications should dampen the noise. ";
-        else if (fort_level == LocationManager.Location.FortificationLevels.PARTIAL)
+        else if (fort_level == LocationManager.Location.FortificationLevels.Secured)
             ret += "The secured doors and windows should slightly dampen the noise. ";
 
         return ret;
@@ -478,8 +471,8 @@ class ZafehouseScript_Task_Spot
     {
         var ret = new Dictionary<string, ItemCollection>();
 
-        foreach (ItemManager.Item item in loc.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.TASK).
-            GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.HIDDEN))
+        foreach (ItemManager.Item item in loc.GetAllItems().GetItemsOfType(ItemManager.Item.GameItemTypes.Tool).
+            GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Hidden))
         {
             if (item.Name.ToLower().Contains("flashlight"))
             {

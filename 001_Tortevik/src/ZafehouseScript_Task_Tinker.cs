@@ -2,19 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.ItemManager;
-using Tortevik.ZedManager;
-using Tortevik.MapManager;
-using Tortevik.MoodleManager;
-using Tortevik.SurvivorManager;
-using Tortevik.CustomEvents;
-using Tortevik.TaskManager;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
-using Tortevik.DebugManager;
-using Tortevik.ScavengingManager;
-using Tortevik.DiaryManager;
-using Tortevik.SoundManager;
+using static Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.TaskManager;
 
 class ZafehouseScript_Task_Tinker
 {
@@ -71,7 +61,7 @@ class ZafehouseScript_Task_Tinker
     private static void ConfigureTaskVariables(ref Task _t)
     {
         ItemCollection weapon_ic_aggregate = new ItemCollection();
-        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible).GetItemsOfType(Item.GameItemTypes.BladedWeapon, true))
+        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Item.GameItemTypes.Weapon, true))
         {
             if (item.Modified == false && GetRandomAugmentableProperty(item) != null)
             {
@@ -80,7 +70,7 @@ class ZafehouseScript_Task_Tinker
         }
 
         ItemCollection tool_ic_aggregate = new ItemCollection();
-        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible).GetItemsOfType(Item.GameItemTypes.Tool, false))
+        foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).GetItemsOfType(Item.GameItemTypes.Tool, false))
         {
             if (item.Modified == false && GetRandomAugmentableProperty(item) != null)
             {
@@ -141,7 +131,7 @@ class ZafehouseScript_Task_Tinker
         int tools = (int)_t.Location.CustomValues["tools"];
 
         // perform the cleared, no zombies in the room check
-        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Cleared && _t.Location.GetZombieCount() == 0)
+        if (_t.Location.DiscoveryState == LocationManager.DiscoveryStates.Investigated && _t.Location.GetZombieCount() == 0)
         {
             if (weapons > 0 || tools > 0)
             {
@@ -204,7 +194,7 @@ class ZafehouseScript_Task_Tinker
                     diaryEntry += "Unfortunately, " + s.HeShe().ToLower() + " made it less effective at " + GetModifiedPropertyAsString(finalise_data[0]).ToLower() + ". ";
                 }
 
-                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(diaryEntry, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Default));
+                DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(diaryEntry, _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
 
                 _t.AssignedSurvivors.Remove(s);
 
@@ -252,8 +242,8 @@ class ZafehouseScript_Task_Tinker
 
             // select a tool or weapon to tinker with
             ItemCollection ic_aggregate = new ItemCollection();
-            ic_aggregate.AddRange(_t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Tool, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible));
-            ic_aggregate.AddRange(_t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.BladedWeapon, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible));
+            ic_aggregate.AddRange(_t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Tool, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
+            ic_aggregate.AddRange(_t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Weapon, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
             GameManager.Functions.ShuffleList(ref ic_aggregate);
 
             foreach (Item item in ic_aggregate)
@@ -381,7 +371,7 @@ class ZafehouseScript_Task_Tinker
 
     static ItemCollection GatherScrap(Task _t, int required_scrap)
     {
-        ItemCollection scrap = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.miscScrap, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Visible);
+        ItemCollection scrap = _t.Location.GetAllItems().GetItemsOfType(Item.GameItemTypes.Scrap, false).GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         int amount_of_scrap_found = 0;
 
@@ -444,7 +434,7 @@ class ZafehouseScript_Task_Tinker
     {
         ValueList<string, int> vl = new ValueList<string, int>();
 
-        if (item.PrimaryItemType == Item.GameItemTypes.BladedWeapon)
+        if (item.PrimaryItemType == Item.GameItemTypes.Weapon)
         {
             Item.WeaponProperties wp = item.GetProperty<Item.WeaponProperties>();
             vl = wp.GetAllPropertyValues();
@@ -465,7 +455,7 @@ class ZafehouseScript_Task_Tinker
             Item.ToolProperties tp = item.GetProperty<Item.ToolProperties>();
             tp.SetAllPropertyValues(valueList);
         }
-        else if (item.PrimaryItemType == Item.GameItemTypes.BladedWeapon)
+        else if (item.PrimaryItemType == Item.GameItemTypes.Weapon)
         {
             Item.WeaponProperties wp = item.GetProperty<Item.WeaponProperties>();
             wp.SetAllPropertyValues(valueList);

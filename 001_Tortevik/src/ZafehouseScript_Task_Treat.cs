@@ -2,12 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.TaskManager;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.ItemManager;
-using Tortevik.DiaryManager;
-using Tortevik.DebugManager;
+using static Tortevik.TaskManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
+using static Tortevik.ItemManager;
+using static Tortevik.DiaryManager;
+using static Tortevik.DebugManager;
 
 
 /// <summary>
@@ -61,7 +61,7 @@ class ZafehouseScript_Task_Treat
         // display properties.
         extraParameters.Add("Gerund", "Treating injuries");
         extraParameters.Add("ConditionsText", "Requires a survivor with an untreated injury and appropriate medical supplies.");
-        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Low);
+        extraParameters.Add("ExertionLevel", Survivor.ExertionLevels.Small);
         extraParameters.Add("AlwaysCheckConditions", true);
 
     }
@@ -82,7 +82,7 @@ class ZafehouseScript_Task_Treat
         }
 
 
-        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Cleared 
+        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Investigated 
             && GetTreatableSurvivors( _t ).Count > 0) {
             return true;
         }
@@ -115,7 +115,7 @@ class ZafehouseScript_Task_Treat
         foreach( Survivor s in location.Survivors ) {
 
             List<Injury> treatableInjuryList = new List<Injury>();
-            foreach( Item i in location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Medicine ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.LocationOrAbove ) ) {
+            foreach( Item i in location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Medicine ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious ) ) {
                 
                 treatableInjuryList.AddRange( s.GetInjuriesTreatableByItemOrderedByMagnitude( i ) );
             }
@@ -339,7 +339,7 @@ class ZafehouseScript_Task_Treat
         SurvivorCollection sc = new SurvivorCollection( );
         sc.AddRange( _t.AssignedSurvivors );
 
-        SurvivorCollection survivors = sc.SortBy( SurvivorManager.SurvivorCollection.SortMethods.Stealth, _t );
+        SurvivorCollection survivors = sc.SortBy( SurvivorManager.SurvivorCollection.SortMethods.Capability, _t );
         if( sc.Contains( patient ) ) {
             survivors.Remove( patient );
         }
@@ -433,7 +433,7 @@ class ZafehouseScript_Task_Treat
 
                     patient.Name + " stopped " + t.Gerund.ToLower( ) + " so " + patient.HeShe( ).ToLower( ) + " could be treated. ",
                     _t.Location,
-                    DiaryEntry.DiaryEntryPriorities.Medium
+                    DiaryEntry.DiaryEntryPriorities.None
 
                 ) );
 
@@ -473,9 +473,9 @@ class ZafehouseScript_Task_Treat
 
                 // harder injuries are harder to treat
                 float injuryTypeModifier = 0;
-                if( inj.InjuryMagnitude == Injury.InjuryMagnitudes.Immense || inj.InjuryMagnitude == Injury.InjuryMagnitudes.Broken ) {
+                if( inj.InjuryMagnitude == Injury.InjuryMagnitudes.Critical || inj.InjuryMagnitude == Injury.InjuryMagnitudes.Critical ) {
                     injuryTypeModifier = 1.00f;
-                } else if( inj.InjuryMagnitude == Injury.InjuryMagnitudes.Intense ) {
+                } else if( inj.InjuryMagnitude == Injury.InjuryMagnitudes.Serious ) {
                     injuryTypeModifier = 0.90f;
                 } else if( inj.InjuryMagnitude == Injury.InjuryMagnitudes.Serious ) {
                     injuryTypeModifier = 0.80f;
@@ -522,7 +522,7 @@ class ZafehouseScript_Task_Treat
     private static Item GatherMedicine( Task _t, Injury inj )
     {
 
-        ItemCollection medicineList = _t.Location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Medicine ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.LocationOrAbove );
+        ItemCollection medicineList = _t.Location.GetAllItems().GetItemsOfType( Item.GameItemTypes.Medicine ).GetItemsOfVisibility( Item.ItemDistributionRule.GameItemVisibility.Obvious );
 
         ItemCollection specificMedicineList = new ItemCollection();
         ItemCollection painkillerList = new ItemCollection();

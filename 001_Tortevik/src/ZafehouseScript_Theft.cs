@@ -1,19 +1,8 @@
 using System;
 using System.Linq;
-using Tortevik.GameManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager.PlayerCharacters;
-using Tortevik.DiaryManager;
-using Tortevik.SkillManager;
-using Tortevik.SurvivorManager.NonPlayerCharacters;
-using Tortevik.DebugManager;
-using Tortevik.IdeaManager;
-using Tortevik.GameManager.CharacterCreationObjects;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Parties;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Factions;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Theft
 {
@@ -43,7 +32,7 @@ public class ZafehouseScript_Theft
         {
             DebugManager.Log.Write("Checking if painkiller thief stole painkillers");
 
-            ItemCollection lootPool = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Pills);
+            ItemCollection lootPool = loc.GetAllItems().GetItemsOfType(Item.GameItemTypes.Medicine);
             foreach (Item loot in lootPool)
             {
                 if (loot.Name == "Painkillers")

@@ -1,21 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Tortevik.GameManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.SurvivorManager.PlayerCharacters;
-using Tortevik.DiaryManager;
-using Tortevik.SkillManager;
-using Tortevik.SurvivorManager.NonPlayerCharacters;
-using Tortevik.DebugManager;
-using Tortevik.IdeaManager;
-using Tortevik.GameManager.CharacterCreationObjects;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Parties;
-using Tortevik.SurvivorManager.NonPlayerCharacters.Factions;
-using Tortevik.AudioManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
+using static Tortevik.MapManager;
+using static Tortevik.DiaryManager;
 
 public class ZafehouseScript_TrapEvents
 {
@@ -48,7 +37,7 @@ public class ZafehouseScript_TrapEvents
                     {
                         EntryBuilder eb = new EntryBuilder(s.Location);
                         eb.AddString(FireTrap(traps, s.Location));
-                        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.Normal);
+                        eb.WriteToDiary(DiaryEntry.DiaryEntryPriorities.None);
                     }
                 }
             }
@@ -62,7 +51,7 @@ public class ZafehouseScript_TrapEvents
         et.IncrementEventVariable(event_key_misfire, 1);
 
         AudioManager.Play("com_6_trap_firing", AudioManager.VolumeLevels.High, false, false, false);
-        loc.MakeNoise(Loudness.Loud);
+        loc.MakeNoise(Loudness.High);
         Location.Room.Trap trap = traps[0];
 
         Location.Room room = null;

@@ -14,7 +14,7 @@ public class ZafehouseScript_Weather
         // set to check once an hour
         first_trigger_date = first_trigger_date.AddHours(1);
 
-        GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Clear);
+        GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Normal);
 
         // number of consecutive hours it's rained
         if (!GameState.Globals.ContainsKey("RainDuration")) GameState.Globals["RainDuration"] = 0;
@@ -57,7 +57,7 @@ public class ZafehouseScript_Weather
         int consecutive_days_of_rain = (int)GameState.Globals["RainDuration"];
         int consecutive_hours_of_clear = (int)GameState.Globals["LastRainfall"];
 
-        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Rain_Day || GameState.Environment.Weather == GameState.Environment.WeatherStates.StormNight)
+        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Raining || GameState.Environment.Weather == GameState.Environment.WeatherStates.Storming)
         {
             consecutive_days_of_rain += 1;
             GameState.Globals["RainDuration"] = consecutive_days_of_rain;
@@ -65,7 +65,7 @@ public class ZafehouseScript_Weather
             consecutive_hours_of_clear = 0;
             GameState.Globals["LastRainfall"] = consecutive_hours_of_clear;
         }
-        else if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Clear)
+        else if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Normal)
         {
             consecutive_hours_of_clear += 1;
             GameState.Globals["LastRainfall"] = consecutive_hours_of_clear;
@@ -79,34 +79,34 @@ public class ZafehouseScript_Weather
         Dictionary<int, bool> nights_might_storm = (Dictionary<int, bool>)GameState.Globals["StormNights"];
 
         /// Stop the rain / storm if we're fed up
-        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Rain_Day || GameState.Environment.Weather == GameState.Environment.WeatherStates.StormNight)
+        if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Raining || GameState.Environment.Weather == GameState.Environment.WeatherStates.Storming)
         {
             // the rain clears up
             if (consecutive_days_of_rain > (int)GameState.Globals["MaxRainDuration"])
             {
                 // be clear
-                GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Clear);
+                GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Normal);
 
                 // log it
                 if (chosen_loc != null)
                 {
-                    var weather_image = InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Clear];
+                    var weather_image = InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Normal];
 
                     if (!GameState.Time.IsDay)
-                        weather_image = InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Clear_Night];
+                        weather_image = InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.NormalNight];
 
                     DiaryManager.AddEntry(new DiaryManager.PhotoDiaryEntry(weather_image, chosen_loc));
                     DiaryManager.AddEntry(chosen_loc, "The rain is easing up. It'll be easier to move around now. ");
                 }
             }
             /// Start a storm
-            else if (nights_might_storm.ContainsKey(days_since_start) && nights_might_storm[days_since_start] && !GameState.Time.IsDay && GameState.Environment.Weather != GameState.Environment.WeatherStates.StormNight)
+            else if (nights_might_storm.ContainsKey(days_since_start) && nights_might_storm[days_since_start] && !GameState.Time.IsDay && GameState.Environment.Weather != GameState.Environment.WeatherStates.Storming)
             {
-                GameState.Environment.SetWeather(GameState.Environment.WeatherStates.StormNight);
+                GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Storming);
 
                 if (chosen_loc != null)
                 {
-                    DiaryManager.AddEntry(new DiaryManager.PhotoDiaryEntry(InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.StormNight], chosen_loc));
+                    DiaryManager.AddEntry(new DiaryManager.PhotoDiaryEntry(InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Storming], chosen_loc));
                     DiaryManager.AddEntry(chosen_loc, "A storm is coming. Zombies won't care, but hopefully it'll dissuade others from attacking us. ");
                 }
             }
@@ -114,17 +114,17 @@ public class ZafehouseScript_Weather
         /// Start more rain
         else
         {
-            if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Clear && consecutive_hours_of_clear > (int)GameState.Globals["MaxRainDelay"] && days_might_rain.ContainsKey(days_since_start) && (int)GameState.Globals["RainStartHour"] == hour_of_day)
+            if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Normal && consecutive_hours_of_clear > (int)GameState.Globals["MaxRainDelay"] && days_might_rain.ContainsKey(days_since_start) && (int)GameState.Globals["RainStartHour"] == hour_of_day)
             {
                 // start raining if today is a rain day, and pick the hour for the next rainfall
                 if (days_might_rain[days_since_start])
                 {
                     GameState.Globals["RainStartHour"] = Tortevik.GameManager.Random.Next(0, 23);
-                    GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Rain_Day);
+                    GameState.Environment.SetWeather(GameState.Environment.WeatherStates.Raining);
 
                     if (chosen_loc != null)
                     {
-                        DiaryManager.AddEntry(new DiaryManager.PhotoDiaryEntry(InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Rain_Day], chosen_loc));
+                        DiaryManager.AddEntry(new DiaryManager.PhotoDiaryEntry(InterfaceManager.WeatherPhotos[GameState.Environment.WeatherStates.Raining], chosen_loc));
                         DiaryManager.AddEntry(chosen_loc, "It's starting to rain. It'll be harder to move around and our visibility is limited, but at least the rain will dampen the noise from the house. ");
                     }
                 }

@@ -2,13 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Tortevik;
-using Tortevik.ClothingManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.PlayerCharacter;
 
 public class ZafehouseScript_WelvavelTest
 {
@@ -16,7 +9,7 @@ public class ZafehouseScript_WelvavelTest
     {
         first_trigger_date = first_trigger_date.AddMinutes(0);
 
-        game_modes.Add(GameManager.GameModes.gmPlay);
+        game_modes.Add(GameManager.GameModes.Rescue);
     }
 
     public static void PeriodicEvent_UniquePeriodicEventName_OnTrigger(ref DateTime next_trigger_date)

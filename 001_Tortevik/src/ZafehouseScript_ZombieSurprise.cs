@@ -2,23 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.SurvivorManager;
-using Tortevik.LocationManager;
-using Tortevik.MapManager;
-using Tortevik.InventoryManager;
-using Tortevik.TaskManager;
-using Tortevik.ZombieManager;
-using Tortevik.ItemManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.LocationManager;
+using static Tortevik.TaskManager;
+using static Tortevik.ZombieManager;
+using static Tortevik.ItemManager;
 
-using Country = Tortevik.MapManager.Zafehouse.Countries;
-using State = Tortevik.MapManager.Zafehouse.States;
-using Region = Tortevik.MapManager.Zafehouse.Regions;
-using City = Tortevik.MapManager.Zafehouse.Cities;
-using Biome = Tortevik.MapManager.Zafehouse.Biomes;
-using Soil = Tortevik.MapManager.Zafehouse.Soils;
-using Rectangle = Microsoft.Xna.Framework.Rectangle;
-using Color = Microsoft.Xna.Framework.Color;
-using Vector2 = Microsoft.Xna.Framework.Vector2;
 
 public class ZafehouseScript_ZombieSurprise
 {
@@ -50,7 +39,7 @@ public class ZafehouseScript_ZombieSurprise
                             var line = s.Name + " stumbled on a zombie while exploring the " + hidingSpot.Name.ToLower() + ". ";
                             line += CombatString(s, hidingSpot, loc);
                             DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(line, loc,
-                                                             DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                                                             DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
 
                             // remove survivor
                             exploreTask.AssignedSurvivors.Remove(s);
@@ -70,7 +59,7 @@ public class ZafehouseScript_ZombieSurprise
                                     var line2 = "One of the corpses in the " + room.Name.ToLower() + " wasn't quite dead and attacked " + s.Name + ". ";
                                     line2 += CombatString(s, room, loc, 0.5f);
                                     DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(line2, loc,
-                                                                     DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal));
+                                                                     DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
 
                                     // track event
                                     et.IncrementEventVariable("Not quite dead zombies", 1);
@@ -147,15 +136,15 @@ public class ZafehouseScript_ZombieSurprise
     {
         foreach (var room in loc.Rooms)
         {
-            if (room.Purpose == Location.Room.Purposes.Quarantine
-                || room.PrivacyLevel == Location.Room.PrivacyLevels.Public)
+            if (room.Purpose == Location.Room.Purposes.Treat
+                || room.PrivacyLevel == Location.Room.PrivacyLevels.PublicRoom)
             {
                 continue;
             }
 
             foreach (var item in room.Items)
             {
-                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Invisible)
+                if (item.CurrentVisibility != Item.ItemDistributionRule.GameItemVisibility.Hidden)
                 {
                     return room;
                 }

@@ -1,7 +1,7 @@
 using System;
 
 using Tortevik;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class RescueVariables {
 

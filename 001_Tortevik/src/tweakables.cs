@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class Tweakables  {
     
@@ -36,9 +36,9 @@ public class Tweakables  {
     
     public static void SetupTweakables()
     {
-        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.BuildingFull, 0.1f);
-        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.BuildingRooms, 0.5f);
-        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.BuildingWarehouse, 0.5f);
+        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.House, 0.1f);
+        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.Hotel, 0.5f);
+        ZombieSeedModifierForSurviveGameModeByLocationType.Add(LocationManager.LocationTypes.Warehouse, 0.5f);
     }
 
 }

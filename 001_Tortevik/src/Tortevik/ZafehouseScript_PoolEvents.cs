@@ -18,8 +18,8 @@ namespace Tortevik
         private static int minutesBetweenEvents = 60; 
         private static int minHoursPerMeddlePerSurvivor = 48;
         private static int hoursBetweenSurvivorShift = 24;
-        private static List<Item.GameItemTypes> itemTypesToSteal = new List<Item.GameItemTypes>() { Item.GameItemTypes.MedicineItem, Item.GameItemTypes.FoodItem, Item.GameItemTypes.WeaponItem };
-        private static List<GameManager.GameModes> allowedModes = new List<GameManager.GameModes>() { GameManager.GameModes.Story };
+        private static List<Item.GameItemTypes> itemTypesToSteal = new List<Item.GameItemTypes>() { Item.GameItemTypes.Medicine, Item.GameItemTypes.Food, Item.GameItemTypes.Weapon };
+        private static List<GameManager.GameModes> allowedModes = new List<GameManager.GameModes>() { GameManager.GameModes.Survive };
 
         public static void PeriodicEvent_PoolEvents_Initialise(ref DateTime first_trigger_date)
         {
@@ -115,9 +115,9 @@ namespace Tortevik
                 foreach (Item lItemToSteal in lAllItems.GetItemsOfType(lItemsToSteal.Key).ToList().Shuffled().Take(lItemsToSteal.Count() / 2))
                     lItemToSteal.Destroy();
 
-                string lItemsString = (lItemsToSteal.Key == Item.GameItemTypes.MedicineItem ? "medical supplies were" :
-                    lItemsToSteal.Key == Item.GameItemTypes.FoodItem ? "food was" :
-                    lItemsToSteal.Key == Item.GameItemTypes.WeaponItem ? "weapons were" :
+                string lItemsString = (lItemsToSteal.Key == Item.GameItemTypes.Medicine ? "medical supplies were" :
+                    lItemsToSteal.Key == Item.GameItemTypes.Food ? "food was" :
+                    lItemsToSteal.Key == Item.GameItemTypes.Weapon ? "weapons were" :
                     "supplies were");
 
                 string[] lMessages = new string[]
@@ -251,8 +251,8 @@ namespace Tortevik
             foreach (Survivor vLivingSurvivor in GameState.Survivors.LivingSurvivors)
                 if (vLivingSurvivor.Location != null && // On map
                     vLivingSurvivor.Location.Survivors.Count >= 1 && vLivingSurvivor.Location.GetAdjacentZombies().Count < 20 && // Can still sneak
-                        vLivingSurvivor.Location.GetFortificationLevel() == Location.FortificationLevels.Unfortified && // Fortifications become very suspicious
-                            vLivingSurvivor.Location.GetFortificationLevel() != Location.FortificationLevels.Basement) // Safest strategy, but location can never be discovered
+                        vLivingSurvivor.Location.GetFortificationLevel() == Location.FortificationLevels.Unsecured && // Fortifications become very suspicious
+                            vLivingSurvivor.Location.GetFortificationLevel() != Location.FortificationLevels.Fortified) // Safest strategy, but location can never be discovered
                     foreach (Task vSpottingTask in vLivingSurvivor.Location.ActiveTasks) // Must have flashlight
                         if (vSpottingTask.Name == "Spot")
                             if (vSpottingTask.GetDynamicVariableObject<string>("attract_option") == "attract_flashlight" || vSpottingTask.GetDynamicVariableObject<string>("attract_option") == "attract_beacon")
