@@ -1539,39 +1539,39 @@ public class CombatHelpers
         {
             if (injured_with_protective_gear.Count() == 1)
             {
-                report = report + "\n\n" + "Although " + injured_with_protective_gear.ToString() + " took some injuries, it might have been worse without " + injured_with_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(injured_with_protective_gear.First()).ToGroupedString(true).ToLower() + ". ";
+                report = report + "\n\n" + "Although " + injured_with_protective_gear.ToString() + " took some injuries, it might have been worse without " + injured_with_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(injured_with_protective_gear.First()).ToGroupedString().ToLower() + ". ";
             }
             else
             {
                 var item_col = new ItemCollection(injured_with_protective_gear.SelectMany(s => GearHelper.SurvivorFitOutsAsCollection(s), (s, item) => item));
 
-                report = report + "\n\n" + "Although " + injured_with_protective_gear.ToString() + " took some injuries, it might have been worse if they didn't have their " + item_col.ToGroupedString(true, true, true).ToLower() + ". ";
+                report = report + "\n\n" + "Although " + injured_with_protective_gear.ToString() + " took some injuries, it might have been worse if they didn't have their " + item_col.ToGroupedString().ToLower() + ". ";
             }
         }
         if (injured_without_protective_gear.Count > 0)
         {
             if (injured_without_protective_gear.Count() == 1)
             {
-                report = report + "\n\n" + "Despite " + injured_without_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(injured_without_protective_gear.First()).ToGroupedString(true).ToLower() + ", " + injured_without_protective_gear.ToString() + " wasn't able to avoid injury. ";
+                report = report + "\n\n" + "Despite " + injured_without_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(injured_without_protective_gear.First()).ToGroupedString().ToLower() + ", " + injured_without_protective_gear.ToString() + " wasn't able to avoid injury. ";
             }
             else
             {
                 var item_col = new ItemCollection(injured_without_protective_gear.SelectMany(s => GearHelper.SurvivorFitOutsAsCollection(s), (s, item) => item));
 
-                report = report + "\n\n" + "Despite their " + item_col.ToGroupedString(true).ToLower() + ", " + injured_without_protective_gear.ToString() + " " + injured_without_protective_gear.WasWere().ToLower() + " not able to avoid injury. ";
+                report = report + "\n\n" + "Despite their " + item_col.ToGroupedString().ToLower() + ", " + injured_without_protective_gear.ToString() + " " + injured_without_protective_gear.WasWere().ToLower() + " not able to avoid injury. ";
             }
         }
         if (unscathed_with_protective_gear.Count() > 0)
         {
             if (unscathed_with_protective_gear.Count() == 1)
             {
-                report = report + "\n\n" + unscathed_with_protective_gear.ToString() + " avoided serious injury, thanks to " + unscathed_with_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(unscathed_with_protective_gear.First()).ToGroupedString(true).ToLower() + ". ";
+                report = report + "\n\n" + unscathed_with_protective_gear.ToString() + " avoided serious injury, thanks to " + unscathed_with_protective_gear.First().HisHer().ToLower() + " " + GearHelper.SurvivorFitOutsAsCollection(unscathed_with_protective_gear.First()).ToGroupedString().ToLower() + ". ";
             }
             else
             {
                 var item_col = new ItemCollection(unscathed_with_protective_gear.SelectMany(s => GearHelper.SurvivorFitOutsAsCollection(s), (s, item) => item));
 
-                report = report + "\n\n" + unscathed_with_protective_gear.ToString() + " avoided serious injury, thanks to their " + item_col.ToGroupedString(true).ToLower() + ". ";
+                report = report + "\n\n" + unscathed_with_protective_gear.ToString() + " avoided serious injury, thanks to their " + item_col.ToGroupedString().ToLower() + ". ";
             }
         }
 

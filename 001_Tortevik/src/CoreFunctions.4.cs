@@ -5,6 +5,7 @@ using System.Linq.Expressions;
 using System.Windows.Forms;
 using System.Text.RegularExpressions;
 
+using Tortevik;
 using static Tortevik.BattleManager;
 using static Tortevik.GameManager.Collections;
 using static Tortevik.LocationManager;

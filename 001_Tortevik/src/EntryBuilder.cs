@@ -7,14 +7,15 @@ public class EntryBuilder
 
 	private List<string> strings = new List<string>();
 
-	public EntryBuilder(Tortevik.LocationManager.Location entry_location) { loc = entry_location; }
+	public EntryBuilder(Tortevik.LocationManager.Location entry_location = null) { loc = entry_location; }
 
-	public void AddString(string str)
+	public EntryBuilder AddString(string str)
 	{
 		if (str != null)
 		{
 			strings.Add(str);
 		}
+		return this;
 	}
 
 	public void AddStringList(List<string> string_list, bool join_in_sequence = false)

@@ -75,7 +75,7 @@ public class EventTracker {
 	/// </summary>
 	/// <param name="key">The variable name in question</param>
 	/// <param name="value">The value to add to the variable</param>
-	public void IncrementEventVariable(string key, int value) {
+	public void IncrementEventVariable(string key, int value = 1) {
 		if (!event_variables.ContainsKey(key)) {
 			event_variables.Add(key, 0);	
 		}

@@ -158,11 +158,11 @@ public class GearHelper {
 		if( ss.Count == 1 && SurvivorFitOutsAsCollection(ss[0]).Count > 0 ) {
 			ItemCollection ic = SurvivorFitOutsAsCollection(ss[0]);
 			if( ic.Count == 1 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " some minor protective benefits. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " some minor protective benefits. ";
 			} else if( ic.Count == 2 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " some decent protective coverage. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " some decent protective coverage. ";
 			} else if( ic.Count == 3 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " full body coverage. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " full body coverage. ";
 			}
 			return "";
 		}
@@ -170,13 +170,13 @@ public class GearHelper {
 			ItemCollection ic = SurvivorFitOutsAsCollection(ss);
 			float per_surv = (float)SurvivorFitOutsAsCollection(ss).Count / (float)ss.Count;
 			if( per_surv >= 3f ) {
-				return ss.NameOrCoupleOrThey() + " were covered from head to toe with " + ic.ToGroupedString(false,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " were covered from head to toe with " + ic.ToGroupedString().ToLower() + ". ";
 			} else if( per_surv >= 2f ) {
-				return ss.NameOrCoupleOrThey() + " were moderately protected, thanks to their " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " were moderately protected, thanks to their " + ic.ToGroupedString().ToLower() + ". ";
 			} else if( per_surv >= 1f ) {
-				return ss.NameOrCoupleOrThey() + " had some minor protection, thanks to their " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " had some minor protection, thanks to their " + ic.ToGroupedString().ToLower() + ". ";
 			}
-			return ss.NameOrCoupleOrThey() + " were barely protected. All they had between them " + (ic.Count == 1 ? "was" : "were") + " " + ic.ToGroupedString(false,include_quantities:true,crush_containers:true).ToLower() + ". But it was better than nothing. ";
+			return ss.NameOrCoupleOrThey() + " were barely protected. All they had between them " + (ic.Count == 1 ? "was" : "were") + " " + ic.ToGroupedString().ToLower() + ". But it was better than nothing. ";
 		}
 		return "";
 	}

@@ -61,7 +61,7 @@ public class ItemSet
 		get {
 			ItemManager.ItemCollection itemc = new ItemManager.ItemCollection ();
 			foreach (ItemManager.Item i in _items) {
-				itemc.Add(i.Clone(carry_instance_data: true));
+				itemc.Add(i.Clone(SetVariableIntegers: true));
 			}
 			return itemc;
 		} set {

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
+using static Tortevik.GameState;
 
 public static class ItemSetHelper
 {

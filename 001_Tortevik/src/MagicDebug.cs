@@ -884,7 +884,7 @@ public class MagicDebug {
 
         for (int i=0 ; i < GameManager.Random.Next(1,4) ; i++) {
 
-            RescueItemHelpers.DiscoverRandomItemAndAddDiaryEntry();
+            RescueItemHelpers.DiscoverRandomItemAndAddDiaryEntry(null, GameState.Locations.SelectedLocation);
 
         }
     

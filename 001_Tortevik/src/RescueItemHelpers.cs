@@ -40,7 +40,7 @@ public class RescueItemHelpers
 			
 		// Early exit if we've already chosen a location (will be null at the start of the game)
 		if (RescueVariables.RescueLocation == null) {
-			List<Location> all_locations = Locations.AllLocations.ToList();
+			List<Location> all_locations = GameState.Locations.AllLocations.ToList();
 			rescue_location = all_locations
 							 .Where(loc => rescue_location_types.Contains(loc.ZoningType))	 
 		                     .GroupBy(loc => new {loc.Name, loc.RoadName})
@@ -114,7 +114,7 @@ public class RescueItemHelpers
 		
 	}
 	
-	private static string RescueDateToString(DateTime dt) {
+	internal static string RescueDateToString(DateTime dt) {
 		string rescue_date = "";
 		string[] month_strings = { "", "January", "February", "March", "April", "May", 
 								     "June", "July", "August", "September", "October", 
@@ -128,7 +128,7 @@ public class RescueItemHelpers
 																	     List<string> exclusions) {
 		Dictionary<Location, RescueItem> return_dict = new  Dictionary<Location, RescueItem>();
 		Dictionary<string, RescueItem> rescue_item_dict = RescueItemManager.RescueItemDatabase;
-		List<Location> all_locations = new List<Location>(Locations.AllLocations);
+		List<Location> all_locations = new List<Location>(GameState.Locations.AllLocations);
 		// Remove null items from all_locations
 		all_locations.RemoveAll(loc => loc == null);
 		

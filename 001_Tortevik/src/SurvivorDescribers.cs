@@ -86,7 +86,7 @@ public class SurvivorDescribers
 			SurvivorCollection acceptingSurvivors = new SurvivorCollection(GameState.Survivors.LivingSurvivors.ToList().Where(delegate(Survivor otherS)	{ return PrejudicesExists(otherS, s); }));
 			SurvivorCollection repellingSurvivors = new SurvivorCollection(GameState.Survivors.LivingSurvivors.ToList().Where(delegate(Survivor otherS)	{ return !PrejudicesExists(otherS, s); }));
 			
-			Survivor mostPopular = GameState.Survivors.AllSurvivors.GetSurvivorsRankedByPopularity(false).First();
+			Survivor mostPopular = GameState.Survivors.AllSurvivors.GetSurvivorsRankedByPopularity().First();
 			
 			if (GameState.Survivors.LivingSurvivors.Count == 5 && repellingSurvivors.Contains(mostPopular))
 			{

@@ -39,7 +39,7 @@ public class TaskCalculator
 
 	}
 
-	public void OutputRollResultToDebugWindow(bool option)
+	public void OutputRollResultToDebugWindow(bool option = true)
 	{
 		if (option)
 			debug_on = true;
@@ -291,7 +291,7 @@ public class TaskCalculator
 			output += (kv.Key + ":" + kv.Value + "\n");
 		}
 
-		DebugManager.Log.Write(output, write_encoded: false);
+		DebugManager.Log.Write(output, generateAlert: false);
 		return output;
 	}
 

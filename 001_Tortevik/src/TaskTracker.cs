@@ -7,7 +7,7 @@ using static Tortevik.TaskManager;
 using static Tortevik.ItemManager;
 using static Tortevik.GameManager.Collections;
 using static Tortevik.DataManager;
-using static Tortevik.GameState;
+using Tortevik;
 
 /// <summary>
 /// This class tracks all details about a particular task. It
@@ -52,7 +52,7 @@ public class TaskTracker {
 
 		saver.StartList("LocationsPerformed");
 		foreach(Location loc in loc_performed){
-			saver.AddToList(Locations.AllLocations.IndexOf(loc).ToString()
+			saver.AddToList(GameState.Locations.AllLocations.IndexOf(loc).ToString()
 			                + "|" + 
 			                loc_performed[loc].ToString()
 							);
@@ -87,7 +87,7 @@ public class TaskTracker {
 			def.s_success.Add(survivor, val);
 		}
 		foreach(string line in loader.GetList("LocationsPerformed")){
-			Location loc = Locations.AllLocations[Convert.ToInt32(
+			Location loc = GameState.Locations.AllLocations[Convert.ToInt32(
 				line.Split(new char[]{'|'})[0]
 			)];
 			float vals = Convert.ToSingle(line.Split(new char[]{'|'})[1]);
@@ -120,7 +120,7 @@ public class TaskTracker {
 	/// </summary>
 	/// <param name="key">The variable name in question</param>
 	/// <param name="value">The value to add to the variable</param>
-	public void IncrementTaskVariable(string key, int value){
+	public void IncrementTaskVariable(string key, int value = 1){
 		if (!task_specific_variables.ContainsKey(key)) {
 			task_specific_variables.Add(key, 0);
 		}
@@ -188,7 +188,7 @@ public class TaskTracker {
 	/// </summary>
 	/// <param name="loc">The location of note</param>
 	/// <param name="count">The value to increment the count by</param>
-	public void IncrementLocationActivity(Location loc, int count){
+	public void IncrementLocationActivity(Location loc, int count = 1){
 		if (loc != null){
 			if(!loc_performed.Contains(loc)){
 				loc_performed.Add(loc, 0);
@@ -202,7 +202,7 @@ public class TaskTracker {
 	/// </summary>
 	/// <param name="item">The item item of note</param>
 	/// <param name="count">The value to increment on this item</param>
-	public void IncrementItemUsage(Item item, int count){
+	public void IncrementItemUsage(Item item, int count = 1){
 		if(!item_usage.Contains(item.Name)){
 			item_usage.Add(item.Name, 0);
 		}

@@ -333,7 +333,7 @@ public class VehicleVictoryHelpers
         repair_photo.OriginalTexture = InterfaceManager.TextureAssets[asset_bg];
         repair_photo.Texture = copied_photo;
         repair_photo.NormalTexture = copied_photo;
-        repair_photo.UIWidget.set_Texture(true, copied_photo);
+        repair_photo.UIWidget.Texture = copied_photo;
         var vehicle_type = VehicleVictoryHelpers.GetVehicleName();
         s_s_disco_msg = s_s.NameOrCoupleOrWe() + " found " + HelperFunctions.AorAnWithString(vehicle_type).ToLower() + " at the " + loc.Name.ToLower() + ". If we have the right parts, we can repair it and leave this place. ";
         GameState.Globals["VehicleType"] = vehicle_type; // this appears in the journey progress view

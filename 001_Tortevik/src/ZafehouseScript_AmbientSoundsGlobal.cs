@@ -1,4 +1,5 @@
 using System;
+using Tortevik;
 
 public class ZafehouseScript_AmbientSoundsGlobal
 {

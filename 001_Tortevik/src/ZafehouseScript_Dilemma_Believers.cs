@@ -433,7 +433,7 @@ public class ZafehouseScript_Dilemma_Believers
 		var equipper = new Equipper((ItemCollection)_d.Variables["items"], Item.GameItemTypes.Weapon, "AccuracyNear", true);
 		var could_equip = new SurvivorCollection();
 
-		foreach (var s in attacking_ss.GetSurvivorsOrderedByBestCombatants())
+		foreach (var s in BattleManager.GetSurvivorsOrderedByBestCombatants(attacking_ss))
 		{
 			if (equipper.Equip(s))
 			{
@@ -568,7 +568,7 @@ public class ZafehouseScript_Dilemma_Believers
 
 		ItemCollection temp_items = new ItemCollection(items);
 
-		foreach (Survivor s in attacking_ss.GetSurvivorsOrderedByBestCombatants())
+		foreach (Survivor s in BattleManager.GetSurvivorsOrderedByBestCombatants(attacking_ss))
 		{
 			BattleManager.EquipBestWeaponForSurvivor(s, null, null, BattleManager.SurvivorBattleResult.CombatDistances.Close, false, temp_items);
 			if (s.BattleProperties.AssignedWeapon != null && s.BattleProperties.AssignedWeapon.IsFistWeapon == false && s.BattleProperties.AssignedWeapon.Temporary == false)

@@ -305,7 +305,7 @@ public class ZafehouseScript_Dilemma_LynchMob
     public static string Dilemma_LynchMobAnswer3_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (d_location.LocationType == LocationManager.LocationTypes.Bar || 
-            d_location.GetItemsByName("Can of gasoline").GetItemsOfVisibility().Count > 5)
+            d_location.GetItemsByName("Can of gasoline").GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious).Count > 5)
         {
             return "Set fire to the " + d_location.Name.ToLower() + " and run. ";
         }
@@ -344,7 +344,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
     public static string ResolveCombat(SurvivorManager.SurvivorCollection s_coll, LocationManager.Location loc, bool simulation_only = false)
     {
-        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility());
+        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
         string outputString = null;
 
@@ -400,7 +400,7 @@ public class ZafehouseScript_Dilemma_LynchMob
                     tc.AddRelationshipPenalty();
 
                     // Do the roll in the calculator.
-                    bool ret = tc.RollAndAdjustRelationships(subtractBonusMultiplier: -1f);
+                    bool ret = tc.RollAndAdjustRelationships(negative_rel_mod: -1f);
 
                     if (ret == true)
                     {
@@ -465,7 +465,7 @@ public class ZafehouseScript_Dilemma_LynchMob
             {
                 dh.Add("Patrol round", sr);
 
-                BattleManager.EquipBestWeaponForSurvivor(sr, loc, null, default(BattleManager.SurvivorBattleResult.CombatDistances), false, loc.GetAllItems().GetItemsOfVisibility());
+                BattleManager.EquipBestWeaponForSurvivor(sr, loc, null, default(BattleManager.SurvivorBattleResult.CombatDistances), false, loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
                 int roundCount;
 
@@ -479,7 +479,7 @@ public class ZafehouseScript_Dilemma_LynchMob
                     tc.AddRelationshipPenalty();
 
                     // Do the roll in the calculator.
-                    bool ret = tc.RollAndAdjustRelationships(subtractBonusMultiplier: -1f);
+                    bool ret = tc.RollAndAdjustRelationships(negative_rel_mod: -1f);
 
                     if (ret == true)
                     {

@@ -214,7 +214,7 @@ public class ZafehouseScript_Dilemma_MobyDick
 
     public static string QuickCombat(SurvivorCollection s_coll, Location loc, bool simulation_only = false)
     {
-        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility());
+        tracker.StorePreBattleItemLoadout(loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious));
 
         ZombieManager.ZombieCollection impromptu_sim_zombs = new ZombieManager.ZombieCollection();
 
@@ -409,7 +409,7 @@ public class ZafehouseScript_Dilemma_MobyDick
         {
             foreach (Survivor ss in result.SurvivorsKilled)
             {
-                string text0 = InternalExtensions.AdjustRelationshipsOnDeathWithString(all_combatants, ss);
+                string text0 = all_combatants.AdjustRelationshipsOnDeathWithString(ss);
                 if (text0 != null)
                     compiledText += "\n\n" + text0;
             }

@@ -498,7 +498,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		
 		foreach(Survivor s in battle_result.SurvivorsKilled){
 			// Print out nice messages about stress changes from deaths
-			string stress_string = InternalExtensions.AdjustRelationshipsOnDeathWithString(involved_survivors,s);
+			string stress_string = involved_survivors.AdjustRelationshipsOnDeathWithString(s);
 			if(stress_string != null){ combined_text = combined_text + "\n\n"+stress_string; }
 		}
 		

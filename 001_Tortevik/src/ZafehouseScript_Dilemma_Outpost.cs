@@ -147,7 +147,7 @@ public class ZafehouseScript_Dilemma_Outpost
         for (int i = 0; i <= 15; i++)
         {
             BattleManager.DoImpromptuBattleSimulation(arriving_ss, soldierCount, 50, BattleManager.EnemyWeaponQualities.Poor,
-                false, null, 1000, aggressorHandicap, false, survivorsInventory: items);
+                false, null, 1000, aggressorHandicap, false, items: items);
         }
 
         BattleManager.ImpromptuBattleSimulationMode = false;

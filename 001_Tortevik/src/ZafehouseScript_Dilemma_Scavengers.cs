@@ -62,9 +62,9 @@ public class ZafehouseScript_Dilemma_Scavengers
             }
 
             d_location = _d.Location = null;
-            if (GameState.Globals["VehicleScavengerLocation"].Survivors.Count > 0)
+            if (((LocationManager.Location)GameState.Globals["VehicleScavengerLocation"]).Survivors.Count > 0)
             {
-                d_location = _d.Location = GameState.Globals["VehicleScavengerLocation"];
+                d_location = _d.Location = (LocationManager.Location)GameState.Globals["VehicleScavengerLocation"];
             }
             else
             {
@@ -72,7 +72,7 @@ public class ZafehouseScript_Dilemma_Scavengers
             }
 
             // can only arrive on the day the plans are finished
-            if (Tortevik.GameManager.CurrentDate != GameState.Globals["VehicleScavengerTime"])
+            if (Tortevik.GameManager.CurrentDate != (DateTime)GameState.Globals["VehicleScavengerTime"])
             {
                 return false;
             }
@@ -156,14 +156,14 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer2_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][0]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[0]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer2_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][0];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[0];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
         eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
@@ -174,14 +174,14 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer3_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][1]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[1]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer3_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][1];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[1];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
         eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
@@ -192,14 +192,14 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer4_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][2]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[2]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer4_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][2];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[2];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
         eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
@@ -211,14 +211,14 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer5_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][3]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[3]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer5_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][3];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[3];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
         eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
@@ -228,14 +228,14 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer6_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][4]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[4]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer6_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][4];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[4];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
         eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
@@ -286,7 +286,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         var items = loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         has_items_for_scavengers = true;
-        foreach (KeyValuePair<string, int> kv in GameState.Globals["VehicleScavengerItemsNeeded"])
+        foreach (KeyValuePair<string, int> kv in (Dictionary<string, int>)GameState.Globals["VehicleScavengerItemsNeeded"])
         {
             List<ItemManager.Item> items_to_take = new List<ItemManager.Item>();
             switch (kv.Key)

@@ -261,7 +261,7 @@ public class ZafehouseScript_Dilemma_Vaccine
                 {
                     if (s != demanding_survivor)
                     {
-                        if (Survivor.GetPrejudiceDirection(s, demanding_survivor) == Survivor.PrejudiceDirection.Victim || Survivor.GetPrejudiceDirection(s, demanding_survivor) == Survivor.PrejudiceDirection.Both) {
+                        if (GetPrejudiceDirection(s, demanding_survivor) == PrejudiceDirection.SecondToFirst || GetPrejudiceDirection(s, demanding_survivor) == PrejudiceDirection.Both) {
                             jealous.Add(s);
                             SurvivorCollection sc = new SurvivorCollection { s, demanding_survivor };
                             sc.ApplyNegativeExperience(3f);
@@ -446,7 +446,7 @@ public class ZafehouseScript_Dilemma_Vaccine
             {
                 if (s != s2)
                 {
-                    total += Survivor.Relationships[s, s2].Score;
+                    total += Relationships[s, s2].Score;
                     found++;
                 }
             }
@@ -483,9 +483,9 @@ public class ZafehouseScript_Dilemma_Vaccine
             SurvivorCollection smallest_sc = new SurvivorCollection();
             foreach (Survivor s in s_s)
             {
-                if (s != aggrieved_s && Survivor.Relationships[s, aggrieved_s].Score < min_rel)
+                if (s != aggrieved_s && Relationships[s, aggrieved_s].Score < min_rel)
                 {
-                    min_rel = Survivor.Relationships[s, aggrieved_s].Score;
+                    min_rel = Relationships[s, aggrieved_s].Score;
                     smallest_sc = new SurvivorCollection { s, aggrieved_s };
                 }
             }

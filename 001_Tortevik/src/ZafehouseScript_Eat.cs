@@ -6,7 +6,6 @@ using static Tortevik.DiaryManager;
 using static Tortevik.ItemManager;
 using static Tortevik.LocationManager;
 using static Tortevik.SurvivorManager;
-using static Tortevik.GameManager;
 
 public class ZafehouseScript_Eat
 {
@@ -79,7 +78,7 @@ public class ZafehouseScript_Eat
                 else if (s.Hunger < 90.0f) chance = 1;   // stomach growls   - 2% chance of wanting a snack
                 else chance = -1;   // not hungry       - 0% chance of wanting a snack
 
-                if (chance >= Random.Next(0, 100))
+                if (chance >= GameManager.Random.Next(0, 100))
                 {
                     ItemCollection food = GetOrderedFood(priority, loc, s);
                     if (food.Count > 0)
@@ -146,7 +145,7 @@ public class ZafehouseScript_Eat
 	    {
             {
                 text += starving_annoyed + " " + starving_annoyed.IsAre().ToLower() + " starving. ";
-                if (!FoodAvailable(loc) && Random.Next(0,1) == 0)
+                if (!FoodAvailable(loc) && GameManager.Random.Next(0,1) == 0)
                 {
                     if (starving_annoyed.Contains(biggest_eater)) starving_annoyed.Remove(biggest_eater);
 
@@ -262,7 +261,7 @@ public class ZafehouseScript_Eat
         {
             for (int i=0; i<num_corpses; i++)
             {
-                if (Random.Next(1, 100) == 1) // 1% for each number of corpses 
+                if (GameManager.Random.Next(1, 100) == 1) // 1% for each number of corpses 
                 {
                     food.Destroy();
                     et.IncrementEventVariable("Food spoiled", 1);

@@ -18,12 +18,12 @@ public class ZafehouseScript_Item_Furniture
         chair.MaxDurability = 100;
 
         Item.FurnitureProperties chairFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny);
 
         chairFurniture.KnockedOverAddsDifficulty = true;
 
@@ -42,61 +42,61 @@ public class ZafehouseScript_Item_Furniture
         chairWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 8,
-            count_max: 16);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 8,
+            maximumAmount: 16);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 10,
-            count_max: 30);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 10,
+            maximumAmount: 30);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         items.Add(chair);
 
@@ -116,48 +116,48 @@ public class ZafehouseScript_Item_Furniture
         table.MaxDurability = 100;
 
         Item.FurnitureProperties tableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         tableFurniture.KnockedOverAddsDifficulty = true;
 
         table.AddProperty(tableFurniture);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 5,
-            count_max: 10);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 5,
+            maximumAmount: 10);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 12);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 12);
 
         items.Add(table);
 
@@ -176,12 +176,12 @@ public class ZafehouseScript_Item_Furniture
         pew.MaxDurability = 100;
 
         Item.FurnitureProperties pewFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         pewFurniture.KnockedOverAddsDifficulty = true;
 
         pew.AddProperty(pewFurniture);
@@ -202,12 +202,12 @@ public class ZafehouseScript_Item_Furniture
         poolTable.MaxDurability = 100;
 
         Item.FurnitureProperties poolTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate);
         poolTableFurniture.KnockedOverAddsDifficulty = true;
 
         poolTable.AddProperty(poolTableFurniture);
@@ -228,25 +228,25 @@ public class ZafehouseScript_Item_Furniture
         lounge.MaxDurability = 100;
 
         Item.FurnitureProperties loungeFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeFurniture.KnockedOverAddsDifficulty = true;
 
         lounge.AddProperty(loungeFurniture);
         lounge.AddNewDistributionRule(
-           zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-           roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-           rarity_: Item.ItemDistributionRule.Rarity.Common,
-           count_min: 1,
-           count_max: 1);
+           zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+           roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+           itemRarity: Item.ItemDistributionRule.Rarity.Common,
+           minimumAmount: 1,
+           maximumAmount: 1);
         lounge.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(lounge);
         #endregion
@@ -264,27 +264,27 @@ public class ZafehouseScript_Item_Furniture
         loungeChair.MaxDurability = 100;
 
         Item.FurnitureProperties loungeChairFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeChairFurniture.KnockedOverAddsDifficulty = true;
 
         loungeChair.AddProperty(loungeChairFurniture);
 
         loungeChair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         loungeChair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(loungeChair);
         #endregion
@@ -302,12 +302,12 @@ public class ZafehouseScript_Item_Furniture
         stool.MaxDurability = 100;
 
         Item.FurnitureProperties stoolFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         stoolFurniture.KnockedOverAddsDifficulty = true;
 
         stool.AddProperty(stoolFurniture);
@@ -324,25 +324,25 @@ public class ZafehouseScript_Item_Furniture
         stoolWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 3);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 3);
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 3);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 3);
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 12);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 12);
 
         items.Add(stool);
 
@@ -361,22 +361,22 @@ public class ZafehouseScript_Item_Furniture
         coffeeTable.MaxDurability = 100;
 
         Item.FurnitureProperties coffeeTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeeTableFurniture.KnockedOverAddsDifficulty = true;
 
         coffeeTable.AddProperty(coffeeTableFurniture);
 
         coffeeTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(coffeeTable);
 
@@ -395,33 +395,33 @@ public class ZafehouseScript_Item_Furniture
         shelf.MaxDurability = 100;
 
         Item.FurnitureProperties shelfFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         shelfFurniture.KnockedOverAddsDifficulty = true;
 
         shelf.AddProperty(shelfFurniture);
 
         shelf.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 0,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 0,
+            maximumAmount: 2);
 
         shelf.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         shelf.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-             rarity_: Item.ItemDistributionRule.Rarity.Common,
-             count_min: 10,
-             count_max: 20);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+             itemRarity: Item.ItemDistributionRule.Rarity.Common,
+             minimumAmount: 10,
+             maximumAmount: 20);
 
         items.Add(shelf);
         #endregion
@@ -439,12 +439,12 @@ public class ZafehouseScript_Item_Furniture
         lamp.MaxDurability = 100;
 
         Item.FurnitureProperties lampFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
         lampFurniture.KnockedOverAddsDifficulty = true;
 
         lamp.AddProperty(lampFurniture);
@@ -460,26 +460,26 @@ public class ZafehouseScript_Item_Furniture
         lampWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         items.Add(lamp);
         #endregion
@@ -497,32 +497,32 @@ public class ZafehouseScript_Item_Furniture
         television.MaxDurability = 100;
 
         Item.FurnitureProperties televisionFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         televisionFurniture.KnockedOverAddsDifficulty = true;
         television.AddProperty(televisionFurniture);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Social,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(television);
 
@@ -541,48 +541,48 @@ public class ZafehouseScript_Item_Furniture
         brokenComputer.MaxDurability = 100;
 
         Item.FurnitureProperties brokenComputerFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         brokenComputerFurniture.KnockedOverAddsDifficulty = true;
         brokenComputer.AddProperty(brokenComputerFurniture);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 0,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 0,
+            maximumAmount: 1);
 
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(brokenComputer);
 
@@ -601,12 +601,12 @@ public class ZafehouseScript_Item_Furniture
         deadLaptop.MaxDurability = 100;
 
         Item.FurnitureProperties deadLaptopFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deadLaptopFurniture.KnockedOverAddsDifficulty = false;
 
         deadLaptop.AddProperty(deadLaptopFurniture);
@@ -622,23 +622,23 @@ public class ZafehouseScript_Item_Furniture
         deadLaptopWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Work);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(deadLaptop);
 
@@ -657,29 +657,29 @@ public class ZafehouseScript_Item_Furniture
         refrigerator.MaxDurability = 100;
 
         Item.FurnitureProperties refrigeratorFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         refrigeratorFurniture.KnockedOverAddsDifficulty = true;
 
         refrigerator.AddProperty(refrigeratorFurniture);
 
         refrigerator.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         refrigerator.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(refrigerator);
         #endregion
@@ -697,12 +697,12 @@ public class ZafehouseScript_Item_Furniture
         microwaveOven.MaxDurability = 100;
 
         Item.FurnitureProperties microwaveOvenFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         microwaveOvenFurniture.KnockedOverAddsDifficulty = true;
         microwaveOven.AddProperty(microwaveOvenFurniture);
 
@@ -717,18 +717,18 @@ public class ZafehouseScript_Item_Furniture
         microwaveOvenWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         microwaveOven.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         microwaveOven.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(microwaveOven);
 
@@ -747,12 +747,12 @@ public class ZafehouseScript_Item_Furniture
         toaster.MaxDurability = 100;
 
         Item.FurnitureProperties toasterFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         toasterFurniture.KnockedOverAddsDifficulty = true;
         toaster.AddProperty(toasterFurniture);
 
@@ -767,18 +767,18 @@ public class ZafehouseScript_Item_Furniture
         toasterWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         toaster.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         toaster.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(toaster);
         #endregion
@@ -796,12 +796,12 @@ public class ZafehouseScript_Item_Furniture
         kettle.MaxDurability = 100;
 
         Item.FurnitureProperties kettleFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         kettleFurniture.KnockedOverAddsDifficulty = true;
         kettle.AddProperty(kettleFurniture);
 
@@ -816,11 +816,11 @@ public class ZafehouseScript_Item_Furniture
         kettleWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         kettle.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Eat,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(kettle);
         #endregion
@@ -838,12 +838,12 @@ public class ZafehouseScript_Item_Furniture
         coffeePot.MaxDurability = 100;
 
         Item.FurnitureProperties coffeePotFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeePotFurniture.KnockedOverAddsDifficulty = true;
         coffeePot.AddProperty(coffeePotFurniture);
 
@@ -874,12 +874,12 @@ public class ZafehouseScript_Item_Furniture
         beerKeg.MaxDurability = 100;
 
         Item.FurnitureProperties beerKegFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         beerKegFurniture.KnockedOverAddsDifficulty = true;
         beerKeg.AddProperty(beerKegFurniture);
 
@@ -900,28 +900,28 @@ public class ZafehouseScript_Item_Furniture
         desk.MaxDurability = 100;
 
         Item.FurnitureProperties deskFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deskFurniture.KnockedOverAddsDifficulty = true;
         desk.AddProperty(deskFurniture);
 
         desk.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         desk.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 10,
-            count_max: 20);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 10,
+            maximumAmount: 20);
 
         items.Add(desk);
         #endregion
@@ -939,21 +939,21 @@ public class ZafehouseScript_Item_Furniture
         bathroomMirror.MaxDurability = 100;
 
         Item.FurnitureProperties bathroomMirrorFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bathroomMirrorFurniture.KnockedOverAddsDifficulty = true;
         bathroomMirror.AddProperty(bathroomMirrorFurniture);
 
         bathroomMirror.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(bathroomMirror);
 
@@ -973,23 +973,23 @@ public class ZafehouseScript_Item_Furniture
         shower.MaxDurability = 100;
 
         Item.FurnitureProperties showerFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
 
         showerFurniture.KnockedOverAddsDifficulty = true;
 
         shower.AddProperty(showerFurniture);
 
         shower.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-             count_min: 1,
-             count_max: 1);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+             itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+             minimumAmount: 1,
+             maximumAmount: 1);
 
         items.Add(shower);
         #endregion
@@ -1007,35 +1007,35 @@ public class ZafehouseScript_Item_Furniture
         medicineCabinet.MaxDurability = 100;
 
         Item.FurnitureProperties medicineCabinetFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         medicineCabinetFurniture.KnockedOverAddsDifficulty = true;
         medicineCabinet.AddProperty(medicineCabinetFurniture);
 
         medicineCabinet.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-             count_min: 1,
-             count_max: 1);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+             itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+             minimumAmount: 1,
+             maximumAmount: 1);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         items.Add(medicineCabinet);
 
@@ -1054,42 +1054,42 @@ public class ZafehouseScript_Item_Furniture
         bed.MaxDurability = 100;
 
         Item.FurnitureProperties bedFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         bedFurniture.KnockedOverAddsDifficulty = false;
         bed.AddProperty(bedFurniture);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(bed);
 
@@ -1108,28 +1108,28 @@ public class ZafehouseScript_Item_Furniture
         bedsideTable.MaxDurability = 100;
 
         Item.FurnitureProperties bedsideTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bedsideTableFurniture.KnockedOverAddsDifficulty = true;
         bedsideTable.AddProperty(bedsideTableFurniture);
 
         bedsideTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         bedsideTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(bedsideTable);
 
@@ -1148,28 +1148,28 @@ public class ZafehouseScript_Item_Furniture
         wardrobe.MaxDurability = 100;
 
         Item.FurnitureProperties wardrobeFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         wardrobeFurniture.KnockedOverAddsDifficulty = true;
         wardrobe.AddProperty(wardrobeFurniture);
 
         wardrobe.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         wardrobe.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(wardrobe);
 

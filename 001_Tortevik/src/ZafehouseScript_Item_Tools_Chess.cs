@@ -27,9 +27,9 @@ public class ZafehouseScript_Item_Tools_Chess
             Location.Room.Purposes.Social,
             Item.ItemDistributionRule.Rarity.Common,
             1, 1,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
+            new[] { Item.ItemDistributionRule.GameItemVisibilityWeight.Medium,
             Item.ItemDistributionRule.GameItemVisibilityWeight.High,
-            Item.ItemDistributionRule.GameItemVisibilityWeight.Low
+            Item.ItemDistributionRule.GameItemVisibilityWeight.Low }
             );
 
         rules.Add(rules0);
@@ -39,7 +39,7 @@ public class ZafehouseScript_Item_Tools_Chess
                 name: "Chess set",
                 pluralName: "Chess sets",
                 properties: props,
-                distributionRules: rules
+                rules: rules
             );
 
         x.SpecialUse = "Play chess with someone";

@@ -25,7 +25,7 @@ public class ZafehouseScript_Item_Tools_Spotting
             name: "Pair of binoculars",
             pluralName: "Pairs of binoculars",
             properties: props,
-            distributionRules: rules
+            rules: rules
         );
 
         x.InternalTextureName = "item_binoculars.jpg";

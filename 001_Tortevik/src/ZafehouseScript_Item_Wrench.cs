@@ -1,3 +1,4 @@
+using Tortevik;
 using static Tortevik.ItemManager;
 using static Tortevik.LocationManager;
 public class ZafehouseScript_Item_Wrench
@@ -10,7 +11,7 @@ public class ZafehouseScript_Item_Wrench
 		wrench.Weight = Item.GameItemWeights.Moderate;
 		wrench.Durability = 100;
 		wrench.MaxDurability = 100;
-		wrench.NoiseOnUse = MapManager.Loudness.Loud;
+		wrench.NoiseOnUse = MapManager.Loudness.High;
 		
         Item.ToolProperties toolStats = wrench.CreateProperty<Item.ToolProperties>();
 		toolStats.BuildingBonus = new VariableInteger(15, 35);

@@ -1,6 +1,6 @@
 using System;
 using Locations = Tortevik.LocationManager;
-using static Tortevik.GameManager;
+using Tortevik;
 using Rooms = Tortevik.LocationManager.Location.Room;
 
 public class ZafehouseScript_Location_Diner
@@ -15,14 +15,14 @@ public class ZafehouseScript_Location_Diner
 			Locations.Location.Entry.EntryAccessibilities.Moderate, Locations.Location.Entry.EntryAccessibilities.VeryHard, Locations.Location.Entry.EntryAccessibilities.Hard);
 
 		_lb.SetRoom("Dining area", Rooms.RoomSizes.Large, Rooms.RoomAccessibilities.Hard, 100, 2, 4, 2, 8, 2,
-			_privacy: Rooms.PrivacyLevels.PublicRoom, _purpose: Rooms.Purposes.Eat, totalMin: 1);
+			privacy: Rooms.PrivacyLevels.PublicRoom, purpose: Rooms.Purposes.Eat, count: 1);
 		_lb.SetRoom("Storeroom", Rooms.RoomSizes.Small, Rooms.RoomAccessibilities.Hard, 100, 2, 2, 0, 0, 1,
-			_privacy: Rooms.PrivacyLevels.PrivateRoom, _purpose: Rooms.Purposes.Storage, totalMin: Random.Next(1, 2));
+			privacy: Rooms.PrivacyLevels.PrivateRoom, purpose: Rooms.Purposes.Storage, count: GameManager.Random.Next(1, 2));
 		_lb.SetRoom("Office", Rooms.RoomSizes.Small, Rooms.RoomAccessibilities.Hard, 100, 1, 2, 0, 0, 1,
-			_privacy: Rooms.PrivacyLevels.PrivateRoom, _purpose: Rooms.Purposes.Work, totalMin: 1);
+			privacy: Rooms.PrivacyLevels.PrivateRoom, purpose: Rooms.Purposes.Work, count: 1);
 		_lb.SetRoom("Bathroom", Rooms.RoomSizes.Small, Rooms.RoomAccessibilities.Moderate, 100, 1, 1, 0, 0, 0,
-			_privacy: Rooms.PrivacyLevels.PrivateRoom, _purpose: Rooms.Purposes.Hygiene, totalMin: 1);
+			privacy: Rooms.PrivacyLevels.PrivateRoom, purpose: Rooms.Purposes.Hygiene, count: 1);
 		_lb.SetRoom("Kitchen", Rooms.RoomSizes.Medium, Rooms.RoomAccessibilities.Moderate, 100, 1, 1, 0, 0, 0,
-			_privacy: Rooms.PrivacyLevels.PrivateRoom, _purpose: Rooms.Purposes.Eat, totalMin: 1);
+			privacy: Rooms.PrivacyLevels.PrivateRoom, purpose: Rooms.Purposes.Eat, count: 1);
 	}
 }

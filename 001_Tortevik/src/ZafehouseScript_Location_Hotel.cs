@@ -24,14 +24,14 @@ public class ZafehouseScript_Location_Hotel
 
         _lb.SetEntrances
         (
-            numFront: 4,
-            numBack: 6,
-            frontSize1: Location.Entry.EntrySizes.Medium,
-            backSize1: Location.Entry.EntrySizes.Large,
-            otherSizes: Location.Entry.EntrySizes.Large,
-            frontAccess1: Location.Entry.EntryAccessibilities.Hard,
-            backAccess1: Location.Entry.EntryAccessibilities.Moderate,
-            notWindowAccess: Location.Entry.EntryAccessibilities.Easy            
+            minEntrances: 4,
+            maxEntrances: 6,
+            sizeCommon: Location.Entry.EntrySizes.Medium,
+            sizeUncommon: Location.Entry.EntrySizes.Large,
+            sizeRare: Location.Entry.EntrySizes.Large,
+            accessCommon: Location.Entry.EntryAccessibilities.Hard,
+            accessUncommon: Location.Entry.EntryAccessibilities.Moderate,
+            accessRare: Location.Entry.EntryAccessibilities.Easy            
         );
 
         _lb.SetRoom

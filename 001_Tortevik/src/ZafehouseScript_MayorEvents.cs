@@ -70,7 +70,7 @@ public class ZafehouseScript_MayorEvents
             survivors.Add(mayor);
             RescueItemHelpers.TryDiscoverItemAtLocation(location, survivors);
             location.GetAllItems().ToList().ForEach(item => 
-                item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.DISCOVERED);
+                item.CurrentVisibility = Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
             ZafehouseScript_MayorEvents.AddSearchedLoc(location);
 

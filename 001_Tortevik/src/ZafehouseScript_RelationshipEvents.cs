@@ -383,7 +383,7 @@ public class ZafehouseScript_RelationshipEvents
 			var candidate_items = new ItemManager.ItemCollection();
 			foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious))
 			{
-				if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && i.Weight < 4)
+				if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && (int)i.Weight < 4)
 				{
 						candidate_items.Add(i);
 				}
@@ -455,7 +455,7 @@ public class ZafehouseScript_RelationshipEvents
 				var candidate_items = new ItemManager.ItemCollection();
 				foreach (var i in r.Items.GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious))
 				{
-					if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && i.Weight < 4)
+					if (i.PrimaryItemType == ItemManager.Item.GameItemTypes.Food && (int)i.Weight < 4)
 					{
 						candidate_items.Add(i);
 					}

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using Tortevik;
 
 public class ZafehouseScript_Rescue {
     

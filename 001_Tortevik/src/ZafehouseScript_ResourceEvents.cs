@@ -50,7 +50,7 @@ public class ZafehouseScript_ResourceEvents
         {
 	        GameState.Globals[lastFoodProductionKey] = 0;
 	        FactoryManager.incResourceCounts(
-		        Random.Next(
+		        GameManager.Random.Next(
 			        (int) Math.Ceiling(FactoryManager.getDailyLimit(FactoryManager.ResourceTypes.FOOD) * minFoodProduced),
 			        (int) Math.Floor(FactoryManager.getDailyLimit(FactoryManager.ResourceTypes.FOOD) * maxFoodProduced)
 		        ),
@@ -70,7 +70,7 @@ public class ZafehouseScript_ResourceEvents
                 loc.GetZombieCount() == 0 &&
                 !loc.BeingBreached() &&
 	            FactoryManager.getFactoryLocationsOfResource(FactoryManager.ResourceTypes.FOOD).Contains(loc);
-            }).OrderBy(loc => Random.Next());
+            }).OrderBy(loc => GameManager.Random.Next());
 
         foreach (var loc in busyLocations)
         {
@@ -78,7 +78,7 @@ public class ZafehouseScript_ResourceEvents
 	        {
 		        var reportEmpty = true;
 
-		        if (Random.Next() < miscReportChance)
+		        if (GameManager.Random.Next() < miscReportChance)
 		        {
 			        foreach (var t in loc.ActiveTasks)
 			        {

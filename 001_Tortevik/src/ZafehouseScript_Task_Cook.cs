@@ -12,7 +12,7 @@ using Loudness = Tortevik.MapManager.Loudness;
 using Math = System.Math;
 using PersonalityList = Tortevik.SurvivorManager.SurvivorPersonality;
 using PRIORITY = Tortevik.SurvivorManager.SurvivorPersonality.RIASECPriority;
-using static Tortevik.GameManager;
+using Tortevik;
 using Statistics = Tortevik.SurvivorManager.Survivor.SurvivorStatistics;
 using SurvivorManager = Tortevik.SurvivorManager;
 using Task = Tortevik.TaskManager.Task;
@@ -42,8 +42,8 @@ internal class ZafehouseScript_Task_Cook
 	public static bool Task_Cook_Conditions(ref Task _t)
     {
 		tracker = Trackers.GetTaskTracker(_t);
-		tracker.IncrementTaskVariable(tracker_key_meals, amount: 0);
-		tracker.IncrementTaskVariable(tracker_key_ing, amount: 0);
+		tracker.IncrementTaskVariable(tracker_key_meals, value: 0);
+		tracker.IncrementTaskVariable(tracker_key_ing, value: 0);
 
 		GetPossibleMeals(ref _t);
 		var enough_small = (bool)_t.Location.CustomValues["enough_for_small"];
@@ -111,7 +111,7 @@ internal class ZafehouseScript_Task_Cook
 
 	public static void Task_Cook_OnTurnTick(ref Task _t)
     {
-        var entry = new EntryBuilder(loc: _t.Location);
+        var entry = new EntryBuilder(entry_location: _t.Location);
 		string pre = null;
 
         var prepared = GetPreparedMeals(_t);
@@ -181,7 +181,7 @@ internal class ZafehouseScript_Task_Cook
 			AssignTools(_t, s, "CookingBonus"); // tool_property
 			MakeCookingNoise(_t, s);
 
-			var calc = new TaskCalculator(_t, baseMin: 90, baseMax: 95, baseProgressPerCycle: 1);
+			var calc = new TaskCalculator(_t, base_diff: 90, max_diff: 95, min_diff: 1);
 			calc.AddSurvivorEffectivenessBonus(s);
 			calc.AddCorpseToRoomRatioModifier();
 
@@ -265,7 +265,7 @@ internal class ZafehouseScript_Task_Cook
 
 		Items.Item produced_meal = new Items.Item();
 		var meals = Items.ItemDatabase.Where(item => item.PrimaryItemType == Items.Item.GameItemTypes.Food).Where
-		(item => item.GetProperty<Items.Item.FoodProperties>().FoodType == Items.Item.FoodProperties.FoodTypes.Meal).OrderBy(item => Random.Next()).ToList();
+		(item => item.GetProperty<Items.Item.FoodProperties>().FoodType == Items.Item.FoodProperties.FoodTypes.Meal).OrderBy(item => GameManager.Random.Next()).ToList();
 
 		if (food_type == "small")
         {
@@ -300,7 +300,7 @@ internal class ZafehouseScript_Task_Cook
 				food_produced += (int)num_to_add;
 
 				ing.Destroy();
-				tracker.IncrementTaskVariable(tracker_key_ing, amount: 1);
+				tracker.IncrementTaskVariable(tracker_key_ing, value: 1);
 			}
 
 			var props = produced_meal.GetProperty<Items.Item.FoodProperties>().GetAllPropertyValues();
@@ -338,7 +338,7 @@ internal class ZafehouseScript_Task_Cook
 
 	private static ItemCollection GatherIngredients(Task _t, int ingredients_needed = 0)
 	{
-		var ingredients = _t.Location.GetAllItems().GetItemsOfType(Items.Item.GameItemTypes.Food, checkBulk: true).GetItemsOfVisibility(Items.Item.ItemDistributionRule.GameItemVisibility.Obvious);
+		var ingredients = _t.Location.GetAllItems().GetItemsOfType(Items.Item.GameItemTypes.Food, primaryOnly: true).GetItemsOfVisibility(Items.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 		var cooking_items = new ItemCollections();
 
 		foreach (var item in ingredients)

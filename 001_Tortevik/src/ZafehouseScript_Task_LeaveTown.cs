@@ -196,7 +196,7 @@ internal class ZafehouseScript_Task_LeaveTown {
 
 				Item weap = null;
 				foreach (Item item in _t.Location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious).ToList().Shuffled()) {
-					if (item.ItemWeight > Item.ItemWeights.VeryLight && item.ItemWeight < Item.ItemWeights.Heavy) {
+					if (item.ItemWeight > Item.GameItemWeights.VeryLight && item.ItemWeight < Item.GameItemWeights.Heavy) {
 						weap = item;
 					}
 				}

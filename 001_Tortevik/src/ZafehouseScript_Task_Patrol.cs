@@ -111,7 +111,7 @@ internal class ZafehouseScript_Task_Patrol
         //If conscience override procs, all survivors will attack zombies
         foreach (Survivor s in _t.AssignedSurvivors)
         {
-            var calc = new TaskCalculator(_t, base_chance: 90f, max_chance: 95f);
+            var calc = new TaskCalculator(_t, base_diff: 90f, max_diff: 95f);
             calc.AddSurvivorEffectivenessBonus(s);
             calc.AddRelationshipPenalty(0.5f);
 
@@ -491,7 +491,7 @@ internal class ZafehouseScript_Task_Patrol
         {
             foreach (Zombie z in adjacent_zombies)
             {
-                var calc = new TaskCalculator(_t, base_chance: 25f, max_chance: 95f);
+                var calc = new TaskCalculator(_t, base_diff: 25f, max_diff: 95f);
 
                 calc.AddSurvivorEffectivenessBonus(s);
 

@@ -154,7 +154,7 @@ class ZafehouseScript_Task_ProduceAmmo
             else
             {
                 // Add wasted items
-                totalWasted += (int)Math.Floor(taskCalculator.GetFinalBonuses() / 100 * totalMaxPerTick);
+                totalWasted += (int)Math.Floor(taskCalculator.GetFinalBonuses() / 100f * totalMaxPerTick);
             }
 
 

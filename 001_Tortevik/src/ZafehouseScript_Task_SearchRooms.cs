@@ -29,11 +29,11 @@ class ZafehouseScript_Task_SearchRooms
 
     static Dictionary<LocationManager.LocationTypes, List<string>> special_occupation_bonuses = new Dictionary<LocationManager.LocationTypes, List<string>>()
     {
-        { ZafehouseEditorProjects.FiveRooms.lt.School, new List<string>() { "Librarian" } },
-        { ZafehouseEditorProjects.FiveRooms.lt.Shop, new List<string>() { "Chef" } },
-        { ZafehouseEditorProjects.FiveRooms.lt.PoliceStation, new List<string>() { "Police officer" } },
-        { ZafehouseEditorProjects.FiveRooms.lt.Bar, new List<string>() { "Bartender" } },
-        { ZafehouseEditorProjects.FiveRooms.lt.Medical, new List<string>() { "Surgeon" } }
+        { LocationManager.LocationTypes.School, new List<string>() { "Librarian" } },
+        { LocationManager.LocationTypes.Store, new List<string>() { "Chef" } },
+        { LocationManager.LocationTypes.PoliceStation, new List<string>() { "Police officer" } },
+        { LocationManager.LocationTypes.Bar, new List<string>() { "Bartender" } },
+        { LocationManager.LocationTypes.Hospital, new List<string>() { "Surgeon" } }
     };
 
     static Dictionary<string, List<ItemManager.Item.GameItemTypes>> occupation_focus_items = new Dictionary<string, List<ItemManager.Item.GameItemTypes>>()
@@ -152,7 +152,7 @@ class ZafehouseScript_Task_SearchRooms
         else
         {
             priority_survivor = _t.AssignedSurvivors.SortBy(SurvivorCollection.SortMethods.Effectiveness, _t)[0];
-            ZafehouseEditorProjects.FiveRooms.HelperFunctions.OutputShowerCountEntry(priority_survivor, _t.Location);
+            HelperFunctions.OutputShowerCountEntry(priority_survivor, _t.Location);
 
             label = priority_survivor.Name + " says ";
         }
@@ -479,7 +479,7 @@ class ZafehouseScript_Task_SearchRooms
 
         if (messages.Count > 0)
         {
-            message += ZafehouseEditorProjects.FiveRooms.HelperFunctions.GetStringSeq(messages);
+            message += HelperFunctions.GetStringSeq(messages);
         }
 
         return message;

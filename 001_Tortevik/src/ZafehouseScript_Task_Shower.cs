@@ -76,7 +76,7 @@ internal class ZafehouseScript_Task_Shower {
             eb.AddString(str);
         }
         else  {
-            SurvivorCollection survivors = new SurvivorCollection(source: _t.AssignedSurvivors.ToList().Shuffled());
+            SurvivorCollection survivors = new SurvivorCollection(Survivors: _t.AssignedSurvivors.ToList().Shuffled());
             SurvivorCollection cleanSurvivors = new SurvivorCollection();
             SurvivorCollection usedSoap = new SurvivorCollection();
 
@@ -124,7 +124,7 @@ internal class ZafehouseScript_Task_Shower {
                 string str = null;
                 str += $"{survivors.ToString()} could not find a shower so {survivors.HeSheThey().ToLower()} had to settle for splashing water on {(survivors.Count == 1 ? survivors[0].HimHer().ToLower() + "self" : "themselves")}. ";
                 if (cleanSurvivors.Count > 0) {
-                    str += $"{survivors.HeIsSheIsTheyAre(uppercase: false)} annoyed at {cleanSurvivors.ToString()} for taking the {(cleanSurvivors.Count == 1 ? "shower" : "showers")}. ";
+                    str += $"{survivors.HeIsSheIsTheyAre()} annoyed at {cleanSurvivors.ToString()} for taking the {(cleanSurvivors.Count == 1 ? "shower" : "showers")}. ";
                 }
                 if (noSoapSurvivors.Count > 0) {
                     str += $"{noSoapSurvivors.ToString()} {noSoapSurvivors.IsAre().ToLower()} also frustrated that {noSoapSurvivors.HeSheThey().ToLower()} didn't find any soap to wash with. ";

@@ -347,11 +347,11 @@ class ZafehouseScript_Task_Tinker
 
         if (better)
         {
-            tracker.IncrementTaskVariable("Tinkered: " + item.Name, (object)1);
+            tracker.IncrementTaskVariable("Tinkered: " + item.Name, 1);
         }
         else
         {
-            tracker.IncrementTaskVariable("Dud items", (object)1);
+            tracker.IncrementTaskVariable("Dud items", 1);
         }
 
         string[] return_arr = new string[] { affected, better_str };

@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using Tortevik;
 using static Tortevik.SurvivorManager;
 using static Tortevik.ItemManager;
 using static Tortevik.LocationManager;

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Tortevik;
 using static Tortevik.SurvivorManager;
 using static Tortevik.LocationManager;
 using static Tortevik.MapManager;
@@ -74,7 +75,7 @@ public class ZafehouseScript_TrapEvents
         {
             if (GameManager.Random.Next(0, 4) == 0)
             {
-                injured.Add(si.Name + " suffered " + si.CauseInjury(null, "Dilemma | Killed by experimental trap").ToLower());
+                injured.Add(si.Name + " suffered " + HelperFunctions.CauseInjury(si, null, "Dilemma | Killed by experimental trap").ToLower());
             }
         }
 

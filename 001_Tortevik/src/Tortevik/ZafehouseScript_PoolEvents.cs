@@ -167,9 +167,9 @@ namespace Tortevik
             List<string> lVictims = new List<string>();
             foreach (Survivor vVictim in arrivingSurvivors.ToList())
                 if (GameManager.Random.Next(0, 6) == 0)
-                    lVictims.Add(vVictim.Name + " suffered " + HelperFunctions.CauseInjury(vVictim, null, "Event | Killed by rejected survivor's trap").ToLower());
+                    lVictims.Add(vVictim.Name + " suffered " + global::HelperFunctions.CauseInjury(vVictim, null, "Event | Killed by rejected survivor's trap").ToLower());
             if (lVictims.Count > 0)
-                lBuilder.Append(HelperFunctions.GetStringSeq(lVictims) + ". ");
+                lBuilder.Append(global::HelperFunctions.GetStringSeq(lVictims) + ". ");
             else
                 lBuilder.Append("Fortunately, no-one was injured. ");
             lBuilder.Append("This looks like " + lString + "'s handiwork. ");
@@ -221,7 +221,7 @@ namespace Tortevik
                     {
                         Item lSnipingWeapon = lBestSniper.GetCustomTaskValue<Item>(snipeTask, "!sniping_weapon");
                         loc.MakeNoise(lSnipingWeapon.NoiseOnUse, true);
-                        HelperFunctions.PlayWeaponSound(loc, lSnipingWeapon);
+                        global::HelperFunctions.PlayWeaponSound(loc, lSnipingWeapon);
                     }
 
                     // Calculate whether the rejected survivor will be wounded - success or fail
