@@ -576,7 +576,7 @@ public partial class CoreFunctions
 		}
 		ItemManager.GameModeStartingItems[GameManager.CurrentGameMode].AddRange(itemCollection);
 	}
-	private static void OverrideTownMapPopulator(ref TownBuilder townBuilder)
+	public static void OverrideTownMapPopulator(ref TownBuilder townBuilder)
 	{
 		townBuilder.AddMandatoryLocation("PoliceStation");
 		townBuilder.AddMandatoryLocation("Hospital");
