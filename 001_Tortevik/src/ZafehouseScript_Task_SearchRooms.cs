@@ -21,7 +21,7 @@ class ZafehouseScript_Task_SearchRooms
     static Dictionary<ItemManager.Item.GameItemTypes, string> strategy_dictionary = new Dictionary<ItemManager.Item.GameItemTypes, string>()
     {
         { ItemManager.Item.GameItemTypes.Weapon, "weapons" },
-        { ItemManager.Item.GameItemTypes.Weapon, "weapons" }, 
+        { ItemManager.Item.GameItemTypes.Ammunition, "weapons" }, 
         { ItemManager.Item.GameItemTypes.Medicine, "meds" },
         { ItemManager.Item.GameItemTypes.Food, "food" },
         { ItemManager.Item.GameItemTypes.Tool, "tools" }
