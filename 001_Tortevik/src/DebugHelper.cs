@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using static Tortevik.DebugManager;
 using System.Windows.Forms;
 using static Tortevik.ItemManager;
 using static Tortevik.SurvivorManager;

@@ -13,7 +13,6 @@ using static Tortevik.GameManager;
 using static Tortevik.MapManager;
 using static Tortevik.RescueItemManager;
 using static Tortevik.GameManager.Collections;
-using static Tortevik.DebugWindow;
 using static Tortevik.DiaryManager;
 
 public class MagicDebug {

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using Tortevik;
 using static Tortevik.InterfaceManager;
 using static Tortevik.LocationManager;
-using static Tortevik.ItemManager;
 using static Tortevik.RescueItemManager;
 
 // This script was last edited with the ZafehouseScriptEditor (v1.2): maybe don't edit it here

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using Tortevik;
-using static Tortevik.GameManager;
 using static Tortevik.GameManager.Collections;
 using static Tortevik.TaskManager;
 using static Tortevik.SurvivorManager;
