@@ -2,9 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.LocationManager;
-using Tortevik.SurvivorManager;
-using Tortevik.ItemManager;
+using static Tortevik.LocationManager;
+using static Tortevik.SurvivorManager;
+using static Tortevik.ItemManager;
 
 public class GearHelper {
 	private static string survivor_gear_key = "SurvivorGearDictionary";
@@ -52,7 +52,7 @@ public class GearHelper {
 		dh.Add("Survivors", ss.ToString());
 		dh.Add("Prot gear", items_used.ToGroupedString());
 		
-		foreach( Item.BodyLocations body_location in new List<Item.BodyLocations>(){Item.BodyLocations.BODY_CHEST_UPPER,Item.BodyLocations.BODY_HEAD,Item.BodyLocations.BODY_HANDS_AND_FOREARMS} ) {
+		foreach( Item.BodyLocations body_location in new List<Item.BodyLocations>(){Item.BodyLocations.Chest,Item.BodyLocations.Head,Item.BodyLocations.Arms} ) {
 			ss = new SurvivorCollection(ss.ToList().Shuffled());
 			foreach( Survivor s in ss ) {
 				FitSurvivor( s, loc, body_location, favour_melee );
@@ -88,20 +88,20 @@ public class GearHelper {
 		
 		combined_gear.AddRange( new List<Item>(){f.arms, f.head, f.chest}.Where( gear => gear != null ) );
 		
-		Item best = combined_gear.Where( item => item.WornOnBody == body_location && item.PrimaryItemType == Item.GameItemTypes.Melee ).OrderByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value) ).ThenByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value) ).ToList().FirstOrDefault();
+		Item best = combined_gear.Where( item => item.WornOnBody == body_location && item.PrimaryItemType == Item.GameItemTypes.Tool ).OrderByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value) ).ThenByDescending( item => (favour_melee ? item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value : item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value) ).ToList().FirstOrDefault();
 		
 		switch( body_location ) {
-			case Item.BodyLocations.BODY_HEAD:
+			case Item.BodyLocations.Head:
 				if( BetterGear(f.head, best, favour_melee) ) {
 					f.head = best;
 				}
 				break;
-			case Item.BodyLocations.BODY_CHEST_UPPER:
+			case Item.BodyLocations.Chest:
 				if( BetterGear(f.chest, best, favour_melee) ) {
 					f.chest = best;
 				}
 				break;
-			case Item.BodyLocations.BODY_HANDS_AND_FOREARMS:
+			case Item.BodyLocations.Arms:
 				if( BetterGear(f.arms, best, favour_melee) ) {
 					f.arms = best;
 				}
@@ -158,11 +158,11 @@ public class GearHelper {
 		if( ss.Count == 1 && SurvivorFitOutsAsCollection(ss[0]).Count > 0 ) {
 			ItemCollection ic = SurvivorFitOutsAsCollection(ss[0]);
 			if( ic.Count == 1 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " some minor protective benefits. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " some minor protective benefits. ";
 			} else if( ic.Count == 2 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " some decent protective coverage. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " some decent protective coverage. ";
 			} else if( ic.Count == 3 ) {
-				return ss[0].Name + "'s " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + " gave " + ss[0].HimHer().ToLower() + " full body coverage. ";
+				return ss[0].Name + "'s " + ic.ToGroupedString().ToLower() + " gave " + ss[0].HimHer().ToLower() + " full body coverage. ";
 			}
 			return "";
 		}
@@ -170,13 +170,13 @@ public class GearHelper {
 			ItemCollection ic = SurvivorFitOutsAsCollection(ss);
 			float per_surv = (float)SurvivorFitOutsAsCollection(ss).Count / (float)ss.Count;
 			if( per_surv >= 3f ) {
-				return ss.NameOrCoupleOrThey() + " were covered from head to toe with " + ic.ToGroupedString(false,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " were covered from head to toe with " + ic.ToGroupedString().ToLower() + ". ";
 			} else if( per_surv >= 2f ) {
-				return ss.NameOrCoupleOrThey() + " were moderately protected, thanks to their " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " were moderately protected, thanks to their " + ic.ToGroupedString().ToLower() + ". ";
 			} else if( per_surv >= 1f ) {
-				return ss.NameOrCoupleOrThey() + " had some minor protection, thanks to their " + ic.ToGroupedString(true,include_quantities:true, crush_containers:true).ToLower() + ". ";
+				return ss.NameOrCoupleOrThey() + " had some minor protection, thanks to their " + ic.ToGroupedString().ToLower() + ". ";
 			}
-			return ss.NameOrCoupleOrThey() + " were barely protected. All they had between them " + (ic.Count == 1 ? "was" : "were") + " " + ic.ToGroupedString(false,include_quantities:true,crush_containers:true).ToLower() + ". But it was better than nothing. ";
+			return ss.NameOrCoupleOrThey() + " were barely protected. All they had between them " + (ic.Count == 1 ? "was" : "were") + " " + ic.ToGroupedString().ToLower() + ". But it was better than nothing. ";
 		}
 		return "";
 	}
@@ -203,7 +203,7 @@ public class GearHelper {
 		(from loc in GameState.Locations.AllLocations
 		from item in loc.GetAllItems()
 		select new{loc, item})
-		where c.item.ItemTypes.Contains(Item.GameItemTypes.Melee) && c.item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value + c.item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
+		where c.item.ItemTypes.Contains(Item.GameItemTypes.Tool) && c.item.GetProperty<Item.ToolProperties>().MeleeProtectionBonus.Value + c.item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
 		group c.item by c.loc into items_by_locs
 		select new {Loc = items_by_locs.Key, GroupedItems = items_by_locs};
 

@@ -2,12 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.GameState;
-using Tortevik.GameState.DataTypes;
-using Tortevik.ItemManager;
-using Tortevik.LocationManager;
-using Tortevik.LocationManager.Constructs;
+using static Tortevik.GameState;
 
 public static class ItemSetHelper
 {

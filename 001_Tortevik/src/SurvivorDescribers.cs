@@ -10,9 +10,9 @@ public class SurvivorDescribers
 {
 	static Dictionary<Item.GameItemTypes, int> carriedItemTypes = new Dictionary<Item.GameItemTypes, int>()
 	{
-		{ Item.GameItemTypes.Armour, 10 },
+		{ Item.GameItemTypes.Tool, 10 },
 		{ Item.GameItemTypes.Food, 6 },
-		{ Item.GameItemTypes.MeleeWeapon, 4 },
+		{ Item.GameItemTypes.Weapon, 4 },
 	};
 
 	static float chanceOfInjury = 0.25f;
@@ -86,7 +86,7 @@ public class SurvivorDescribers
 			SurvivorCollection acceptingSurvivors = new SurvivorCollection(GameState.Survivors.LivingSurvivors.ToList().Where(delegate(Survivor otherS)	{ return PrejudicesExists(otherS, s); }));
 			SurvivorCollection repellingSurvivors = new SurvivorCollection(GameState.Survivors.LivingSurvivors.ToList().Where(delegate(Survivor otherS)	{ return !PrejudicesExists(otherS, s); }));
 			
-			Survivor mostPopular = GameState.Survivors.AllSurvivors.GetSurvivorsRankedByPopularity(false).First();
+			Survivor mostPopular = GameState.Survivors.AllSurvivors.GetSurvivorsRankedByPopularity().First();
 			
 			if (GameState.Survivors.LivingSurvivors.Count == 5 && repellingSurvivors.Contains(mostPopular))
 			{

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Tortevik;
 
-using ZafehouseDiaries;
 
 public class TaskCalculator
 {
@@ -40,7 +39,7 @@ public class TaskCalculator
 
 	}
 
-	public void OutputRollResultToDebugWindow(bool option)
+	public void OutputRollResultToDebugWindow(bool option = true)
 	{
 		if (option)
 			debug_on = true;
@@ -146,8 +145,8 @@ public class TaskCalculator
 		List<string> weather_penalised_tasks = new List<string> { "Spot", "Patrol", "Snipe" };
 		if (weather_penalised_tasks.Contains(_t.Name))
 		{
-			if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Rain || 
-				GameState.Environment.Weather == GameState.Environment.WeatherStates.Storm)
+			if (GameState.Environment.Weather == GameState.Environment.WeatherStates.Raining || 
+				GameState.Environment.Weather == GameState.Environment.WeatherStates.Storming)
 			{
 				eff *= 0.5f;
 				InternalExtensions.StringToConsole("Poor weather for " + _t.Name + ": " + s.Name + " - " + eff);
@@ -292,7 +291,7 @@ public class TaskCalculator
 			output += (kv.Key + ":" + kv.Value + "\n");
 		}
 
-		DebugManager.Log.Write(output, write_encoded: false);
+		DebugManager.Log.Write(output, generateAlert: false);
 		return output;
 	}
 

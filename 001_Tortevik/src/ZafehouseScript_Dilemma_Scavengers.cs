@@ -12,7 +12,7 @@ public class ZafehouseScript_Dilemma_Scavengers
 
     static private DilemmaTracker tracker;
 
-    static private List<GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>() { GameManager.GameModes.GLOBAL_VAR };
+    static private List<GameManager.GameModes> gameModes = new List<Tortevik.GameManager.GameModes>() { GameManager.GameModes.Repair };
     public static void OutputDilemmaStatus()
     {
         var eb = new EntryBuilder(null);
@@ -62,9 +62,9 @@ public class ZafehouseScript_Dilemma_Scavengers
             }
 
             d_location = _d.Location = null;
-            if (GameState.Globals["VehicleScavengerLocation"].Survivors.Count > 0)
+            if (((LocationManager.Location)GameState.Globals["VehicleScavengerLocation"]).Survivors.Count > 0)
             {
-                d_location = _d.Location = GameState.Globals["VehicleScavengerLocation"];
+                d_location = _d.Location = (LocationManager.Location)GameState.Globals["VehicleScavengerLocation"];
             }
             else
             {
@@ -72,7 +72,7 @@ public class ZafehouseScript_Dilemma_Scavengers
             }
 
             // can only arrive on the day the plans are finished
-            if (Tortevik.GameManager.CurrentDate != GameState.Globals["VehicleScavengerTime"])
+            if (Tortevik.GameManager.CurrentDate != (DateTime)GameState.Globals["VehicleScavengerTime"])
             {
                 return false;
             }
@@ -148,7 +148,7 @@ public class ZafehouseScript_Dilemma_Scavengers
         }
 
         eb.AddString(theString);
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice(_d.ShortDescription);
         return null;
     }
@@ -156,17 +156,17 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer2_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][0]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[0]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer2_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][0];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[0];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -174,17 +174,17 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer3_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][1]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[1]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer3_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][1];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[1];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -192,17 +192,17 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer4_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][2]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[2]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer4_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][2];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[2];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
 
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -211,16 +211,16 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer5_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][3]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[3]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer5_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][3];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[3];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -228,16 +228,16 @@ public class ZafehouseScript_Dilemma_Scavengers
     public static string Dilemma_ScavengersAnswer6_ShortDescription(ref EventsManager.Dilemma _d)
     {
         if (!has_items_for_scavengers) return null;
-        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(GameState.Globals["VehiclePartsNeededAll"][4]).ToLower();
+        return "Ask for " + VehicleVictoryHelpers.GetAltPartName(((List<string>)GameState.Globals["VehiclePartsNeededAll"])[4]).ToLower();
     }
 
     public static string Dilemma_ScavengersAnswer6_OnClick(ref EventsManager.Dilemma _d)
     {
         var eb = new EntryBuilder(d_location);
         eb.AddString(GetResolutionIntro(ref _d));
-        var item_name = GameState.Globals["VehiclePartsNeededAll"][4];
+        var item_name = ((List<string>)GameState.Globals["VehiclePartsNeededAll"])[4];
         eb.AddString(DoExchangeAndGetResult(ref _d, item_name));
-        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.Normal);
+        eb.WriteToDiary(DiaryManager.DiaryEntry.DiaryEntryPriorities.None);
         tracker.StoreChoice("Part");
         return null;
     }
@@ -274,7 +274,7 @@ public class ZafehouseScript_Dilemma_Scavengers
 
         // hide item in location
         target_loc.AddItem(target_item);
-        target_item.CurrentVisibility = ItemManager.Item.ItemDistributionRule.GameItemVisibility.HiddenFromSearch;
+        target_item.CurrentVisibility = ItemManager.Item.ItemDistributionRule.GameItemVisibility.Hidden;
 
         return target_loc;
     }
@@ -283,10 +283,10 @@ public class ZafehouseScript_Dilemma_Scavengers
     {
 
         // get collection of all items in location that are visible
-        var items = loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Normal);
+        var items = loc.GetAllItems().GetItemsOfVisibility(ItemManager.Item.ItemDistributionRule.GameItemVisibility.Obvious);
 
         has_items_for_scavengers = true;
-        foreach (KeyValuePair<string, int> kv in GameState.Globals["VehicleScavengerItemsNeeded"])
+        foreach (KeyValuePair<string, int> kv in (Dictionary<string, int>)GameState.Globals["VehicleScavengerItemsNeeded"])
         {
             List<ItemManager.Item> items_to_take = new List<ItemManager.Item>();
             switch (kv.Key)
@@ -295,7 +295,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                     ItemManager.Item.GameItemTypes meal_type = Tortevik.ItemManager.Item.GameItemTypes.Food;
                     foreach (var i in items)
                     {
-                        if (i.PrimaryItemType == meal_type && !i.IsSpecial && i.GetProperty<ItemManager.Item.FoodProperties>().FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.MEAL)
+                        if (i.PrimaryItemType == meal_type && !i.IsSpecial && i.GetProperty<ItemManager.Item.FoodProperties>().FoodType == Tortevik.ItemManager.Item.FoodProperties.FoodTypes.Meal)
                         {
                             items_to_take.Add(i);
                         }
@@ -305,7 +305,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                 case "firearms":
 
                     // get collection of all firearms
-                    ItemManager.Item.GameItemTypes weapon_type = Tortevik.ItemManager.Item.GameItemTypes.Firearms;
+                    ItemManager.Item.GameItemTypes weapon_type = Tortevik.ItemManager.Item.GameItemTypes.Weapon;
                     foreach (var i in items)
                     {
                         if (i.PrimaryItemType == weapon_type && !i.GetProperty<ItemManager.Item.WeaponProperties>().IsMelee)
@@ -316,7 +316,7 @@ public class ZafehouseScript_Dilemma_Scavengers
                     break;
 
                 case "medical supplies":
-                    ItemManager.Item.GameItemTypes med_type = Tortevik.ItemManager.Item.GameItemTypes.Medical;
+                    ItemManager.Item.GameItemTypes med_type = Tortevik.ItemManager.Item.GameItemTypes.Medicine;
 
                     foreach (var i in items)
                     {

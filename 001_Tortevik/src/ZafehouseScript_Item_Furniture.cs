@@ -1,4 +1,4 @@
-using Tortevik.ItemManager;
+using static Tortevik.ItemManager;
 
 public class ZafehouseScript_Item_Furniture
 {
@@ -10,20 +10,20 @@ public class ZafehouseScript_Item_Furniture
             "Chair",
             "Chairs")
         {
-            ItemValue = Item.GameItemValues.Tiny,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.VeryLow,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         chair.Durability = 100;
         chair.MaxDurability = 100;
 
         Item.FurnitureProperties chairFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny);
 
         chairFurniture.KnockedOverAddsDifficulty = true;
 
@@ -38,65 +38,65 @@ public class ZafehouseScript_Item_Furniture
         chairWeapon.DamageNear = 5;
         chairWeapon.DamageClose = 20;
 
-        chairWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
-        chairWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        chairWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        chairWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 8,
-            count_max: 16);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 8,
+            maximumAmount: 16);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.OutsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 10,
-            count_max: 30);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 10,
+            maximumAmount: 30);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         chair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         items.Add(chair);
 
@@ -108,7 +108,7 @@ public class ZafehouseScript_Item_Furniture
             "Table",
             "Tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -116,48 +116,48 @@ public class ZafehouseScript_Item_Furniture
         table.MaxDurability = 100;
 
         Item.FurnitureProperties tableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         tableFurniture.KnockedOverAddsDifficulty = true;
 
         table.AddProperty(tableFurniture);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 5,
-            count_max: 10);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 5,
+            maximumAmount: 10);
 
         table.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 12);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 12);
 
         items.Add(table);
 
@@ -168,7 +168,7 @@ public class ZafehouseScript_Item_Furniture
             "Pew",
             "Pews")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -176,12 +176,12 @@ public class ZafehouseScript_Item_Furniture
         pew.MaxDurability = 100;
 
         Item.FurnitureProperties pewFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         pewFurniture.KnockedOverAddsDifficulty = true;
 
         pew.AddProperty(pewFurniture);
@@ -194,7 +194,7 @@ public class ZafehouseScript_Item_Furniture
             "Pool table",
             "Pool tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -202,12 +202,12 @@ public class ZafehouseScript_Item_Furniture
         poolTable.MaxDurability = 100;
 
         Item.FurnitureProperties poolTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate);
         poolTableFurniture.KnockedOverAddsDifficulty = true;
 
         poolTable.AddProperty(poolTableFurniture);
@@ -220,7 +220,7 @@ public class ZafehouseScript_Item_Furniture
             "Lounge",
             "Lounges")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -228,25 +228,25 @@ public class ZafehouseScript_Item_Furniture
         lounge.MaxDurability = 100;
 
         Item.FurnitureProperties loungeFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeFurniture.KnockedOverAddsDifficulty = true;
 
         lounge.AddProperty(loungeFurniture);
         lounge.AddNewDistributionRule(
-           zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-           roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-           rarity_: Item.ItemDistributionRule.Rarity.Common,
-           count_min: 1,
-           count_max: 1);
+           zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+           roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+           itemRarity: Item.ItemDistributionRule.Rarity.Common,
+           minimumAmount: 1,
+           maximumAmount: 1);
         lounge.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(lounge);
         #endregion
@@ -256,7 +256,7 @@ public class ZafehouseScript_Item_Furniture
             "Lounge chair",
             "Lounge chairs")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -264,27 +264,27 @@ public class ZafehouseScript_Item_Furniture
         loungeChair.MaxDurability = 100;
 
         Item.FurnitureProperties loungeChairFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
 
         loungeChairFurniture.KnockedOverAddsDifficulty = true;
 
         loungeChair.AddProperty(loungeChairFurniture);
 
         loungeChair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         loungeChair.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social);
 
         items.Add(loungeChair);
         #endregion
@@ -294,7 +294,7 @@ public class ZafehouseScript_Item_Furniture
             "Stool",
             "Stools")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -302,12 +302,12 @@ public class ZafehouseScript_Item_Furniture
         stool.MaxDurability = 100;
 
         Item.FurnitureProperties stoolFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         stoolFurniture.KnockedOverAddsDifficulty = true;
 
         stool.AddProperty(stoolFurniture);
@@ -320,29 +320,29 @@ public class ZafehouseScript_Item_Furniture
         stoolWeapon.DamageFar = 0;
         stoolWeapon.DamageNear = 5;
         stoolWeapon.DamageClose = 15;
-        stoolWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        stoolWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
+        stoolWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        stoolWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 3);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 3);
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 3);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 3);
 
         stool.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 12);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 12);
 
         items.Add(stool);
 
@@ -353,7 +353,7 @@ public class ZafehouseScript_Item_Furniture
             "Coffee table",
             "Coffee tables")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -361,22 +361,22 @@ public class ZafehouseScript_Item_Furniture
         coffeeTable.MaxDurability = 100;
 
         Item.FurnitureProperties coffeeTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeeTableFurniture.KnockedOverAddsDifficulty = true;
 
         coffeeTable.AddProperty(coffeeTableFurniture);
 
         coffeeTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.InsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(coffeeTable);
 
@@ -387,7 +387,7 @@ public class ZafehouseScript_Item_Furniture
             "Shelf",
             "Shelves")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -395,33 +395,33 @@ public class ZafehouseScript_Item_Furniture
         shelf.MaxDurability = 100;
 
         Item.FurnitureProperties shelfFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         shelfFurniture.KnockedOverAddsDifficulty = true;
 
         shelf.AddProperty(shelfFurniture);
 
         shelf.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 0,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 0,
+            maximumAmount: 2);
 
         shelf.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         shelf.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-             rarity_: Item.ItemDistributionRule.Rarity.Common,
-             count_min: 10,
-             count_max: 20);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+             itemRarity: Item.ItemDistributionRule.Rarity.Common,
+             minimumAmount: 10,
+             maximumAmount: 20);
 
         items.Add(shelf);
         #endregion
@@ -431,7 +431,7 @@ public class ZafehouseScript_Item_Furniture
             "Lamp",
             "Lamps")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -439,12 +439,12 @@ public class ZafehouseScript_Item_Furniture
         lamp.MaxDurability = 100;
 
         Item.FurnitureProperties lampFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
         lampFurniture.KnockedOverAddsDifficulty = true;
 
         lamp.AddProperty(lampFurniture);
@@ -456,30 +456,30 @@ public class ZafehouseScript_Item_Furniture
         lampWeapon.DamageFar = 0;
         lampWeapon.DamageNear = 5;
         lampWeapon.DamageClose = 10;
-        lampWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        lampWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         lampWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage);
 
         lamp.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         items.Add(lamp);
         #endregion
@@ -489,7 +489,7 @@ public class ZafehouseScript_Item_Furniture
             "Television",
             "Televisions")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -497,32 +497,32 @@ public class ZafehouseScript_Item_Furniture
         television.MaxDurability = 100;
 
         Item.FurnitureProperties televisionFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         televisionFurniture.KnockedOverAddsDifficulty = true;
         television.AddProperty(televisionFurniture);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotCommunal,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Social,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         television.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(television);
 
@@ -533,56 +533,56 @@ public class ZafehouseScript_Item_Furniture
             "Broken computer",
             "Broken computers")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         brokenComputer.Durability = 100;
         brokenComputer.MaxDurability = 100;
 
         Item.FurnitureProperties brokenComputerFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         brokenComputerFurniture.KnockedOverAddsDifficulty = true;
         brokenComputer.AddProperty(brokenComputerFurniture);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 0,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 0,
+            maximumAmount: 1);
 
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         brokenComputer.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(brokenComputer);
 
@@ -593,7 +593,7 @@ public class ZafehouseScript_Item_Furniture
             "Dead laptop",
             "Dead laptops")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -601,12 +601,12 @@ public class ZafehouseScript_Item_Furniture
         deadLaptop.MaxDurability = 100;
 
         Item.FurnitureProperties deadLaptopFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deadLaptopFurniture.KnockedOverAddsDifficulty = false;
 
         deadLaptop.AddProperty(deadLaptopFurniture);
@@ -618,27 +618,27 @@ public class ZafehouseScript_Item_Furniture
         deadLaptopWeapon.DamageFar = 0;
         deadLaptopWeapon.DamageNear = 5;
         deadLaptopWeapon.DamageClose = 10;
-        deadLaptopWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        deadLaptopWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
         deadLaptopWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office,
-            rarity_: Item.ItemDistributionRule.Rarity.Rare,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work,
+            itemRarity: Item.ItemDistributionRule.Rarity.Rare,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat);
 
         deadLaptop.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Highway,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Office);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Work);
 
         items.Add(deadLaptop);
 
@@ -649,37 +649,37 @@ public class ZafehouseScript_Item_Furniture
             "Refrigerator",
             "Refrigerators")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.ExtremelyHeavy,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Immoveable,
         };
 
         refrigerator.Durability = 100;
         refrigerator.MaxDurability = 100;
 
         Item.FurnitureProperties refrigeratorFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         refrigeratorFurniture.KnockedOverAddsDifficulty = true;
 
         refrigerator.AddProperty(refrigeratorFurniture);
 
         refrigerator.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         refrigerator.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(refrigerator);
         #endregion
@@ -689,7 +689,7 @@ public class ZafehouseScript_Item_Furniture
             "Microwave oven",
             "Microwave ovens")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -697,12 +697,12 @@ public class ZafehouseScript_Item_Furniture
         microwaveOven.MaxDurability = 100;
 
         Item.FurnitureProperties microwaveOvenFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         microwaveOvenFurniture.KnockedOverAddsDifficulty = true;
         microwaveOven.AddProperty(microwaveOvenFurniture);
 
@@ -713,22 +713,22 @@ public class ZafehouseScript_Item_Furniture
         microwaveOvenWeapon.DamageFar = 0;
         microwaveOvenWeapon.DamageNear = 5;
         microwaveOvenWeapon.DamageClose = 10;
-        microwaveOvenWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        microwaveOvenWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
+        microwaveOvenWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        microwaveOvenWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
 
         microwaveOven.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         microwaveOven.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(microwaveOven);
 
@@ -739,7 +739,7 @@ public class ZafehouseScript_Item_Furniture
             "Toaster",
             "Toasters")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -747,12 +747,12 @@ public class ZafehouseScript_Item_Furniture
         toaster.MaxDurability = 100;
 
         Item.FurnitureProperties toasterFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         toasterFurniture.KnockedOverAddsDifficulty = true;
         toaster.AddProperty(toasterFurniture);
 
@@ -763,22 +763,22 @@ public class ZafehouseScript_Item_Furniture
         toasterWeapon.DamageFar = 0;
         toasterWeapon.DamageNear = 5;
         toasterWeapon.DamageClose = 10;
-        toasterWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Medium;
-        toasterWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
+        toasterWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Moderate;
+        toasterWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
 
         toaster.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         toaster.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 4);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 4);
 
         items.Add(toaster);
         #endregion
@@ -788,7 +788,7 @@ public class ZafehouseScript_Item_Furniture
             "Kettle",
             "Kettles")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -796,12 +796,12 @@ public class ZafehouseScript_Item_Furniture
         kettle.MaxDurability = 100;
 
         Item.FurnitureProperties kettleFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         kettleFurniture.KnockedOverAddsDifficulty = true;
         kettle.AddProperty(kettleFurniture);
 
@@ -812,15 +812,15 @@ public class ZafehouseScript_Item_Furniture
         kettleWeapon.DamageFar = 0;
         kettleWeapon.DamageNear = 5;
         kettleWeapon.DamageClose = 10;
-        kettleWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        kettleWeapon.WieldRating = Item.WeaponProperties.WieldRatings.VeryEasy;
+        kettleWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        kettleWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         kettle.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Kitchen,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Eat,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(kettle);
         #endregion
@@ -830,7 +830,7 @@ public class ZafehouseScript_Item_Furniture
             "Coffee pot",
             "Coffee pots")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Light,
         };
 
@@ -838,12 +838,12 @@ public class ZafehouseScript_Item_Furniture
         coffeePot.MaxDurability = 100;
 
         Item.FurnitureProperties coffeePotFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Small,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Small,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         coffeePotFurniture.KnockedOverAddsDifficulty = true;
         coffeePot.AddProperty(coffeePotFurniture);
 
@@ -854,8 +854,8 @@ public class ZafehouseScript_Item_Furniture
         coffeePotWeapon.DamageFar = 0;
         coffeePotWeapon.DamageNear = 10;
         coffeePotWeapon.DamageClose = 15;
-        coffeePotWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Blunt;
-        coffeePotWeapon.WieldRating = Item.WeaponProperties.WieldRatings.VeryEasy;
+        coffeePotWeapon.MeleeDamageType = Item.WeaponProperties.MeleeDamageTypes.Crushing;
+        coffeePotWeapon.WieldRating = Item.WeaponProperties.WieldRatings.Easy;
 
         items.Add(coffeePot);
 
@@ -866,7 +866,7 @@ public class ZafehouseScript_Item_Furniture
             "Beer keg",
             "Beer kegs")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -874,12 +874,12 @@ public class ZafehouseScript_Item_Furniture
         beerKeg.MaxDurability = 100;
 
         Item.FurnitureProperties beerKegFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         beerKegFurniture.KnockedOverAddsDifficulty = true;
         beerKeg.AddProperty(beerKegFurniture);
 
@@ -892,7 +892,7 @@ public class ZafehouseScript_Item_Furniture
             "Desk",
             "Desks")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.Heavy,
         };
 
@@ -900,28 +900,28 @@ public class ZafehouseScript_Item_Furniture
         desk.MaxDurability = 100;
 
         Item.FurnitureProperties deskFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         deskFurniture.KnockedOverAddsDifficulty = true;
         desk.AddProperty(deskFurniture);
 
         desk.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         desk.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.HotspotPersonal,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 10,
-            count_max: 20);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Industrial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 10,
+            maximumAmount: 20);
 
         items.Add(desk);
         #endregion
@@ -931,29 +931,29 @@ public class ZafehouseScript_Item_Furniture
             "Bathroom mirror",
             "Bathroom mirrors")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         bathroomMirror.Durability = 100;
         bathroomMirror.MaxDurability = 100;
 
         Item.FurnitureProperties bathroomMirrorFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bathroomMirrorFurniture.KnockedOverAddsDifficulty = true;
         bathroomMirror.AddProperty(bathroomMirrorFurniture);
 
         bathroomMirror.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         items.Add(bathroomMirror);
 
@@ -964,8 +964,8 @@ public class ZafehouseScript_Item_Furniture
             "Shower",
             "Shower areas")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.ExtremelyHeavy,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Immoveable,
             IgnoreForBarricades = true,
         };
 
@@ -973,23 +973,23 @@ public class ZafehouseScript_Item_Furniture
         shower.MaxDurability = 100;
 
         Item.FurnitureProperties showerFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Light);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Small);
 
         showerFurniture.KnockedOverAddsDifficulty = true;
 
         shower.AddProperty(showerFurniture);
 
         shower.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
-             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-             count_min: 1,
-             count_max: 1);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+             itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+             minimumAmount: 1,
+             maximumAmount: 1);
 
         items.Add(shower);
         #endregion
@@ -999,43 +999,43 @@ public class ZafehouseScript_Item_Furniture
             "Medicine cabinet",
             "Medicine cabinets")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         medicineCabinet.Durability = 100;
         medicineCabinet.MaxDurability = 100;
 
         Item.FurnitureProperties medicineCabinetFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         medicineCabinetFurniture.KnockedOverAddsDifficulty = true;
         medicineCabinet.AddProperty(medicineCabinetFurniture);
 
         medicineCabinet.AddNewDistributionRule(
-             zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-             roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bathroom,
-             rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-             count_min: 1,
-             count_max: 1);
+             zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+             roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+             itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+             minimumAmount: 1,
+             maximumAmount: 1);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Laundry,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Hygiene,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         medicineCabinet.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Storage,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 2,
-            count_max: 6);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Storage,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 2,
+            maximumAmount: 6);
 
         items.Add(medicineCabinet);
 
@@ -1046,7 +1046,7 @@ public class ZafehouseScript_Item_Furniture
             "Bed",
             "Beds")
         {
-            ItemValue = Item.GameItemValues.Small,
+            ItemValue = Item.GameItemValues.Low,
             Weight = Item.GameItemWeights.VeryHeavy,
         };
 
@@ -1054,42 +1054,42 @@ public class ZafehouseScript_Item_Furniture
         bed.MaxDurability = 100;
 
         Item.FurnitureProperties bedFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         bedFurniture.KnockedOverAddsDifficulty = false;
         bed.AddProperty(bedFurniture);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Commercial,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.OutsideCity,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         bed.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Common,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Common,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(bed);
 
@@ -1100,36 +1100,36 @@ public class ZafehouseScript_Item_Furniture
             "Bedside table",
             "Bedside tables")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         bedsideTable.Durability = 100;
         bedsideTable.MaxDurability = 100;
 
         Item.FurnitureProperties bedsideTableFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Medium,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Medium,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.Light,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.None);
+            fSize: Item.FurnitureProperties.FurnitureSize.Medium,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Moderate,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Small,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.None);
         bedsideTableFurniture.KnockedOverAddsDifficulty = true;
         bedsideTable.AddProperty(bedsideTableFurniture);
 
         bedsideTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 2);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 2);
 
         bedsideTable.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(bedsideTable);
 
@@ -1140,36 +1140,36 @@ public class ZafehouseScript_Item_Furniture
             "Wardrobe",
             "Wardrobes")
         {
-            ItemValue = Item.GameItemValues.Small,
-            Weight = Item.GameItemWeights.Medium,
+            ItemValue = Item.GameItemValues.Low,
+            Weight = Item.GameItemWeights.Moderate,
         };
 
         wardrobe.Durability = 100;
         wardrobe.MaxDurability = 100;
 
         Item.FurnitureProperties wardrobeFurniture = new Item.FurnitureProperties(
-            size: Item.FurnitureProperties.FurnitureSize.Large,
-            materialLong: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy,
-            materialMedium: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            materialShort: Item.FurnitureProperties.FurnitureMaterialContribution.None,
-            pitchVariation: Item.FurnitureProperties.FurnitureMaterialContribution.VeryLight,
-            rollVariation: Item.FurnitureProperties.FurnitureMaterialContribution.Heavy);
+            fSize: Item.FurnitureProperties.FurnitureSize.Large,
+            wood: Item.FurnitureProperties.FurnitureMaterialContribution.Large,
+            metal: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            glass: Item.FurnitureProperties.FurnitureMaterialContribution.None,
+            plastic: Item.FurnitureProperties.FurnitureMaterialContribution.Tiny,
+            fabric: Item.FurnitureProperties.FurnitureMaterialContribution.Large);
         wardrobeFurniture.KnockedOverAddsDifficulty = true;
         wardrobe.AddProperty(wardrobeFurniture);
 
         wardrobe.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.Residential,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 1,
-            count_max: 1);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.Residential,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 1,
+            maximumAmount: 1);
 
         wardrobe.AddNewDistributionRule(
-            zoningTypes_: Tortevik.LocationManager.Location.ZoningTypes.MedicalCampus,
-            roomPurposes_: Tortevik.LocationManager.Location.Room.Purposes.Bedroom,
-            rarity_: Item.ItemDistributionRule.Rarity.Uncommon,
-            count_min: 4,
-            count_max: 8);
+            zoneType: Tortevik.LocationManager.Location.ZoningTypes.GovernmentalHealth,
+            roomPurpose: Tortevik.LocationManager.Location.Room.Purposes.Sleep,
+            itemRarity: Item.ItemDistributionRule.Rarity.Uncommon,
+            minimumAmount: 4,
+            maximumAmount: 8);
 
         items.Add(wardrobe);
 

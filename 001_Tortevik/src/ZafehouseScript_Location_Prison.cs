@@ -1,6 +1,5 @@
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.LocationManager;
+using static Tortevik.LocationManager;
 
 public class ZafehouseScript_Location_Prison {
 
@@ -9,80 +8,80 @@ public class ZafehouseScript_Location_Prison {
 	) {
 
 		_lb.SetName("Prison");
-		_lb.SetZone(Location.ZoningTypes.Police);
+		_lb.SetZone(Location.ZoningTypes.GovernmentalLaw);
 		_lb.SetIcon("icon_prison");
 
 		_lb.SetEntrances(
-			entranceCount: 1,
-			exitCount: 1,
-			entranceSize: Location.Entry.EntrySizes.Large,
-			exitSize: Location.Entry.EntrySizes.Medium,
-			breachSize: Location.Entry.EntrySizes.Undefined,
-			entranceAccessibility: Location.Entry.EntryAccessibilities.Public,
-			exitAccessibility: Location.Entry.EntryAccessibilities.Public,
-			breachAccessibility: Location.Entry.EntryAccessibilities.Public
+			minEntrances: 1,
+			maxEntrances: 1,
+			sizeCommon: Location.Entry.EntrySizes.Large,
+			sizeUncommon: Location.Entry.EntrySizes.Medium,
+			sizeRare: Location.Entry.EntrySizes.Medium,
+			accessCommon: Location.Entry.EntryAccessibilities.VeryEasy,
+			accessUncommon: Location.Entry.EntryAccessibilities.VeryEasy,
+			accessRare: Location.Entry.EntryAccessibilities.VeryEasy
 		);
 
 		// ROOM 1
 		_lb.SetRoom(
 			name: "Visiting area",
 			size: Location.Room.RoomSizes.Large,
-			accessibility: Location.Room.RoomAccessibilities.Type_02,
-			discoveryChance: 100,
-			maxSurvivors: 2,
-			minSpawnZombies: 4,
-			maxSpawnZombies: 2,
-			minSpawnZombiesAfterGroupAttack: 8,
-			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Private,
-			purpose: Location.Room.Purposes.Living,
-			itemSetCount: 1
+			access: Location.Room.RoomAccessibilities.Easy,
+			appearChance: 100,
+			minDoors: 2,
+			maxDoors: 4,
+			minWindows: 2,
+			maxWindows: 8,
+			assignEntrance: 0,
+			privacy: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Social,
+			count: 1
 		);
 		// ROOM 2
 		_lb.SetRoom(
 			name: "Office",
 			size: Location.Room.RoomSizes.Small,
-			accessibility: Location.Room.RoomAccessibilities.Type_03,
-			discoveryChance: 100,
-			maxSurvivors: 1,
-			minSpawnZombies: 2,
-			maxSpawnZombies: 0,
-			minSpawnZombiesAfterGroupAttack: 0,
-			maxSpawnZombiesAfterGroupAttack: 1,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
+			access: Location.Room.RoomAccessibilities.Moderate,
+			appearChance: 100,
+			minDoors: 1,
+			maxDoors: 2,
+			minWindows: 0,
+			maxWindows: 0,
+			assignEntrance: 1,
+			privacy: Location.Room.PrivacyLevels.PrivateRoom,
 			purpose: Location.Room.Purposes.Work,
-			itemSetCount: 1
+			count: 1
 		);
 		// ROOM 3
 		_lb.SetRoom(
 			name: "Cell block",
 			size: Location.Room.RoomSizes.Medium,
-			accessibility: Location.Room.RoomAccessibilities.Type_04,
-			discoveryChance: 100,
-			maxSurvivors: 1,
-			minSpawnZombies: 1,
-			maxSpawnZombies: 0,
-			minSpawnZombiesAfterGroupAttack: 0,
-			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
-			purpose: Location.Room.Purposes.Sleeping,
-			itemSetCount: GameManager.Random.Next(4, 8)
+			access: Location.Room.RoomAccessibilities.Hard,
+			appearChance: 100,
+			minDoors: 1,
+			maxDoors: 1,
+			minWindows: 0,
+			maxWindows: 0,
+			assignEntrance: 0,
+			privacy: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Sleep,
+			count: GameManager.Random.Next(4, 8)
 		);
 
 		// ROOM 4
 		_lb.SetRoom(
 			name: "Armory",
 			size: Location.Room.RoomSizes.Large,
-			accessibility: Location.Room.RoomAccessibilities.Type_04,
-			discoveryChance: 100,
-			maxSurvivors: 1,
-			minSpawnZombies: 1,
-			maxSpawnZombies: 0,
-			minSpawnZombiesAfterGroupAttack: 0,
-			maxSpawnZombiesAfterGroupAttack: 0,
-			privacyLevel: Location.Room.PrivacyLevels.Restrictive,
-			purpose: Location.Room.Purposes.Secure,
-			itemSetCount: GameManager.Random.Next(2, 4)
+			access: Location.Room.RoomAccessibilities.Hard,
+			appearChance: 100,
+			minDoors: 1,
+			maxDoors: 1,
+			minWindows: 0,
+			maxWindows: 0,
+			assignEntrance: 0,
+			privacy: Location.Room.PrivacyLevels.PrivateRoom,
+			purpose: Location.Room.Purposes.Storage,
+			count: GameManager.Random.Next(2, 4)
 		);
 
 	}

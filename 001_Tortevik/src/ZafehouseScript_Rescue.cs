@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using Tortevik;
 
 public class ZafehouseScript_Rescue {
     
@@ -37,7 +38,7 @@ public class ZafehouseScript_Rescue {
 	public static void PeriodicEvent_Rescue_OnTrigger(ref DateTime next_trigger_date)
 	//Called when the object triggers
 	{
-		if (Tortevik.GameState.GameMode != Tortevik.GameManager.GameModes.LivingTheDream) {
+		if (Tortevik.GameState.GameMode != Tortevik.GameManager.GameModes.Rescue) {
 			next_trigger_date = next_trigger_date.AddYears(1);
 			return;
 		}
@@ -142,7 +143,7 @@ public class ZafehouseScript_Rescue {
                 new Tortevik.DiaryManager.StaticDiaryEntry(
                     output,
                     selected_location,
-                    Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.Hidden
+                    Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities.VeryLow
                 )
             );
 		}

@@ -2,21 +2,12 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using Tortevik;
-using Tortevik.GameManager;
-using Tortevik.ItemManager;
-using Tortevik.TaskManager;
-using  Tortevik.TaskManager.Tasks;
-using Tortevik.SurvivorManager;
-using  Tortevik.SurvivorManager.Behaviours;
-using Tortevik.LocationManager;
-using Tortevik.InterfaceManager;
-using Tortevik.RescueItemManager;
-using Tortevik.DebugManager;
+using static Tortevik.GameManager;
 using EntryPriorities = Tortevik.DiaryManager.DiaryEntry.DiaryEntryPriorities;
 
 public class ZafehouseScript_ResourceEvents
 {
-    private static List<GameModes> allowedModes = new List<GameModes> {GameModes.Skirmish};
+    private static List<GameModes> allowedModes = new List<GameModes> {GameModes.Survive};
     
     private static string lastFoodProductionKey = "LastFoodProduction";
     private static float foodProduceDelay = 6f;
@@ -59,7 +50,7 @@ public class ZafehouseScript_ResourceEvents
         {
 	        GameState.Globals[lastFoodProductionKey] = 0;
 	        FactoryManager.incResourceCounts(
-		        Random.Next(
+		        GameManager.Random.Next(
 			        (int) Math.Ceiling(FactoryManager.getDailyLimit(FactoryManager.ResourceTypes.FOOD) * minFoodProduced),
 			        (int) Math.Floor(FactoryManager.getDailyLimit(FactoryManager.ResourceTypes.FOOD) * maxFoodProduced)
 		        ),
@@ -79,7 +70,7 @@ public class ZafehouseScript_ResourceEvents
                 loc.GetZombieCount() == 0 &&
                 !loc.BeingBreached() &&
 	            FactoryManager.getFactoryLocationsOfResource(FactoryManager.ResourceTypes.FOOD).Contains(loc);
-            }).OrderBy(loc => Random.Next());
+            }).OrderBy(loc => GameManager.Random.Next());
 
         foreach (var loc in busyLocations)
         {
@@ -87,7 +78,7 @@ public class ZafehouseScript_ResourceEvents
 	        {
 		        var reportEmpty = true;
 
-		        if (Random.Next() < miscReportChance)
+		        if (GameManager.Random.Next() < miscReportChance)
 		        {
 			        foreach (var t in loc.ActiveTasks)
 			        {
