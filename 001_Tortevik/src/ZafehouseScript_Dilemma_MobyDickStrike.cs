@@ -154,7 +154,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 			z.Add(new ZombieManager.Zombie(power,power,power,power));
 		}
 		
-		BattleManager.ZombieBattleResult ex_zb = new BattleManager.ZombieBattleResult();
+		BattleManager.BattleResult ex_zb = new BattleManager.BattleResult();
 		 
 		BattleManager.ImpromptuBattleSimulationMode = true;
 		for(int i = 0; i <= 10; i++){

@@ -528,7 +528,7 @@ internal class ZafehouseScript_Task_Cook
                 {
 					if (utensils.ContainsKey(item.Name))
                     {
-						AudioManager.Play(utensils[item.Name], AudioManager.VolumeLevels.Low, overrideMute: true, isLooped: false, isBackgroundMusic: false);
+						AudioManager.Play(utensils[item.Name], AudioManager.VolumeLevels.Low, looped: false);
 					}
 
 					_t.Location.MakeNoise(item.NoiseOnUse, true);

@@ -361,7 +361,7 @@ Partial Public Class BattleManager
 
     End Function
     Private Shared SurvivorsToIgnoreForDebug As New SurvivorManager.SurvivorCollection
-    Public Shared Sub CleanUpAfterImpromptuBattle(ByVal fightingSurvivors As SurvivorManager.SurvivorCollection, ByVal keepWeapons As Boolean)
+    Public Shared Sub CleanUpAfterImpromptuBattle(ByVal fightingSurvivors As SurvivorManager.SurvivorCollection, Optional ByVal keepWeapons As Boolean = False)
         For Each s In fightingSurvivors
             If s.Dead = False Then
                 ' The weapon and ammunition are read before Reset so that they can be put back

@@ -42,6 +42,8 @@ Public Class RescueItemManager
         ''' <summary>The margins of the text on the texture.</summary>
         Public Offset As Padding
         Public Texture As DX9Renderer.TexturePlus
+        ''' <summary>The backing the item's photo was made on, and the photo as it normally shows (the repair photo sets both).</summary>
+        Public OriginalTexture, NormalTexture As DX9Renderer.TexturePlus
         Public Font As InterfaceManager.GameFonts
         ''' <summary>The game the item belongs to: "rescue" or "repair".</summary>
         Public RescueItemGroup As String
