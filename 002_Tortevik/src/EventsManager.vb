@@ -4701,6 +4701,8 @@ SimulationComplete:
         If Directory.Exists(DataManager.GameUserDataPath & "\Mods") Then
             externalLibraries.AddRange(Directory.GetFiles(DataManager.GameUserDataPath & "\Mods", "*.dll"))
         End If
+        ' The core libraries are recognised by "\name.dll" below; mono lists paths with "/".
+        externalLibraries = externalLibraries.ConvertAll(Function(f) f.Replace(Path.DirectorySeparatorChar, "\"c))
 
         Dim disableAchievements As Boolean = False
         Dim unofficialModsFound As New List(Of String)
@@ -5321,6 +5323,7 @@ SimulationComplete:
         Dim externalLibraries As New List(Of String)
         ' Only the program folder is scanned here, not the Mods folder.
         externalLibraries.AddRange(Directory.GetFiles(Application.StartupPath, "*.dll"))
+        externalLibraries = externalLibraries.ConvertAll(Function(f) f.Replace(Path.DirectorySeparatorChar, "\"c))
 
         For Each file In externalLibraries
             ' Skip the libraries that are not game scripts
