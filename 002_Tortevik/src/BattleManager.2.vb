@@ -105,7 +105,7 @@ Partial Public Class BattleManager
         If rangedWeapons.Count > 0 Then
             For i As Integer = 1 To rangedEnemiesCount
                 Dim survivor As Survivor = CreateNewNPCSurvivor()
-                Dim weapon As Item = rangedWeapons(Core.RND.Next(0, rangedWeapons.Count))
+                Dim weapon As Item = rangedWeapons(Core.RND.Next(0, rangedWeapons.Count - 1))
                 Dim prop As Item.WeaponProperties = weapon.GetProperty(Of Item.WeaponProperties)()
                 ' The shotgun leaves the pool once handed out, unless it is the last ranged
                 ' weapon, so repeated shotguns are limited. The enemy keeps a clone, so removal
@@ -144,7 +144,7 @@ Partial Public Class BattleManager
         For i As Integer = 1 To meleeEnemiesCount
             Dim survivor As Survivor = CreateNewNPCSurvivor()
             ' At least one melee weapon must pass the filter whenever melee enemies are requested.
-            Dim weapon As Item = meleeWeapons(Core.RND.Next(0, meleeWeapons.Count))
+            Dim weapon As Item = meleeWeapons(Core.RND.Next(0, meleeWeapons.Count - 1))
             survivor.Items.Add(weapon.Clone(True))
             survivor.BattleProperties.AssignedWeapon = survivor.Items(0)
             enemySet.Add(survivor)

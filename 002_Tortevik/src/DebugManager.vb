@@ -80,7 +80,25 @@ Public Class DebugManager
     Public Class Log
         Private Shared RawLog As New List(Of String)
 
+        ''' <summary>
+        ''' Appends the message to log.txt, which CreateErrorLog rotates at 1 MiB, and queues it
+        ''' for the debug window's output, which LogTimer empties. An alert is queued with the
+        ''' marker that makes _commitError show it in a dialog; Disable output stops the rest.
+        ''' </summary>
         Public Shared Sub Write(message As String, Optional generateAlert As Boolean = False)
+            SyncLock queuedErrors
+                Try
+                    Using writer As StreamWriter = CreateErrorLog()
+                        writer.WriteLine(Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & message)
+                    End Using
+                Catch
+                End Try
+                If generateAlert Then
+                    queuedErrors.Add(message & "#$@!@#$")
+                ElseIf GeneralDebugOptions.DisableDebugOutput = False Then
+                    queuedErrors.Add(message)
+                End If
+            End SyncLock
         End Sub
         Public Shared Sub WriteRaw(message As String)
             SyncLock RawLog
@@ -189,6 +207,11 @@ Public Class DebugManager
         ' Queued errors are polled every 25 ms; nothing is shown until this has run.
         LogTimer.Interval = 25
         LogTimer.Start()
+        ' A developer gets the debug window from the start.
+        If InternalDebugOptions.DeveloperMode Then
+            InterfaceManager.Debugger = New DebugWindow
+            InterfaceManager.Debugger.Show()
+        End If
     End Sub
 
     Private Shared Sub _commitError(errorString As String)

@@ -2093,7 +2093,6 @@ Partial Public Class InterfaceManager
             Dim oldfont As Font = subcontrol.Font
             Dim newfont As New Font(oldfont.FontFamily, oldfont.Size * 1.325F, oldfont.Style, GraphicsUnit.Pixel)
             subcontrol.Font = newfont
-            oldfont.Dispose()
             If subcontrol.Controls.Count > 0 Then ApplyFontFixToControl(subcontrol)
         Next
     End Sub

@@ -330,7 +330,7 @@ Partial Public Class ItemEditorView
                 ' bonuses are zero is this treated as a real tool.
                 If ToolProperties.RangedProtectionBonus = Nothing And ToolProperties.MeleeProtectionBonus = Nothing Then 'Protection stuff uses toolproperty, but isn't an actual tool
                     If Not tc_Properties.TabPages.Contains(ToolTabPage) Then tc_Properties.TabPages.Add(ToolTabPage)
-                    If CurrentEditingItem.GetProperty(Of ItemManager.Item.WeaponProperties) Is Nothing Then check_ToolOnly.Checked = True
+                    check_ToolOnly.Checked = CurrentEditingItem.GetProperty(Of ItemManager.Item.WeaponProperties) Is Nothing
                     cb_NoiseOnUse.Enabled = True
                 End If
             ElseIf tc_Properties.TabPages.Contains(ToolTabPage) Then

@@ -10,7 +10,7 @@ Partial Public Class ItemManager
 
         <Core.Save()> Public Property IsActiveCustom As Boolean
 
-        Public Property ItemRules As Dictionary(Of LocationManager.LocationTypes, ItemDistributionRule.Rarity)
+        Public Property ItemRules As New Dictionary(Of LocationManager.LocationTypes, ItemDistributionRule.Rarity)
 
         Public Property ValidGameModes As List(Of GameManager.GameModes)
 
@@ -35,7 +35,7 @@ Partial Public Class ItemManager
             End Get
         End Property
 
-        Private Property _properties() As Dictionary(Of GameItemTypes, ItemProperty)
+        Private Property _properties() As New Dictionary(Of GameItemTypes, ItemProperty)
 
         Public ReadOnly Property Properties() As Dictionary(Of GameItemTypes, ItemProperty)
             Get

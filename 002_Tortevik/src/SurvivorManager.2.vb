@@ -269,7 +269,7 @@ Partial Public Class SurvivorManager
         Dim oArray(SurvivorManager.OccupationsDatabase.Count - 1) As Occupation
         SurvivorManager.OccupationsDatabase.Values.CopyTo(oArray, 0)
 
-        nSurvivor.Occupation = oArray(Core.RND.Next(oArray.Length))
+        nSurvivor.Occupation = oArray(Core.RND.Next(oArray.Length - 1))
 
         nSurvivor.Personality = New SurvivorPersonality(nSurvivor.Occupation.RIASEC.Realistic, _
                                                         nSurvivor.Occupation.RIASEC.Investigative, _
