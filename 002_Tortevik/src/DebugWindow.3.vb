@@ -24,11 +24,19 @@ Partial Public Class DebugWindow
         tb_Debug.AppendText(text & vbNewLine)
     End Sub
 
+    ''' <summary>
+    ''' The designer's components, BattleResultTimer among them, go with the window.
+    ''' </summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
     Private Sub DebugWindow_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         If InterfaceManager.Debugger Is Me Then InterfaceManager.Debugger = Nothing
     End Sub
 
-    Private Sub DebugWindow_Shown(sender As Object, e As EventArgs) Handles Me.Shown, tc_DebugOptions.SelectedIndexChanged
+    Private Sub RefreshSelectedTab(sender As Object, e As EventArgs) Handles Me.Shown, tc_DebugOptions.SelectedIndexChanged
         If DebugManager.GeneralDebugOptions.DisableDebugUpdates Then Exit Sub
         Try
             RefreshTab(tc_DebugOptions.SelectedTab)
@@ -94,7 +102,7 @@ Partial Public Class DebugWindow
         For Each i In items
             c.Items.Add(i)
         Next
-        If c.Items.Count > 0 Then c.SelectedIndex = Math.Max(0, c.Items.IndexOf(Chosen))
+        If c.Items.Count > 0 Then c.SelectedIndex = If(Chosen Is Nothing, 0, Math.Max(0, c.Items.IndexOf(Chosen)))
     End Sub
 
     ''' <summary>

@@ -15,6 +15,14 @@ Partial Public Class ItemEditorView
     End Property
 
     ''' <summary>
+    ''' The designer's components, MedicineTimer among them, go with the editor.
+    ''' </summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
+    ''' <summary>
     ''' lv_Items is owner-drawn: each row is its check box and name, white when the item is used
     ''' by the game and grey when not, on a highlight while selected.
     ''' </summary>
