@@ -10,7 +10,7 @@ Partial Public Class ItemManager
 
         <Core.Save()> Public Property IsActiveCustom As Boolean
 
-        Public Property ItemRules As Dictionary(Of LocationManager.LocationTypes, ItemDistributionRule.Rarity)
+        Public Property ItemRules As New Dictionary(Of LocationManager.LocationTypes, ItemDistributionRule.Rarity)
 
         Public Property ValidGameModes As List(Of GameManager.GameModes)
 
