@@ -14,11 +14,17 @@ Public Class BattleManagerTests
         Return s
     End Function
 
-    <Fact>
-    Public Sub ZombieStrikesUntilTheSurvivorDiesAndTheDeathIsRecorded()
-        For Each n In {"Contusions", "Lacerations", "Concussion", "Broken left hand", "Broken right hand", "Broken left arm", "Broken right arm"}
+    ''' <summary>The injuries that the scripts register and that blows look up by name.</summary>
+    Friend Shared Sub AddInjuries()
+        For Each n In {"Contusions", "Lacerations", "Concussion", "Minor gunshot wound", "Major gunshot wound", "Critical gunshot wound"}.Concat(
+                From side In {"left", "right"}, part In {"hand", "arm", "ankle", "leg"} Select "Broken " & side & " " & part)
             SurvivorManager.InjuryDatabase(n) = New SurvivorManager.Injury With {.Name = n}
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ZombieStrikesUntilTheSurvivorDiesAndTheDeathIsRecorded()
+        AddInjuries()
         Dim s = NewSurvivor(0)
         ' Injuries this deep make the death roll certain on the next hit.
         For i = 1 To 4

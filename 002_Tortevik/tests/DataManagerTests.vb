@@ -5,8 +5,19 @@ Public Class DataManagerTests
 
     <Fact>
     Public Sub SavedGameLoadsBackIntoTheSameState()
-        DataManager.GameUserDataPath = IO.Path.Combine(IO.Path.GetTempPath, "tortevik_savetest")
-        IO.Directory.CreateDirectory(DataManager.GameUserDataPath)
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
+        ' The load reads into a fresh game, as a started program has: other tests leave theirs behind.
+        Dim freshGame = Sub()
+                            LocationManager.Locations.Clear()
+                            SurvivorManager.Survivors.Clear()
+                            ZombieManager.Zombies.Clear()
+                            GameState.Globals.Clear()
+                            GameManager.SurvivorCausesOfDeath?.Clear()
+                            For Each records In {"Values", "ScoreCollections"}
+                                CType(EditorTests.Member(GetType(GameManager.RecordKeeper), records), Collections.IDictionary).Clear()
+                            Next
+                        End Sub
+        freshGame()
         DiaryManager.Renderer = New DiaryManager.DiaryRenderer
         DiaryManager.DiaryEntries = New List(Of DiaryManager.DiaryEntry)
         MapManager.GameMap = New MapManager.TownMap With {.Buildings = New List(Of MapManager.Building)}
@@ -29,11 +40,7 @@ Public Class DataManagerTests
         GameState.Globals("target") = farm
 
         DataManager.SaveGame()
-        LocationManager.Locations.Clear()
-        SurvivorManager.Survivors.Clear()
-        ZombieManager.Zombies.Clear()
-        GameState.Globals.Clear()
-        GameManager.SurvivorCausesOfDeath.Clear()
+        freshGame()
         DataManager.LoadGame()
 
         Dim loadedHouse = LocationManager.Locations(0)
@@ -88,6 +95,8 @@ Public Class DataManagerTests
         Using photo = DataManager.GetImage("textures/random_portrait.jpg")
             Assert.Equal(128, photo.Width)
         End Using
+        ' The jobs are read into an empty database, as at the start.
+        SurvivorManager.OccupationsDatabase.Clear()
         SurvivorManager.LoadJobs()
         Assert.Equal(25, SurvivorManager.OccupationsDatabase("Priest").MinimumAge)
     End Sub

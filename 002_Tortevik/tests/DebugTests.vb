@@ -76,6 +76,7 @@ Public Class DebugTests
         RandomNameGenerator.RandomFirstNamesF.Add("Ann")
         RandomNameGenerator.RandomLastNames.Add("Smith")
         SurvivorManager.OccupationsDatabase("Tester") = New SurvivorManager.Occupation
+        BattleManagerTests.AddInjuries()
         Dim club As New ItemManager.Item("Test club", "Test clubs") With {.ItemValue = ItemManager.Item.GameItemValues.Low}
         Dim blunt As Object = New ItemManager.Item.WeaponProperties With {.MeleeDamageType = ItemManager.Item.WeaponProperties.MeleeDamageTypes.Crushing, .MaxTargets = 1}
         ItemManager.InitialiseVariableIntegersForObject(blunt)

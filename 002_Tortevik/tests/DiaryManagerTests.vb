@@ -8,7 +8,7 @@ Public Class DiaryManagerTests
         InterfaceManager.HandwritingFont = SystemFonts.DefaultFont
         InterfaceManager.HandwritingFontBold = SystemFonts.DefaultFont
         InterfaceManager.HandwritingFontLarge = SystemFonts.DefaultFont
-        DataManager.GameUserDataPath = IO.Path.GetTempPath
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
         DiaryManager.DiaryEntries.Clear()
     End Sub
 
