@@ -52,7 +52,7 @@ Public Class DataManager
         IO.Directory.CreateDirectory(GameUserDataPath)
     End Sub
 
-    Private Shared ReadOnly Property SavedGamePath As String
+    Public Shared ReadOnly Property SavedGamePath As String
         Get
             Return IO.Path.Combine(GameUserDataPath, "savegame.xml")
         End Get

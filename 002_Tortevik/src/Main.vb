@@ -15,6 +15,8 @@ Public Class Main
     Private CloudSteps As Integer
     Private Redraw As Boolean
     Private LastFrame As Integer
+    ''' <summary>The custom editor, made once at the start: making it reads the saved custom items.</summary>
+    Private ContentEditor As ContentManagerView
 
     Private Sub Main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         If Not StartUp() Then
@@ -57,6 +59,8 @@ Public Class Main
         InterfaceManager.Animator.Initialise()
         CustomContentManager.Initialise()
         SurvivorManager.LoadJobs()
+        SurvivorManager.LoadCustomJobs()
+        ContentEditor = New ContentManagerView
 
         lbl_Version.Text = "Version " & Core.GameVersion
         AddHandler GameManager.GameLoadProgressChanged, AddressOf GameLoadProgressChanged
@@ -119,9 +123,9 @@ Public Class Main
         RemoveMenuItems()
         Dim y As Integer = 300
         y = AddMenuItem("mainmenu_startnewgame.png", y, AddressOf ShowModeMenu)
-        If SavedGameExists() Then y = AddMenuItem("mainmenu_continuegame.png", y, Sub() StartGame(True))
+        If IO.File.Exists(DataManager.SavedGamePath) Then y = AddMenuItem("mainmenu_continuegame.png", y, Sub() StartGame(True))
         y = AddMenuItem("mainmenu_readdiary.png", y, AddressOf ReadDiary)
-        y = AddMenuItem("mainmenu_customeditor.png", y, Sub() Call New ContentManagerView().Show(Me))
+        y = AddMenuItem("mainmenu_customeditor.png", y, Sub() ContentEditor.Show(Me))
         y = AddMenuWidget("mainmenu_divider.png", New Point(700, y)).Bounds.Bottom + 8
         y = AddMenuItem("mainmenu_options.png", y, AddressOf ShowOptions)
         If Core.LatestVersion <> Core.GameVersion Then y = AddMenuItem("mainmenu_gameupdate.png", y, Sub() MessageBox.Show("Version " & Core.LatestVersion & " is available; this is version " & Core.GameVersion & ".", Text))
@@ -241,11 +245,6 @@ Public Class Main
 #End Region
 
 #Region "Items"
-    ''' <summary>The single saved game, which DataManager keeps in the player's folder.</summary>
-    Private Function SavedGameExists() As Boolean
-        Return IO.File.Exists(IO.Path.Combine(DataManager.GameUserDataPath, "savegame.xml"))
-    End Function
-
     ''' <summary>A new game in the chosen mode, or the saved game; the game window opens when it is made.</summary>
     Private Sub StartGame(continueSavedGame As Boolean)
         DataManager.LoadingGame = continueSavedGame
