@@ -10,6 +10,17 @@ Public Class DebugTests
         Return EditorTests.Member(o, name)
     End Function
 
+    ''' <summary>Closes every message box that opens until the timer is disposed, so that none halts the run.</summary>
+    Friend Shared Function DismissMessageBoxes() As Timer
+        Dim dismiss As New Timer With {.Interval = 50, .Enabled = True}
+        AddHandler dismiss.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+                                         If f.GetType.Name = "MessageBoxForm" Then f.Close()
+                                     Next
+                                 End Sub
+        Return dismiss
+    End Function
+
     Private Shared Function ShowDebugWindowAt(tab As String) As DebugWindow
         Dim window As New DebugWindow
         window.Show()
@@ -66,12 +77,7 @@ Public Class DebugTests
     <Fact>
     Public Sub ImpromptuSimulationReportsItsResults()
         ' Without the game's data the name lists announce their failure in a message box.
-        Dim dismiss As New Timer With {.Interval = 50, .Enabled = True}
-        AddHandler dismiss.Tick, Sub()
-                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-                                         If f.GetType.Name = "MessageBoxForm" Then f.Close()
-                                     Next
-                                 End Sub
+        Dim dismiss = DismissMessageBoxes()
         RandomNameGenerator.RandomFirstNamesM.Add("Tom")
         RandomNameGenerator.RandomFirstNamesF.Add("Ann")
         RandomNameGenerator.RandomLastNames.Add("Smith")

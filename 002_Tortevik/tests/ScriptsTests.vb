@@ -46,4 +46,42 @@ Public Class ScriptsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The loaders as the start (CustomContentManager.Initialise) and EventsManager.Initialise run them, on the
+    ''' Scripts.dll built beside the tests, in a domain of their own: what the scripts register and hook stays
+    ''' out of the other tests.
+    ''' </summary>
+    <Fact>
+    Public Sub TheLoadersRegisterWhatScriptsDllDefines()
+        Dim domain = AppDomain.CreateDomain("Scripts", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf LoadScripts)
+            Assert.Empty(CType(domain.GetData("missing"), String()))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub LoadScripts()
+        Dim dismiss = DebugTests.DismissMessageBoxes()
+        Dim tasks = EventsManager.PreloadExternalAssemblies()
+        ' Made by the start before any game loads the scripts; the rescue items look their textures up in it.
+        InterfaceManager.TextureAssets = New InterfaceManager.AssetDictionary(Of String, DX9Renderer.TexturePlus)(DataManager.DataFilePath)
+        EditorTests.Run(GetType(EventsManager), "LoadExternalLibrary", Windows.Forms.Application.StartupPath & "\Scripts.dll")
+        dismiss.Dispose()
+        Dim registered As New Dictionary(Of String, Boolean) From {
+            {"preloaded task", tasks.ContainsKey("BarricadeEntrances")}, {"injury", SurvivorManager.InjuryDatabase.ContainsKey("Minor gunshot wound")},
+            {"Scripts assembly", DataManager.ScriptsAssembly.GetName.Name = "Scripts"},
+            {"task", TaskManager.TaskDatabase.ContainsKey("BarricadeEntrances")},
+            {"item", ItemManager.ItemDatabase.GetItemWithName("Fire axe") IsNot Nothing},
+            {"dilemma", EventsManager.DilemmaDatabase.ContainsKey("Trader")},
+            {"periodic event", EventsManager.PeriodicEventDatabase.ContainsKey("Weather")},
+            {"rescue item", RescueItemManager.RescueItemDatabase.ContainsKey("Date")},
+            {"rumour", EventsManager.RumourDatabase.ContainsKey("Crime")},
+            {"location builder", LocationManager.BuilderDatabase.ContainsKey("Bank")},
+            {"game start hook", CType(EditorTests.Member(GetType(EventsManager), "GameStartRoutines"), Collections.IList).Count > 0},
+            {"battle results hook", EditorTests.Member(GetType(EventsManager.ExternalDelegates), "_battleResultProcessor") IsNot Nothing}}
+        AppDomain.CurrentDomain.SetData("missing", registered.Where(Function(r) Not r.Value).Select(Function(r) r.Key).ToArray)
+    End Sub
+
 End Class

@@ -5,6 +5,40 @@
 Public Class StartTests
 
     <Fact>
+    Public Sub TheStartEndsOnTheMenuWithTheVersion()
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
+        ' No update check over the network, no warning about the virtual screen's size.
+        IO.File.WriteAllLines(DataManager.GameUserDataPath & "\options.cfg", {"DisableUpdate|True", "SkipResolutionCheck|True"})
+        ' A refusal (Scripts.dll missing or changed) is told in a message box, which would halt the run.
+        Dim dismiss = DebugTests.DismissMessageBoxes()
+        Dim m As New Main
+        ' Load runs the start sequence, whose CheckRequirements finds the Scripts.dll built beside the tests.
+        m.Show()
+        dismiss.Dispose()
+        Assert.True(m.Visible)
+        Assert.Equal("Version " & EditorTests.Member(GetType(Main).Assembly.GetType("Tortevik.Core"), "GameVersion"), CType(EditorTests.Member(m, "lbl_Version"), Windows.Forms.Label).Text)
+        Assert.NotNull(WidgetManager.GetWidget("mainmenu_startnewgame.png"))
+        m.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AClickInThePromosBuyAreaIsTakenForBuy()
+        Using promo As New PromoWindow
+            promo.Show()
+            Dim panel As Windows.Forms.Control = EditorTests.Member(promo, "pn_PromoPanel")
+            Using bmp As New Bitmap(panel.Width, panel.Height), g As Graphics = Graphics.FromImage(bmp)
+                EditorTests.Run(promo, "pn_PromoPanel_Paint", panel, New Windows.Forms.PaintEventArgs(g, panel.ClientRectangle))
+            End Using
+            Dim buy As Rectangle = EditorTests.Member(promo, "PromoBuyHoverRegion")
+            Dim inside As New Point(buy.X + buy.Width \ 2, buy.Y + buy.Height \ 2)
+            Windows.Forms.Cursor.Position = panel.PointToScreen(inside)
+            EditorTests.Run(promo, "pn_PromoPanel_MouseMove", panel, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.None, 0, inside.X, inside.Y, 0))
+            Assert.True(EditorTests.Member(promo, "OverBuy"))
+            Assert.False(EditorTests.Member(promo, "OverVote") OrElse EditorTests.Member(promo, "OverCancel"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheMouseFindsTheTopmostWidgetOfTheLastFrame()
         Dim owner As New Windows.Forms.Panel
         Dim low As New Widget("StartTests_low", owner, New Point(0, 0)) With {.Size = New Size(50, 50)}
