@@ -4,11 +4,15 @@
 ''' </summary>
 Public Class StartTests
 
+    ''' <summary>A new player's folder whose options ask for no update check over the network and no warning about the virtual screen's size.</summary>
+    Private Shared Sub NewPlayerFolder()
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
+        IO.File.WriteAllLines(DataManager.GameUserDataPath & "\options.cfg", {"DisableUpdate|True", "SkipResolutionCheck|True"})
+    End Sub
+
     <Fact>
     Public Sub TheStartEndsOnTheMenuWithTheVersion()
-        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
-        ' No update check over the network, no warning about the virtual screen's size.
-        IO.File.WriteAllLines(DataManager.GameUserDataPath & "\options.cfg", {"DisableUpdate|True", "SkipResolutionCheck|True"})
+        NewPlayerFolder()
         ' A refusal (Scripts.dll missing or changed) is told in a message box, which would halt the run.
         Dim dismiss = DebugTests.DismissMessageBoxes()
         Dim m As New Main
@@ -19,6 +23,44 @@ Public Class StartTests
         Assert.Equal("Version " & EditorTests.Member(GetType(Main).Assembly.GetType("Tortevik.Core"), "GameVersion"), CType(EditorTests.Member(m, "lbl_Version"), Windows.Forms.Label).Text)
         Assert.NotNull(WidgetManager.GetWidget("mainmenu_startnewgame.png"))
         m.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A refusal is told in a message box and ends the program's message loop, so each start runs in a domain
+    ''' of its own, with the Scripts.dll beside the tests gone, then changed.
+    ''' </summary>
+    <Fact>
+    Public Sub TheStartRefusesAMissingOrChangedScriptsDll()
+        Dim scripts As String = IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")
+        Dim built As Byte() = IO.File.ReadAllBytes(scripts)
+        Try
+            IO.File.Delete(scripts)
+            Assert.False(StartsInADomainOfItsOwn())
+            Dim changed As Byte() = built.Clone
+            changed(changed.Length - 1) = changed(changed.Length - 1) Xor CByte(1)
+            IO.File.WriteAllBytes(scripts, changed)
+            Assert.False(StartsInADomainOfItsOwn())
+        Finally
+            IO.File.WriteAllBytes(scripts, built)
+        End Try
+        Assert.True(StartsInADomainOfItsOwn())
+    End Sub
+
+    Private Shared Function StartsInADomainOfItsOwn() As Boolean
+        Dim domain = AppDomain.CreateDomain("Start", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf StartUp)
+            Return domain.GetData("started")
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Function
+
+    Private Shared Sub StartUp()
+        NewPlayerFolder()
+        Dim dismiss = DebugTests.DismissMessageBoxes()
+        AppDomain.CurrentDomain.SetData("started", New Main().StartUp())
+        dismiss.Dispose()
     End Sub
 
     <Fact>
