@@ -65,6 +65,7 @@ Public Class GameWindow
         Next
         Watch = New Widget("Watch", pn_Game, New Point(904, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
         Watch.EnableGlowOnHover()
+        InitialiseViews()
         AddHandler InterfaceManager.Animator.CompletedAnimations, AddressOf AnimationsReported
     End Sub
 
@@ -282,14 +283,19 @@ Public Class GameWindow
 
     ''' <summary>The relationships view draws its lines between the photos here.</summary>
     Public Sub CreateSurvivorRelationshipTexture()
+        RenderView()
     End Sub
 
     ''' <summary>The supplies view forgets where the mouse was over its lists here.</summary>
     Public Sub ResetSupplyViewMousePositions()
+        For Each w In ViewWidgets
+            w.ResetMouseState()
+        Next
     End Sub
 
     ''' <summary>The victory items view hands the diary back here.</summary>
     Public Sub FinaliseShiftFromVictoryItemScreen()
+        ShowSurvivorPhotos()
     End Sub
 #End Region
 

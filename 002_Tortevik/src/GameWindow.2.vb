@@ -1,0 +1,291 @@
+''' <summary>
+''' The views of the game window besides the diary. Each is drawn into GameView once the window has
+''' changed to it (InterfaceManager.StateChangeCompleted), with widgets for what the player picks:
+''' the town map, a dilemma, a new survivor, the relationships, the supplies and the victory items.
+''' </summary>
+Partial Public Class GameWindow
+    ''' <summary>The survivors picked on the town map to move, with the raid action they will take.</summary>
+    Public MoveGroup As New SurvivorManager.SurvivorCollection
+    Public MoveAction As LocationManager.RaidActions = LocationManager.RaidActions.Investigate
+    ''' <summary>The widgets of the view on show; they go when the view changes.</summary>
+    Private ViewWidgets As New List(Of Widget)
+    Private Shared ReadOnly Paper As Color = Color.FromArgb(226, 214, 184), Ink As Color = Color.FromArgb(40, 36, 70)
+
+    ''' <summary>Makes the diary's way to the town map and follows the view's changes.</summary>
+    Private Sub InitialiseViews()
+        Dim map As New Widget("Map", pn_Game, New Point(16, 728)) With {.Size = New Size(120, 30), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
+        AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
+        AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
+    End Sub
+
+    ''' <summary>Draws the view on show into GameView and lays out its widgets; the diary draws itself.</summary>
+    Public Sub RenderView()
+        SyncLock WidgetManager.Widgets
+            WidgetManager.Widgets.RemoveAll(Function(w) ViewWidgets.Contains(w))
+        End SyncLock
+        ViewWidgets.Clear()
+        Dim map As Widget = WidgetManager.GetWidget("Map")
+        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary Then map.Show() Else map.Hide()
+        Dim g As Graphics = DX9Renderer.CreateDrawableDX9Graphic(FrameArea.Size)
+        g.Clear(Paper)
+        Select Case InterfaceManager.GameViewState
+            Case InterfaceManager.GameViewStates.TownMap : DrawTownMap(g)
+            Case InterfaceManager.GameViewStates.Dilemma : DrawDilemma(g)
+            Case InterfaceManager.GameViewStates.NewSurvivor : DrawNewSurvivor(g)
+            Case InterfaceManager.GameViewStates.Relationship : DrawRelationships(g)
+            Case InterfaceManager.GameViewStates.Equip : DrawSupplies(g)
+            Case InterfaceManager.GameViewStates.VictoryItems : DrawVictoryItems(g)
+            Case Else
+                DX9Renderer.FinaliseDrawableDX9Graphic(g).Dispose()
+                Exit Sub
+        End Select
+        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Dilemma And InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.NewSurvivor Then AddViewButton("Diary", New Point(16, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
+        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.TownMap Then
+            AddViewButton("Relationships", New Point(140, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Relationship))
+            AddViewButton("Supplies", New Point(300, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Equip))
+            AddViewButton("Victory items", New Point(420, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems))
+        End If
+        GameView = DX9Renderer.FinaliseDrawableDX9Graphic(g)
+        ForceRedraw()
+    End Sub
+
+    Private Function AddViewButton(text As String, location As Point, onClick As Action, Optional width As Integer = 0) As Widget
+        Dim w As New Widget("View_" & text, pn_Game, location) With {.Font = InterfaceManager.HandwritingFont, .Text = text, .TextColour = Ink}
+        w.Size = New Size(If(width > 0, width, TextRenderer.MeasureText(text, w.Font).Width + 8), w.Font.Height + 6)
+        w.EnableGlowOnHover()
+        AddHandler w.Click, Sub() onClick()
+        ViewWidgets.Add(w)
+        Return w
+    End Function
+
+    Private Shared Sub DrawPhoto(g As Graphics, t As DX9Renderer.TexturePlus, location As Point)
+        If t Is Nothing Then Exit Sub
+        Using b As Bitmap = t.ToGDIPlusBitmap
+            g.DrawImage(b, location)
+        End Using
+    End Sub
+
+#Region "Town map"
+    ''' <summary>
+    ''' The streets and buildings of MapManager.GameMap, the buildings' map symbols, the spotted
+    ''' zombies and where the survivors are or go; below, the selected location with its survivors
+    ''' to pick for a move group and the raid action. Clicking another building sends the group there.
+    ''' </summary>
+    Private Sub DrawTownMap(g As Graphics)
+        Dim map As MapManager.TownMap = MapManager.GameMap
+        Dim cell As Integer = map.GridSize
+        Using road As New SolidBrush(Color.FromArgb(200, 188, 160)), pen As New Pen(Ink, 2), red As New SolidBrush(Color.DarkRed)
+            For x = 0 To map.CollisionGrid.GetUpperBound(0)
+                For y = 0 To map.CollisionGrid.GetUpperBound(1)
+                    If map.CollisionGrid(x, y) = 255 Then g.FillRectangle(road, x * cell, y * cell, cell, cell)
+                Next
+            Next
+            For Each b In map.Buildings
+                g.DrawRectangle(pen, b.BoundingBox)
+                If b.Location Is Nothing Then Continue For
+                If b.Location Is GameState.Locations.SelectedLocation Then g.FillRectangle(Brushes.Wheat, b.BoundingBox)
+                For Each symbol As MapManager.MapSymbolNames In [Enum].GetValues(GetType(MapManager.MapSymbolNames))
+                    If b.HasMapSymbol(symbol) Then g.DrawString(If(symbol = MapManager.MapSymbolNames.Cross, "X", If(symbol = MapManager.MapSymbolNames.QuestionMark, "?", "O")), InterfaceManager.HandwritingFont, red, b.BoundingBox.Location)
+                Next
+                Dim l As LocationManager.Location = b.Location
+                AddViewButton(l.Name, b.BoundingBox.Location, Sub() ClickLocation(l), b.BoundingBox.Width).Size = b.BoundingBox.Size
+                If l.Survivors.Count > 0 Then g.FillEllipse(Brushes.SteelBlue, b.EntryPoint.X - 5, b.EntryPoint.Y - 5, 10, 10)
+            Next
+            For Each tb As MapManager.TownBit In map.GridInformation
+                If tb.Zombies.GetSpottedZombies.Count > 0 Then g.FillEllipse(red, tb.Location.X * cell + 4, tb.Location.Y * cell + 4, cell - 8, cell - 8)
+            Next
+            For Each s In GameState.Survivors.LivingSurvivors
+                If s.DestinationLocation IsNot Nothing AndAlso s.Location IsNot Nothing AndAlso s.Location.Building IsNot Nothing Then g.DrawLine(Pens.SteelBlue, s.Location.Building.EntryPoint, s.DestinationLocation.Building.EntryPoint)
+            Next
+        End Using
+        Dim selected As LocationManager.Location = GameState.Locations.SelectedLocation
+        If selected Is Nothing Then Exit Sub
+        g.FillRectangle(New SolidBrush(Color.FromArgb(220, Paper)), 0, 560, 620, 160)
+        g.DrawString(selected.Name, InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 16, 566)
+        Dim top As Integer = 596
+        For Each s In selected.Survivors.ToList
+            Dim survivor As SurvivorManager.Survivor = s
+            Dim mark As String = If(MoveGroup.Contains(s), "[x] ", "[ ] ") & s.Name & If(s.DestinationLocation IsNot Nothing, " (going to " & s.DestinationLocation.Name & ")", "")
+            AddViewButton(mark, New Point(16, top), Sub() ToggleMover(survivor))
+            top += 24
+        Next
+        AddViewButton("Raid: " & MoveAction.ToString, New Point(420, 596), Sub()
+                                                                                MoveAction = CType((MoveAction + 1) Mod [Enum].GetValues(GetType(LocationManager.RaidActions)).Length, LocationManager.RaidActions)
+                                                                                RenderView()
+                                                                            End Sub)
+    End Sub
+
+    ''' <summary>Selects the location, or sends the move group there when it is another one.</summary>
+    Private Sub ClickLocation(l As LocationManager.Location)
+        If MoveGroup.Count > 0 AndAlso l IsNot GameState.Locations.SelectedLocation Then SendMoveGroup(l)
+        SetSelectedLocation(l)
+        RenderView()
+    End Sub
+
+    ''' <summary>Picks a survivor for the move group, or drops them from it; a survivor already on the way stays home.</summary>
+    Private Sub ToggleMover(s As SurvivorManager.Survivor)
+        If s.DestinationLocation IsNot Nothing Then
+            s.CancelMoveToLocation()
+        ElseIf MoveGroup.Contains(s) Then
+            MoveGroup.Remove(s)
+        Else
+            MoveGroup.Add(s)
+        End If
+        RenderView()
+    End Sub
+
+    ''' <summary>
+    ''' Sends the move group to the destination during the next turn with the raid action; the
+    ''' action's loadout of ammunition goes with them from their location's supplies.
+    ''' </summary>
+    Public Sub SendMoveGroup(destination As LocationManager.Location)
+        For Each s In MoveGroup
+            Dim origin As LocationManager.Location = s.Location
+            origin.RaidActions(destination) = MoveAction
+            If ItemManager.EquipmentLoadouts.ContainsKey(MoveAction) AndAlso Not origin.MoveItemPools.ContainsKey(destination) Then
+                Dim names = ItemManager.EquipmentLoadouts(MoveAction).Select(Function(i) i.Name).ToList
+                Dim pool As New ItemManager.ItemCollection
+                pool.DumbAddRange(origin.GetAllItems.Where(Function(i) names.Contains(i.Name)).ToList)
+                origin.MoveItemPools(destination) = pool
+            End If
+            LocationManager.SetNewLocationForCurrentMoveGroup(origin)
+            s.MoveSurvivorToLocationDuringNextTurn(destination)
+        Next
+        MoveGroup.Clear()
+    End Sub
+#End Region
+
+#Region "Dilemma and new survivor"
+    ''' <summary>The current dilemma's text and photo, and a button for each of its choices.</summary>
+    Private Sub DrawDilemma(g As Graphics)
+        Dim d As EventsManager.Dilemma = EventsManager.CurrentDilemma
+        If d Is Nothing Then Exit Sub
+        DrawPhoto(g, d.PhotoTexture, New Point(600, 60))
+        g.DrawString(d.LongDescription, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 520, 420))
+        Dim y As Integer = 500
+        For Each c In d.ChildDilemmas.ToList
+            Dim choice As EventsManager.Dilemma = c
+            AddViewButton("- " & c.ShortDescription, New Point(60, y), Sub() ChooseDilemmaOption(choice))
+            y += 34
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs the choice, writes what it tells in the diary at the dilemma's location and closes
+    ''' the dilemma; the next one waiting comes up, or the diary, where the simulation resumes.
+    ''' </summary>
+    Public Sub ChooseDilemmaOption(choice As EventsManager.Dilemma)
+        Dim d As EventsManager.Dilemma = EventsManager.CurrentDilemma
+        choice.Location = d.Location
+        choice.Variables = d.Variables
+        Dim text As String = choice.Run()
+        If Not String.IsNullOrEmpty(text) Then DiaryManager.AddEntry(New DiaryManager.StaticDiaryEntry(text, d.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.High))
+        GameState.Dilemmas.ActiveDilemmas.Remove(d)
+        EventsManager.CurrentDilemma = GameState.Dilemmas.ActiveDilemmas.FirstOrDefault
+        If EventsManager.CurrentDilemma IsNot Nothing Then
+            RenderView()
+        Else
+            InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary)
+        End If
+    End Sub
+
+    ''' <summary>The new survivor's photo and story, with accept and reject.</summary>
+    Private Sub DrawNewSurvivor(g As Graphics)
+        Dim s As SurvivorManager.Survivor = NewSurvivorView.Survivor
+        If s Is Nothing Then Exit Sub
+        DrawPhoto(g, s.RenderedSurvivorPortrait, New Point(600, 60))
+        g.DrawString(s.Name & vbLf & vbLf & SurvivorManager.GetNewSurvivorBiography(s), InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 520, 420))
+        AddViewButton("Accept", New Point(60, 520), Sub() NewSurvivorView.Decide(True))
+        AddViewButton("Reject", New Point(260, 520), Sub() NewSurvivorView.Decide(False))
+    End Sub
+
+    Partial Public Class NewSurvivorViewControl
+        ''' <summary>
+        ''' The player's answer: the survivor joins with what they carry, or is turned away; the
+        ''' diary comes back and the simulation resumes.
+        ''' </summary>
+        Public Sub Decide(accept As Boolean)
+            If accept Then
+                Dim hasClue As Boolean = False
+                Dim items As ItemManager.ItemCollection = SurvivorManager.GetNewSurvivorItems(Survivor, hasClue)
+                SurvivorManager.ProcessNewSurvivorAccepted(Survivor, items, hasClue)
+            Else
+                SurvivorManager.ProcessNewSurvivorRejected(Survivor)
+            End If
+            Survivor = Nothing
+            If InterfaceManager.GameWindow IsNot Nothing Then InterfaceManager.GameWindow.ToggleSurvivorViewMode()
+        End Sub
+    End Class
+#End Region
+
+#Region "Relationships, supplies and victory items"
+    ''' <summary>
+    ''' The survivors around a circle, each pair joined by a line coloured from red (hate) to
+    ''' green (love) by their relationship's score out of 10.
+    ''' </summary>
+    Private Sub DrawRelationships(g As Graphics)
+        Dim all As List(Of SurvivorManager.Survivor) = GameState.Survivors.LivingSurvivors.ToList
+        Dim at = Function(i As Integer) New Point(CInt(440 + 280 * Math.Cos(2 * Math.PI * i / all.Count)), CInt(360 + 280 * Math.Sin(2 * Math.PI * i / all.Count)))
+        For i = 0 To all.Count - 1
+            For j = i + 1 To all.Count - 1
+                Dim r As SurvivorManager.Relationship = SurvivorManager.Relationships(all(i), all(j))
+                If r Is Nothing Then Continue For
+                Using p As New Pen(InterfaceManager.ColourFromPercentage(CInt(r.Score), 10), 3)
+                    g.DrawLine(p, at(i), at(j))
+                End Using
+            Next
+        Next
+        For i = 0 To all.Count - 1
+            g.DrawString(all(i).Name, InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), at(i))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The supplies of the selected location: a click marks an item for junk (or unmarks it),
+    ''' and each survivor there can be equipped with the best weapon at hand.
+    ''' </summary>
+    Private Sub DrawSupplies(g As Graphics)
+        Dim l As LocationManager.Location = GameState.Locations.SelectedLocation
+        If l Is Nothing Then Exit Sub
+        g.DrawString(l.Name & ": supplies (click to junk)", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 40, 30)
+        Dim y As Integer = 70
+        For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(28)
+            Dim item As ItemManager.Item = i
+            AddViewButton(If(i.MarkForJunk, "[junk] ", "") & i.Name & " x" & i.Quantity, New Point(40, y), Sub()
+                                                                                                                  item.MarkForJunk = Not item.MarkForJunk
+                                                                                                                  RenderView()
+                                                                                                              End Sub)
+            y += 23
+        Next
+        y = 70
+        For Each s In l.Survivors.ToList
+            Dim survivor As SurvivorManager.Survivor = s
+            AddViewButton(s.Name & ": " & String.Join(", ", s.Items.Select(Function(i) i.Name)) & "  [equip]", New Point(520, y), Sub()
+                                                                                                                                    EquipSurvivor(survivor)
+                                                                                                                                    RenderView()
+                                                                                                                                End Sub)
+            y += 30
+        Next
+    End Sub
+
+    ''' <summary>The survivor takes the best weapon among their location's supplies, which carry it no more.</summary>
+    Public Shared Sub EquipSurvivor(s As SurvivorManager.Survivor)
+        Dim l As LocationManager.Location = s.Location
+        If Not New ItemManager.Equipper(l.GetAllItems, ItemManager.Item.GameItemTypes.Weapon, "AccuracyNear").Equip(s) Then Exit Sub
+        For Each i In s.Items.ToList
+            If l.GetAllItems.Contains(i) Then l.RemoveItem(i)
+        Next
+    End Sub
+
+    ''' <summary>The victory items found so far, each with its text.</summary>
+    Private Sub DrawVictoryItems(g As Graphics)
+        Dim x As Integer = 40
+        For Each r In RescueItemManager.DiscoveredRescueItems
+            DrawPhoto(g, r.Texture, New Point(x, 60))
+            g.DrawString(r.Name & vbLf & r.Text, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(x, 420, 300, 280))
+            x += 320
+        Next
+    End Sub
+#End Region
+
+End Class
