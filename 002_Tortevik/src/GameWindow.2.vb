@@ -9,12 +9,16 @@ Partial Public Class GameWindow
     Public MoveAction As LocationManager.RaidActions = LocationManager.RaidActions.Investigate
     ''' <summary>The widgets of the view on show; they go when the view changes.</summary>
     Private ViewWidgets As New List(Of Widget)
+    ''' <summary>The strip along the bottom of the town map with the selected location and the view's buttons.</summary>
+    Private Shared ReadOnly Strip As New Rectangle(0, 698, 1024, 70)
     Private Shared ReadOnly Paper As Color = Color.FromArgb(226, 214, 184), Ink As Color = Color.FromArgb(40, 36, 70)
 
-    ''' <summary>Makes the diary's way to the town map and follows the view's changes.</summary>
+    ''' <summary>Makes the diary's ways to the town map and the victory items, and follows the view's changes.</summary>
     Private Sub InitialiseViews()
-        Dim map As New Widget("Map", pn_Game, New Point(16, 728)) With {.Size = New Size(120, 30), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
+        Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
         AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
+        Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink}
+        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
         AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
     End Sub
 
@@ -24,8 +28,9 @@ Partial Public Class GameWindow
             WidgetManager.Widgets.RemoveAll(Function(w) ViewWidgets.Contains(w))
         End SyncLock
         ViewWidgets.Clear()
-        Dim map As Widget = WidgetManager.GetWidget("Map")
-        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary Then map.Show() Else map.Hide()
+        Dim inDiary As Boolean = InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary
+        WidgetManager.GetWidget("Map").Visible = inDiary
+        WidgetManager.GetWidget("VictoryItems").Visible = inDiary And GameManager.CurrentGameMode <> GameManager.GameModes.Survive
         Dim g As Graphics = DX9Renderer.CreateDrawableDX9Graphic(FrameArea.Size)
         g.Clear(Paper)
         Select Case InterfaceManager.GameViewState
@@ -39,12 +44,16 @@ Partial Public Class GameWindow
                 DX9Renderer.FinaliseDrawableDX9Graphic(g).Dispose()
                 Exit Sub
         End Select
-        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Dilemma And InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.NewSurvivor Then AddViewButton("Diary", New Point(16, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
-        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.TownMap Then
-            AddViewButton("Relationships", New Point(140, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Relationship))
-            AddViewButton("Supplies", New Point(300, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Equip))
-            AddViewButton("Victory items", New Point(420, 728), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems))
-        End If
+        Select Case InterfaceManager.GameViewState
+            Case InterfaceManager.GameViewStates.TownMap
+                AddViewButton("Diary", New Point(16, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
+                AddViewButton("Relationships", New Point(140, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Relationship))
+                AddViewButton("Supplies", New Point(300, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Equip))
+            Case InterfaceManager.GameViewStates.Relationship, InterfaceManager.GameViewStates.Equip
+                AddViewButton("Town map", New Point(16, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap))
+            Case InterfaceManager.GameViewStates.VictoryItems
+                AddViewButton("Diary", New Point(16, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
+        End Select
         GameView = DX9Renderer.FinaliseDrawableDX9Graphic(g)
         ForceRedraw()
     End Sub
@@ -84,11 +93,12 @@ Partial Public Class GameWindow
                 g.DrawRectangle(pen, b.BoundingBox)
                 If b.Location Is Nothing Then Continue For
                 If b.Location Is GameState.Locations.SelectedLocation Then g.FillRectangle(Brushes.Wheat, b.BoundingBox)
+                Dim centre As New Point(b.BoundingBox.X + b.BoundingBox.Width \ 2 - 8, b.BoundingBox.Y + b.BoundingBox.Height \ 2 - 6)
                 For Each symbol As MapManager.MapSymbolNames In [Enum].GetValues(GetType(MapManager.MapSymbolNames))
-                    If b.HasMapSymbol(symbol) Then g.DrawString(If(symbol = MapManager.MapSymbolNames.Cross, "X", If(symbol = MapManager.MapSymbolNames.QuestionMark, "?", "O")), InterfaceManager.HandwritingFont, red, b.BoundingBox.Location)
+                    If b.HasMapSymbol(symbol) Then g.DrawString(If(symbol = MapManager.MapSymbolNames.Cross, "X", If(symbol = MapManager.MapSymbolNames.QuestionMark, "?", "O")), InterfaceManager.HandwritingFontBold, red, centre)
                 Next
                 Dim l As LocationManager.Location = b.Location
-                AddViewButton(l.Name, b.BoundingBox.Location, Sub() ClickLocation(l), b.BoundingBox.Width).Size = b.BoundingBox.Size
+                AddViewButton(If(b.BoundingBox.Bottom > Strip.Top, "", l.Name), b.BoundingBox.Location, Sub() ClickLocation(l), b.BoundingBox.Width).Size = b.BoundingBox.Size
                 If l.Survivors.Count > 0 Then g.FillEllipse(Brushes.SteelBlue, b.EntryPoint.X - 5, b.EntryPoint.Y - 5, 10, 10)
             Next
             For Each tb As MapManager.TownBit In map.GridInformation
@@ -98,21 +108,20 @@ Partial Public Class GameWindow
                 If s.DestinationLocation IsNot Nothing AndAlso s.Location IsNot Nothing AndAlso s.Location.Building IsNot Nothing Then g.DrawLine(Pens.SteelBlue, s.Location.Building.EntryPoint, s.DestinationLocation.Building.EntryPoint)
             Next
         End Using
+        g.FillRectangle(New SolidBrush(Color.FromArgb(230, Paper)), Strip)
         Dim selected As LocationManager.Location = GameState.Locations.SelectedLocation
         If selected Is Nothing Then Exit Sub
-        g.FillRectangle(New SolidBrush(Color.FromArgb(220, Paper)), 0, 560, 620, 160)
-        g.DrawString(selected.Name, InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 16, 566)
-        Dim top As Integer = 596
+        g.DrawString(selected.Name & ":", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 16, Strip.Top + 6)
+        Dim left As Integer = 24 + CInt(g.MeasureString(selected.Name & ":", InterfaceManager.HandwritingFontBold).Width)
         For Each s In selected.Survivors.ToList
             Dim survivor As SurvivorManager.Survivor = s
-            Dim mark As String = If(MoveGroup.Contains(s), "[x] ", "[ ] ") & s.Name & If(s.DestinationLocation IsNot Nothing, " (going to " & s.DestinationLocation.Name & ")", "")
-            AddViewButton(mark, New Point(16, top), Sub() ToggleMover(survivor))
-            top += 24
+            Dim mark As String = If(MoveGroup.Contains(s), "[x] ", "[ ] ") & s.Name & If(s.DestinationLocation IsNot Nothing, " (to " & s.DestinationLocation.Name & ")", "")
+            left += AddViewButton(mark, New Point(left, Strip.Top + 4), Sub() ToggleMover(survivor)).Size.Width + 8
         Next
-        AddViewButton("Raid: " & MoveAction.ToString, New Point(420, 596), Sub()
-                                                                                MoveAction = CType((MoveAction + 1) Mod [Enum].GetValues(GetType(LocationManager.RaidActions)).Length, LocationManager.RaidActions)
-                                                                                RenderView()
-                                                                            End Sub)
+        AddViewButton("Raid: " & MoveAction.ToString, New Point(left + 16, Strip.Top + 4), Sub()
+                                                                                          MoveAction = CType((MoveAction + 1) Mod [Enum].GetValues(GetType(LocationManager.RaidActions)).Length, LocationManager.RaidActions)
+                                                                                          RenderView()
+                                                                                      End Sub)
     End Sub
 
     ''' <summary>Selects the location, or sends the move group there when it is another one.</summary>
