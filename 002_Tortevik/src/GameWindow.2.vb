@@ -228,13 +228,19 @@ Partial Public Class GameWindow
 #End Region
 
 #Region "Relationships, supplies and victory items"
+    ''' <summary>The survivor the relationships view makes up rumours about, and the rumours offered.</summary>
+    Private RumourSurvivor As SurvivorManager.Survivor
+    Private OfferedRumours As New List(Of SurvivorManager.Rumour)
+
     ''' <summary>
     ''' The survivors around a circle, each pair joined by a line coloured from red (hate) to
-    ''' green (love) by their relationship's score out of 10.
+    ''' green (love) by their relationship's score out of 10. A click on a survivor offers the
+    ''' rumours that can be spread about them, one a day: a click on an option in green changes
+    ''' it, and the rumour spread is applied in the next turn.
     ''' </summary>
     Private Sub DrawRelationships(g As Graphics)
         Dim all As List(Of SurvivorManager.Survivor) = GameState.Survivors.LivingSurvivors.ToList
-        Dim at = Function(i As Integer) New Point(CInt(440 + 280 * Math.Cos(2 * Math.PI * i / all.Count)), CInt(360 + 280 * Math.Sin(2 * Math.PI * i / all.Count)))
+        Dim at = Function(i As Integer) New Point(CInt(480 + 200 * Math.Cos(2 * Math.PI * i / all.Count)), CInt(250 + 200 * Math.Sin(2 * Math.PI * i / all.Count)))
         For i = 0 To all.Count - 1
             For j = i + 1 To all.Count - 1
                 Dim r As SurvivorManager.Relationship = SurvivorManager.Relationships(all(i), all(j))
@@ -245,8 +251,52 @@ Partial Public Class GameWindow
             Next
         Next
         For i = 0 To all.Count - 1
-            g.DrawString(all(i).Name, InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), at(i))
+            Dim s As SurvivorManager.Survivor = all(i)
+            AddViewButton(If(s Is RumourSurvivor, "> ", "") & s.Name, at(i), Sub() OfferRumours(s))
         Next
+        If EventsManager.WasRumourSharedToday Then OfferedRumours.Clear()
+        Dim y As Integer = 480
+        For Each r In OfferedRumours.Take(4)
+            Dim rumour As SurvivorManager.Rumour = r
+            Dim highlights As List(Of Widget.Highlight) = Nothing
+            Dim w = AddViewButton(SurvivorManager.Rumour.ParseRumourString(r.Text, r.Choices, r, highlights), New Point(40, y), Sub() Return, 860)
+            w.Size = New Size(860, 52)
+            For Each h In highlights
+                h.Callback = AddressOf ChangeRumourOption
+            Next
+            w.Highlights = highlights
+            AddViewButton("Spread", New Point(910, y), Sub() SpreadRumour(rumour))
+            y += 56
+        Next
+    End Sub
+
+    Private Sub OfferRumours(s As SurvivorManager.Survivor)
+        RumourSurvivor = s
+        OfferedRumours.Clear()
+        For Each kv In EventsManager.RumourDatabase
+            If Not SurvivorManager.IsValidRumour(kv.Key) OrElse Not kv.Value.ConditionsMet(s) Then Continue For
+            Dim r As New SurvivorManager.Rumour With {.RumourType = kv.Key, .Text = kv.Value.GetDescription(s), .Processor = kv.Value}
+            For Each o In SurvivorManager.Rumour.GetRumourOptions(r.Text)
+                r.Choices(o.Key) = o.Value(0)
+            Next
+            OfferedRumours.Add(r)
+        Next
+        RenderView()
+    End Sub
+
+    ''' <summary>The option clicked becomes the next of its choices.</summary>
+    Private Sub ChangeRumourOption(h As Widget.Highlight)
+        Dim p As SurvivorManager.Rumour.OptionPacket = h.Tag
+        Dim options As List(Of String) = SurvivorManager.Rumour.GetRumourOptions(p.SourceRumour.Text)(p.Identifier)
+        p.SourceRumour.Choices(p.Identifier) = options((options.IndexOf(p.SourceRumour.Choices(p.Identifier)) + 1) Mod options.Count)
+        RenderView()
+    End Sub
+
+    ''' <summary>The survivor carries the rumour; the next turn applies it (EventsManager).</summary>
+    Public Sub SpreadRumour(r As SurvivorManager.Rumour)
+        RumourSurvivor.Rumours(r.RumourType) = r
+        OfferedRumours.Clear()
+        RenderView()
     End Sub
 
     ''' <summary>
