@@ -29,6 +29,59 @@ Public Class ViewsTests
     End Function
 
     <Fact>
+    Public Sub AGroupSentToALocationWithZombiesArrivesAndTheBattleIsWrittenInTheDiary()
+        ' The scripts write the battle; their arrival, which needs all their tasks, stands aside
+        ' for one that leads the group in by the front door.
+        Dim scripts As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Scripts.dll")).GetType("CoreFunctions")
+        EventsManager.ExternalDelegates.SetBattleResultProcessor([Delegate].CreateDelegate(GetType(EventsManager.ExternalDelegates.BattleResultProcessorDelegate), scripts.GetMethod("ProcessBattleResultsForLocation")))
+        EventsManager.ExternalDelegates.SetPreBattleSetupProcessor([Delegate].CreateDelegate(GetType(EventsManager.ExternalDelegates.PreBattleSetupForLocationDelegate), scripts.GetMethod("PreBattleSetupForLocation")))
+        Dim raid As LocationManager.RaidActions = -1
+        EventsManager.ExternalDelegates.SetArrivingSurvivorsProcessor(Function(arriving, origin, destination, action, pool, cell, returning, original)
+                                                                          raid = action
+                                                                          Return destination.Entrances(0).LeadsToRoom
+                                                                      End Function)
+        ' As MapManagerTests: a town whose spare building rolls a large house throws, and another is made.
+        Do
+            Try
+                MapManager.GameMap = MapManager.GenerateTownMap()
+            Catch ex As KeyNotFoundException
+            End Try
+        Loop While MapManager.GameMap.MajorEntries.Count <= 5
+        Dim dest = LocationManager.Locations.First(Function(l) l.Building IsNot Nothing AndAlso l IsNot LocationManager.Safehouse)
+        Dim hall As New LocationManager.Location.Room
+        dest.Rooms.Add(hall)
+        dest.Entrances.Add(New LocationManager.Location.Entrance With {.LeadsToRoom = hall})
+        dest.DiscoveryState = LocationManager.DiscoveryStates.Investigated
+        hall.Zombies.Add(New ZombieManager.Zombie(True) With {.AccuracyPenalty = 1})
+        Dim s As New SurvivorManager.Survivor With {.Name = "Ann", .Occupation = New SurvivorManager.Occupation}
+        LocationManager.Safehouse.Survivors.Add(s)
+        s.RefreshLocationCache()
+
+        With InterfaceManager.GameWindow
+            .MoveGroup.Add(s)
+            .MoveAction = LocationManager.RaidActions.Assault
+            .SendMoveGroup(dest)
+        End With
+        For i = 1 To 200
+            If dest.Survivors.Contains(s) Then Exit For
+            SurvivorManager.MoveSurvivors()
+        Next
+        ' The turn's end lets the location fight again.
+        dest.DisableCombatAtLocationForTurn = False
+        BattleManager.Reset()
+        For i = 1 To 10
+            BattleManager.DoBattleSimulationTickForLocation(dest)
+        Next
+        DiaryManager.CreateNewDay()
+        BattleManager.CreateBattleDiaryEntries()
+        DiaryManager.DoDiaryUpdate()
+
+        Assert.Equal(LocationManager.RaidActions.Assault, raid)
+        Assert.Contains(s, hall.Survivors)
+        Assert.Contains(DiaryManager.DiaryEntries.OfType(Of DiaryManager.StaticDiaryEntry), Function(e) e.LocationName = dest.Name AndAlso e.StaticText.Length > 0)
+    End Sub
+
+    <Fact>
     Public Sub ADilemmasChoiceRunsItsScriptWritesTheDiaryAndGivesTheDiaryBack()
         Dim ran As Boolean
         Dim choice As New EventsManager.Dilemma("Help", "Tests", Function(ByRef d As EventsManager.Dilemma) "Help them",
