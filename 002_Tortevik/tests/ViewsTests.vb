@@ -3,6 +3,7 @@
 ''' diary read back from the main menu.
 ''' </summary>
 Public Class ViewsTests
+    Implements IDisposable
     Private ReadOnly Home As New LocationManager.Location With {.Name = "Police station"}
 
     Public Sub New()
@@ -19,6 +20,11 @@ Public Class ViewsTests
         End If
         Home.Rooms.Add(New LocationManager.Location.Room)
         LocationManager.Locations = New List(Of LocationManager.Location) From {Home}
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SurvivorManager.SurvivorMoveGroups.Clear()
+        LocationManager.Locations = New List(Of LocationManager.Location)
     End Sub
 
     Private Function SurvivorAtHome(name As String) As SurvivorManager.Survivor
@@ -40,14 +46,15 @@ Public Class ViewsTests
                                                                           raid = action
                                                                           Return destination.Entrances(0).LeadsToRoom
                                                                       End Function)
-        ' As MapManagerTests: a town whose spare building rolls a large house throws, and another is made.
+        ' As MapManagerTests: a town whose spare building rolls a large house throws, and another is
+        ' made; the locations of the towns given up stay in the list, so the destination is one of the map's.
         Do
             Try
                 MapManager.GameMap = MapManager.GenerateTownMap()
             Catch ex As KeyNotFoundException
             End Try
         Loop While MapManager.GameMap.MajorEntries.Count <= 5
-        Dim dest = LocationManager.Locations.First(Function(l) l.Building IsNot Nothing AndAlso l IsNot LocationManager.Safehouse)
+        Dim dest = MapManager.GameMap.Buildings.First(Function(b) b.Location IsNot Nothing AndAlso b.Location IsNot LocationManager.Safehouse).Location
         Dim hall As New LocationManager.Location.Room
         dest.Rooms.Add(hall)
         dest.Entrances.Add(New LocationManager.Location.Entrance With {.LeadsToRoom = hall})
