@@ -18,7 +18,7 @@ Partial Public Class GameWindow
         Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
         AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
         Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink}
-        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
+        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
         AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
     End Sub
 
@@ -58,9 +58,9 @@ Partial Public Class GameWindow
         ForceRedraw()
     End Sub
 
-    Private Function AddViewButton(text As String, location As Point, onClick As Action, Optional width As Integer = 0) As Widget
+    Private Function AddViewButton(text As String, location As Point, onClick As Action) As Widget
         Dim w As New Widget("View_" & text, pn_Game, location) With {.Font = InterfaceManager.HandwritingFont, .Text = text, .TextColour = Ink}
-        w.Size = New Size(If(width > 0, width, TextRenderer.MeasureText(text, w.Font).Width + 8), w.Font.Height + 6)
+        w.Size = New Size(TextRenderer.MeasureText(text, w.Font).Width + 8, w.Font.Height + 6)
         w.EnableGlowOnHover()
         AddHandler w.Click, Sub() onClick()
         ViewWidgets.Add(w)
@@ -98,7 +98,10 @@ Partial Public Class GameWindow
                     If b.HasMapSymbol(symbol) Then g.DrawString(If(symbol = MapManager.MapSymbolNames.Cross, "X", If(symbol = MapManager.MapSymbolNames.QuestionMark, "?", "O")), InterfaceManager.HandwritingFontBold, red, centre)
                 Next
                 Dim l As LocationManager.Location = b.Location
-                AddViewButton(If(b.BoundingBox.Bottom > Strip.Top, "", l.Name), b.BoundingBox.Location, Sub() ClickLocation(l), b.BoundingBox.Width).Size = b.BoundingBox.Size
+                With AddViewButton(If(b.BoundingBox.Bottom > Strip.Top OrElse TextRenderer.MeasureText(l.Name, InterfaceManager.HandwritingFontSmall).Width > b.BoundingBox.Width, "", l.Name), b.BoundingBox.Location, Sub() ClickLocation(l))
+                    .Font = InterfaceManager.HandwritingFontSmall
+                    .Size = b.BoundingBox.Size
+                End With
                 If l.Survivors.Count > 0 Then g.FillEllipse(Brushes.SteelBlue, b.EntryPoint.X - 5, b.EntryPoint.Y - 5, 10, 10)
             Next
             For Each tb As MapManager.TownBit In map.GridInformation
@@ -118,7 +121,7 @@ Partial Public Class GameWindow
             Dim mark As String = If(MoveGroup.Contains(s), "[x] ", "[ ] ") & s.Name & If(s.DestinationLocation IsNot Nothing, " (to " & s.DestinationLocation.Name & ")", "")
             left += AddViewButton(mark, New Point(left, Strip.Top + 4), Sub() ToggleMover(survivor)).Size.Width + 8
         Next
-        AddViewButton("Raid: " & MoveAction.ToString, New Point(left + 16, Strip.Top + 4), Sub()
+        AddViewButton("Raid: " & MoveAction.ToString, New Point(440, 736), Sub()
                                                                                           MoveAction = CType((MoveAction + 1) Mod [Enum].GetValues(GetType(LocationManager.RaidActions)).Length, LocationManager.RaidActions)
                                                                                           RenderView()
                                                                                       End Sub)
@@ -240,7 +243,7 @@ Partial Public Class GameWindow
     ''' </summary>
     Private Sub DrawRelationships(g As Graphics)
         Dim all As List(Of SurvivorManager.Survivor) = GameState.Survivors.LivingSurvivors.ToList
-        Dim at = Function(i As Integer) New Point(CInt(480 + 200 * Math.Cos(2 * Math.PI * i / all.Count)), CInt(250 + 200 * Math.Sin(2 * Math.PI * i / all.Count)))
+        Dim at = Function(i As Integer) New Point(CInt(400 + 200 * Math.Cos(2 * Math.PI * i / all.Count)), CInt(250 + 200 * Math.Sin(2 * Math.PI * i / all.Count)))
         For i = 0 To all.Count - 1
             For j = i + 1 To all.Count - 1
                 Dim r As SurvivorManager.Relationship = SurvivorManager.Relationships(all(i), all(j))
@@ -259,13 +262,13 @@ Partial Public Class GameWindow
         For Each r In OfferedRumours.Take(4)
             Dim rumour As SurvivorManager.Rumour = r
             Dim highlights As List(Of Widget.Highlight) = Nothing
-            Dim w = AddViewButton(SurvivorManager.Rumour.ParseRumourString(r.Text, r.Choices, r, highlights), New Point(40, y), Sub() Return, 860)
-            w.Size = New Size(860, 52)
+            Dim w = AddViewButton(SurvivorManager.Rumour.ParseRumourString(r.Text, r.Choices, r, highlights), New Point(40, y), Sub() Return)
+            w.Size = New Size(700, 52)
             For Each h In highlights
                 h.Callback = AddressOf ChangeRumourOption
             Next
             w.Highlights = highlights
-            AddViewButton("Spread", New Point(910, y), Sub() SpreadRumour(rumour))
+            AddViewButton("Spread", New Point(760, y), Sub() SpreadRumour(rumour))
             y += 56
         Next
     End Sub
@@ -310,7 +313,7 @@ Partial Public Class GameWindow
         Dim y As Integer = 70
         For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(28)
             Dim item As ItemManager.Item = i
-            AddViewButton(If(i.MarkForJunk, "[junk] ", "") & i.Name & " x" & i.Quantity, New Point(40, y), Sub()
+            AddViewButton(If(i.MarkForJunk, "[junk] ", "") & i.Name & If(i.Quantity > 1, " x" & i.Quantity, ""), New Point(40, y), Sub()
                                                                                                                   item.MarkForJunk = Not item.MarkForJunk
                                                                                                                   RenderView()
                                                                                                               End Sub)
