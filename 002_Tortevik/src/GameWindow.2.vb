@@ -15,10 +15,11 @@ Partial Public Class GameWindow
 
     ''' <summary>Makes the diary's ways to the town map and the victory items, and follows the view's changes.</summary>
     Private Sub InitialiseViews()
-        Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
-        AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
-        Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink}
-        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning And Not InterfaceManager.DiaryReadingMode Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
+        ' A diary opened to read has neither.
+        Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink, .Visible = Not InterfaceManager.DiaryReadingMode}
+        AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
+        Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink, .Visible = map.Visible And GameManager.CurrentGameMode <> GameManager.GameModes.Survive}
+        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
         AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
     End Sub
 
@@ -172,8 +173,8 @@ Partial Public Class GameWindow
     Private Sub DrawDilemma(g As Graphics)
         Dim d As EventsManager.Dilemma = EventsManager.CurrentDilemma
         If d Is Nothing Then Exit Sub
-        DrawPhoto(g, d.PhotoTexture, New Point(600, 60))
-        g.DrawString(d.LongDescription, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 520, 420))
+        DrawPhoto(g, d.PhotoTexture, New Point(560, 60))
+        g.DrawString(d.LongDescription, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 480, 420))
         Dim y As Integer = 500
         For Each c In d.ChildDilemmas.ToList
             Dim choice As EventsManager.Dilemma = c
@@ -205,8 +206,8 @@ Partial Public Class GameWindow
     Private Sub DrawNewSurvivor(g As Graphics)
         Dim s As SurvivorManager.Survivor = NewSurvivorView.Survivor
         If s Is Nothing Then Exit Sub
-        DrawPhoto(g, s.RenderedSurvivorPortrait, New Point(600, 60))
-        g.DrawString(s.Name & vbLf & vbLf & SurvivorManager.GetNewSurvivorBiography(s), InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 520, 420))
+        DrawPhoto(g, s.RenderedSurvivorPortrait, New Point(560, 60))
+        g.DrawString(s.Name & vbLf & vbLf & SurvivorManager.GetNewSurvivorBiography(s), InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 480, 420))
         AddViewButton("Accept", New Point(60, 520), Sub() NewSurvivorView.Decide(True))
         AddViewButton("Reject", New Point(260, 520), Sub() NewSurvivorView.Decide(False))
     End Sub
