@@ -340,8 +340,9 @@ Partial Public Class GameWindow
         Next
     End Sub
 
-    ''' <summary>The victory items found so far, each with its text.</summary>
+    ''' <summary>The victory items found so far, each with its text, over the whole page: the photos come back with the diary.</summary>
     Private Sub DrawVictoryItems(g As Graphics)
+        HideSurvivorPhotos()
         Dim x As Integer = 40
         For Each r In RescueItemManager.DiscoveredRescueItems
             DrawPhoto(g, r.Texture, New Point(x, 60))
