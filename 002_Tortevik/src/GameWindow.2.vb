@@ -9,6 +9,11 @@ Partial Public Class GameWindow
     Public MoveAction As LocationManager.RaidActions = LocationManager.RaidActions.Investigate
     ''' <summary>The widgets of the view on show; they go when the view changes.</summary>
     Private ViewWidgets As New List(Of Widget)
+    ''' <summary>
+    ''' The last image drawn of each view. Drawing the view again frees it unless it is on show,
+    ''' as the town map's is when InterfaceManager puts it back.
+    ''' </summary>
+    Private ViewImages As New Dictionary(Of InterfaceManager.GameViewStates, DX9Renderer.TexturePlus)
     ''' <summary>The strip along the bottom of the town map with the selected location and the view's buttons.</summary>
     Private Shared ReadOnly Strip As New Rectangle(0, 698, 1024, 70)
     Private Shared ReadOnly Paper As Color = Color.FromArgb(226, 214, 184), Ink As Color = Color.FromArgb(40, 36, 70)
@@ -55,7 +60,10 @@ Partial Public Class GameWindow
             Case InterfaceManager.GameViewStates.VictoryItems
                 AddViewButton("Diary", New Point(16, 736), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
         End Select
+        Dim old As DX9Renderer.TexturePlus = Nothing
+        If ViewImages.TryGetValue(InterfaceManager.GameViewState, old) AndAlso old IsNot GameView Then old.Dispose()
         GameView = DX9Renderer.FinaliseDrawableDX9Graphic(g)
+        ViewImages(InterfaceManager.GameViewState) = GameView
         ForceRedraw()
     End Sub
 
