@@ -281,7 +281,7 @@ Public Class GameWindow
         End If
     End Sub
 
-    ''' <summary>The relationships view draws its lines between the photos here.</summary>
+    ''' <summary>The relationships view draws its lines between the survivors again here.</summary>
     Public Sub CreateSurvivorRelationshipTexture()
         RenderView()
     End Sub
