@@ -65,6 +65,7 @@ Public Class GameWindow
         Next
         Watch = New Widget("Watch", pn_Game, New Point(904, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
         Watch.EnableGlowOnHover()
+        InitialiseViews()
         AddHandler InterfaceManager.Animator.CompletedAnimations, AddressOf AnimationsReported
     End Sub
 
@@ -280,16 +281,21 @@ Public Class GameWindow
         End If
     End Sub
 
-    ''' <summary>The relationships view draws its lines between the photos here.</summary>
+    ''' <summary>The relationships view draws its lines between the survivors again here.</summary>
     Public Sub CreateSurvivorRelationshipTexture()
+        RenderView()
     End Sub
 
     ''' <summary>The supplies view forgets where the mouse was over its lists here.</summary>
     Public Sub ResetSupplyViewMousePositions()
+        For Each w In ViewWidgets
+            w.ResetMouseState()
+        Next
     End Sub
 
     ''' <summary>The victory items view hands the diary back here.</summary>
     Public Sub FinaliseShiftFromVictoryItemScreen()
+        ShowSurvivorPhotos()
     End Sub
 #End Region
 
