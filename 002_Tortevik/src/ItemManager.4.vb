@@ -12,7 +12,7 @@ Partial Public Class ItemManager
 
         Public Property ItemRules As New Dictionary(Of LocationManager.LocationTypes, ItemDistributionRule.Rarity)
 
-        Public Property ValidGameModes As List(Of GameManager.GameModes)
+        Public Property ValidGameModes As New List(Of GameManager.GameModes)
 
         Public Property PositiveSortedItem As Boolean
 

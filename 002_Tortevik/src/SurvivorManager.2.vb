@@ -411,7 +411,7 @@ Partial Public Class SurvivorManager
             ptraits.Remove(SexualOrientations.Straight.ToString())
 
             If ptraits.Count > 0 Then
-                s.Prejudices.Add(ptraits.Item(Core.RND.Next(ptraits.Count)))
+                s.Prejudices.Add(ptraits.Item(Core.RND.Next(ptraits.Count - 1)))
             End If
 
         Next
