@@ -153,7 +153,6 @@ Public Class DataManager
         Next
         saver.Save("Relationships", relationships)
         saver.Save("MoveGroups", SurvivorManager.SurvivorMoveGroups)
-        saver.Save("Diary", DiaryManager.DiaryEntries)
         saver.Save("Records", New GameManager.RecordKeeper)
         saver.Save("EventTrackers", EventsManager.ExternalEventTrackers)
         saver.Save("TaskTrackers", EventsManager.ExternalTaskTrackers)
@@ -178,6 +177,7 @@ Public Class DataManager
         Dim document As New Xml.XmlDocument With {.PreserveWhitespace = True}
         document.Load(SavedGamePath)
         SavedGame = New SavedGameFile
+        DiaryManager.Import(DiaryManager.DiaryFilePath)
         Dim game As New ObjectLoader(Of GameManager.StateInformation)(document.DocumentElement)
         For Each image In game.Load(Of Dictionary(Of String, String))("Images")
             SavedGame.Assets.Add(image.Key, TextureFromPNGXML(image.Value))
@@ -185,16 +185,15 @@ Public Class DataManager
         SurvivorManager.Survivors.AddRange(game.Load(Of SurvivorManager.SurvivorCollection)("Survivors"))
         SurvivorManager.SurvivorPool.AddRange(game.Load(Of SurvivorManager.SurvivorCollection)("SurvivorPool"))
         ZombieManager.Zombies.AddRange(game.Load(Of ZombieManager.ZombieCollection)("Zombies"))
+        MapManager.GameMap = game.Load(Of MapManager.TownMap)("Map")
         LocationManager.Locations.AddRange(game.Load(Of List(Of LocationManager.Location))("Locations"))
         If GameManager.SaveGameValueStorage.StartingLocation <> -1 Then GameState.Locations.StartingLocation = LocationManager.Locations(GameManager.SaveGameValueStorage.StartingLocation)
         If GameManager.SaveGameValueStorage.LastLocationSelected <> -1 Then GameState.Locations.SelectedLocation = LocationManager.Locations(GameManager.SaveGameValueStorage.LastLocationSelected)
-        MapManager.GameMap = game.Load(Of MapManager.TownMap)("Map")
         SurvivorManager.DeadSurvivors.AddRange(game.Load(Of List(Of SurvivorManager.DeadSurvivor))("DeadSurvivors"))
         For Each r In game.Load(Of List(Of SurvivorManager.Relationship))("Relationships")
             If r IsNot Nothing Then SurvivorManager.Relationships.Add(r)
         Next
         SurvivorManager.SurvivorMoveGroups.AddRange(game.Load(Of List(Of SurvivorManager.SurvivorGroup))("MoveGroups"))
-        DiaryManager.DiaryEntries.AddRange(game.Load(Of List(Of DiaryManager.DiaryEntry))("Diary"))
         game.Load(Of GameManager.RecordKeeper)("Records")
         CopyEntries(game.Load(Of IDictionary)("EventTrackers"), EventsManager.ExternalEventTrackers)
         CopyEntries(game.Load(Of IDictionary)("TaskTrackers"), EventsManager.ExternalTaskTrackers)

@@ -36,7 +36,7 @@ Partial Public Class GameManager
     ''' <summary>
     ''' Returns a list of game over causes to be displayed in the post-end score screen.
     ''' </summary>
-    Public Shared Property SurvivorCausesOfDeath As List(Of String)
+    Public Shared Property SurvivorCausesOfDeath As New List(Of String)
 
     Public Shared ReadOnly Property Random As CMWC
         Get

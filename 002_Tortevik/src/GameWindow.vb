@@ -63,8 +63,9 @@ Public Class GameWindow
         For Each k As Keys In [Enum].GetValues(GetType(Keys))
             KeysHeld(k) = False
         Next
-        Watch = New Widget("Watch", pn_Game, New Point(904, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
+        Watch = New Widget("Watch", pn_Game, New Point(16, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
         Watch.EnableGlowOnHover()
+        AddHandler Watch.Click, Sub() EndTurn()
         AddHandler InterfaceManager.Animator.CompletedAnimations, AddressOf AnimationsReported
     End Sub
 
@@ -79,6 +80,7 @@ Public Class GameWindow
             If Not SurvivorWidgetGroups.ContainsKey(s) Then CreateWidgetGroupForSurvivor(s)
         Next
         ConsolidateSurvivorPhotoWidgets()
+        StartPlay()
         DoWatchUpdate(True)
     End Sub
 
@@ -100,6 +102,7 @@ Public Class GameWindow
         LastFrame = Environment.TickCount
         DX9Renderer.StartDrawing()
         If GameView IsNot Nothing Then DX9Renderer.DrawToGraphics(GameView, GameView.GetBounds, Point.Empty)
+        DrawView()
         If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary Then InterfaceManager.DrawCandleGlow()
         WidgetManager.QueueWidgets(pn_Game)
         InterfaceManager.DrawShake()
@@ -148,6 +151,7 @@ Public Class GameWindow
     Private Sub GameWindow_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         SetKeyHeld(e, True)
         InterfaceManager.RaiseOnInterfaceKeyDownEvent(KeysHeld)
+        PlayKeyDown(e.KeyCode)
     End Sub
 
     Private Sub GameWindow_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
@@ -183,6 +187,7 @@ Public Class GameWindow
 #Region "Survivors' photos"
     Public Sub CreateWidgetGroupForSurvivor(s As SurvivorManager.Survivor)
         Dim g As New SurvivorWidgetGroup With {.Survivor = s, .PhotoWidget = New Widget("Photo_" & s.Name, pn_Game, Point.Empty, s.RenderedSurvivorPortrait)}
+        AddHandler g.PhotoWidget.Click, Sub() ShowTaskMenu(s)
         SyncLock SurvivorWidgetGroups
             SurvivorWidgetGroups(s) = g
         End SyncLock
@@ -262,13 +267,11 @@ Public Class GameWindow
     ''' <summary>Brings the diary back, at the page of the latest events.</summary>
     Public Sub TurnToEventsPage()
         If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary)
+        DiaryManager.Renderer.ViewingPageIndex = DiaryManager.Renderer.EventsPageIndex
     End Sub
 
     Public Sub PlayTurnPageAnimation(direction As InterfaceManager.PageTurnDirection)
-        With DiaryManager.Renderer
-            .ViewingPageIndex = Math.Max(0, .ViewingPageIndex + If(direction = InterfaceManager.PageTurnDirection.Forwards, 1, -1))
-        End With
-        ForceRedraw()
+        If DiaryManager.Renderer.TurnPage(direction) Then ForceRedraw()
     End Sub
 
     ''' <summary>Switches between the diary and the new survivor's view.</summary>

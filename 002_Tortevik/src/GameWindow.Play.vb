@@ -1,0 +1,122 @@
+''' <summary>
+''' The play in the game window: the diary's open page, the survivors' tasks offered from their
+''' photos, the watch that ends the turn, the system menu and the end page.
+''' </summary>
+Partial Public Class GameWindow
+    ''' <summary>Where the diary's open page lies, over a sheet of paper.</summary>
+    Private Shared ReadOnly PageLocation As New Point(300, 84)
+    Private ViewWidgets As New List(Of Widget)
+
+    ''' <summary>
+    ''' Day one of a new game: the scripts' start routines, the starting items and the first page.
+    ''' </summary>
+    Private Sub StartPlay()
+        RemoveHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
+        AddHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
+        If Not DataManager.LoadingGame AndAlso Not InterfaceManager.DiaryReadingMode Then EventsManager.DoFirstEvents()
+    End Sub
+
+    ''' <summary>The view's own drawing, under the widgets.</summary>
+    Private Sub DrawView()
+        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary Then
+            DX9Renderer.PaintToGraphics(FrameArea, Color.Black, 0.85F)
+            Exit Sub
+        End If
+        DX9Renderer.PaintToGraphics(New Rectangle(PageLocation, DiaryManager.DiaryRenderer.PageSize), Color.FromArgb(236, 226, 200))
+        DiaryManager.Renderer.Draw(PageLocation)
+    End Sub
+
+    Private Sub PlayKeyDown(key As Keys)
+        Select Case key
+            Case Keys.Left, Keys.PageUp
+                InterfaceManager.PlayTurnPageAnimation(InterfaceManager.PageTurnDirection.Backwards)
+            Case Keys.Right, Keys.PageDown
+                InterfaceManager.PlayTurnPageAnimation(InterfaceManager.PageTurnDirection.Forwards)
+            Case Keys.Escape
+                If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.SystemMenu Then
+                    InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary)
+                ElseIf InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary AndAlso Not EventsManager.IsSimulationRunning Then
+                    InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.SystemMenu)
+                End If
+        End Select
+        ForceRedraw()
+    End Sub
+
+    ''' <summary>The watch ends the turn: an hour of the town goes by.</summary>
+    Private Sub EndTurn()
+        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary OrElse GameManager.IsGameOver OrElse InterfaceManager.DiaryReadingMode Then Exit Sub
+        EventsManager.StartSimulation(60)
+    End Sub
+
+#Region "Task view"
+    ''' <summary>
+    ''' The tasks the survivor can take up where they are, best first, each with a dot coloured by
+    ''' the survivor's stars for it; the one chosen is the survivor's task until it is done.
+    ''' </summary>
+    Public Sub ShowTaskMenu(s As SurvivorManager.Survivor)
+        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary OrElse EventsManager.IsSimulationRunning OrElse s.Dead Then Exit Sub
+        InterfaceManager.SharedContextMenuConfigurer.Clear()
+        For Each t In TaskManager.GetOrderedListOfIdleTasksForSurvivor(s)
+            Dim task As TaskManager.Task = t
+            Dim stars As Integer = TaskManager.GetStarCountForTaskForSurvivor(s, task)
+            InterfaceManager.SharedContextMenuConfigurer.AddItem(task.Name & " " & New String("*"c, stars), New TaskView.TaskWidgetData With {.colorData = InterfaceManager.ColourFromPercentage(stars, 5)}, Sub() s.StartPerformingIdleTask(task))
+        Next
+        InterfaceManager.SharedContextMenu.Show(pn_Game, pn_Game.PointToClient(Cursor.Position))
+    End Sub
+#End Region
+
+#Region "System menu and end page"
+    ''' <summary>The system menu's and the end page's widgets come with their view and go with it.</summary>
+    Private Sub ViewChanged(state As InterfaceManager.GameViewStates, previous As InterfaceManager.GameViewStates)
+        For Each w In ViewWidgets
+            SyncLock WidgetManager.Widgets
+                WidgetManager.Widgets.Remove(w)
+            End SyncLock
+        Next
+        ViewWidgets.Clear()
+        Select Case state
+            Case InterfaceManager.GameViewStates.SystemMenu
+                AddViewWidget("Return to the diary", New Point(380, 300), Sub() InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary))
+                AddViewWidget("Save and leave for the main menu", New Point(380, 360), AddressOf LeaveForMainMenu)
+            Case InterfaceManager.GameViewStates.EndGame
+                Dim highlights As New List(Of Widget.Highlight)
+                Dim text As String = If(GameManager.GameVictoryState = GameManager.GameVictoryStates.Won, GameManager.WinGameText, GameManager.LoseGameText) & Environment.NewLine & Environment.NewLine
+                Dim statistics = AddViewWidget(text & GameManager.RecordKeeper.FinalStatisticsToString(highlights), New Point(100, 40), Nothing)
+                statistics.Size = New Size(700, 620)
+                For Each h In highlights
+                    h.Start += text.Length
+                    statistics.Highlights.Add(h)
+                Next
+                AddViewWidget("Leave for the main menu", New Point(100, 680), AddressOf LeaveForMainMenu)
+        End Select
+        ForceRedraw()
+    End Sub
+
+    Private Function AddViewWidget(text As String, location As Point, action As Action) As Widget
+        Dim w As New Widget("View_" & ViewWidgets.Count, pn_Game, location) With {.Size = New Size(400, 40), .Font = InterfaceManager.HandwritingFont, .Text = text, .TextColour = Color.White}
+        If action IsNot Nothing Then
+            w.EnableGlowOnHover()
+            AddHandler w.Click, Sub() action()
+        End If
+        ViewWidgets.Add(w)
+        Return w
+    End Function
+
+    ''' <summary>
+    ''' The game is saved (unless it is over) and put away, and the main menu comes back, offering
+    ''' to continue it.
+    ''' </summary>
+    Public Sub LeaveForMainMenu()
+        If Not GameManager.IsGameOver AndAlso Not InterfaceManager.DiaryReadingMode Then DataManager.SaveGame()
+        Hide()
+        SurvivorWidgetGroups.Clear()
+        ConsolidateSurvivorPhotoWidgets()
+        InterfaceManager.DiaryReadingMode = False
+        InterfaceManager.ResetGameViewState()
+        ViewChanged(InterfaceManager.GameViewStates.Diary, InterfaceManager.GameViewStates.Diary)
+        GameManager.ClearGame()
+        InterfaceManager.MainWindow.ShowMainMenu()
+    End Sub
+#End Region
+
+End Class
