@@ -130,7 +130,7 @@ Partial Public Class SurvivorManager
 
                     ' Picks uniformly from the occupations left after the exclusion, uniqueness
                     ' and age filters.
-                    oKey = validOccuIndexList(Core.RND.Next(validOccuIndexList.Count))
+                    oKey = validOccuIndexList(Core.RND.Next(validOccuIndexList.Count - 1))
                     nSurvivor.Occupation = SurvivorManager.OccupationsDatabase(oKey)
 
                     'education
@@ -351,7 +351,7 @@ Partial Public Class SurvivorManager
     Public Shared Sub RemoveRandomPrejudice(ByVal s As Survivor)
         ' The guard keeps RemoveAt from running on an empty list.
         If s.Prejudices.Count > 0 Then
-            s.Prejudices.RemoveAt(Core.RND.Next(0, s.Prejudices.Count))
+            s.Prejudices.RemoveAt(Core.RND.Next(0, s.Prejudices.Count - 1))
         End If
     End Sub
     Public Shared Sub RemovePrejudiceFromSurvivor(ByVal s As Survivor, ByVal g As Gender)

@@ -791,7 +791,7 @@ Partial Public Class SurvivorManager
 
                                     ' When the score-weighted pick returns Nothing, a task is
                                     ' chosen by plain index instead.
-                                    If selectedTask Is Nothing Then selectedTask = orderedIdleTasks(Core.RND.Next(0, orderedIdleTasks.Count))
+                                    If selectedTask Is Nothing Then selectedTask = orderedIdleTasks(Core.RND.Next(0, orderedIdleTasks.Count - 1))
 
                                     s.StartPerformingIdleTask(selectedTask)
                                 End If
