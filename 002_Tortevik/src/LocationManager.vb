@@ -896,7 +896,8 @@ Public Class LocationManager
     ''' <summary>
     ''' This creates one location and always appends it to Locations, which shifts no existing index
     ''' but adds a new saved identity. If no builder matches the name and it isn't a large house,
-    ''' the location has a name, type and state but no rooms or entrances.
+    ''' the location is read from its definition in the data (locations/<name>.txt) where there is
+    ''' one; otherwise it has a name, type and state but no rooms or entrances.
     ''' </summary>
     Public Shared Function CreateNewLocation(ByVal locationRegion As LocationManager.ZafehouseRegion, _
                                              Optional ByVal buildingType As LocationTypes = LocationTypes.House, _
@@ -916,6 +917,11 @@ Public Class LocationManager
         name = System.Text.RegularExpressions.Regex.Replace(name, "((?<=\p{Ll})\p{Lu})|((?!\A)\p{Lu}(?>\p{Ll}))", " $0")
 
         If BuilderDatabase.ContainsKey(name) = False And isLargeHouse = False Then
+            Try
+                newLocation = LoadLocationDefinition(DataManager.GetString("locations/" & name & ".txt"))
+                newLocation.Region = locationRegion
+            Catch ex As IO.FileNotFoundException
+            End Try
             newLocation.Name = name
             newLocation.DiscoveryState = state
             newLocation.LocationType = buildingType
