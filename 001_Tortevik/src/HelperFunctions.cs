@@ -508,7 +508,7 @@ public class HelperFunctions
 		{
 			List<Location> locations;
 			locations = LocationManager.GetRandomLocationsFromLocationByDistance(loc, LocationManager.LocationSearchDistance.All).ToList();
-			s.MoveSurvivorToLocationDuringNextTurn(locations[GameManager.Random.Next(0,locations.Count)], true);
+			s.MoveSurvivorToLocationDuringNextTurn(locations[GameManager.Random.Next(0,locations.Count - 1)], true);
 		}
 		;
 	}

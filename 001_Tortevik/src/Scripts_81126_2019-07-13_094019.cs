@@ -136,19 +136,19 @@ public class ZafehouseScript_Dilemma_GirlScout
 			firstString += "She looked like she'd been bitten, but we took her in anyway. ";
 			if (GameManager.Random.Next(0, 5) > 3)
 			{
-				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)];
+				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)];
 				survivor.Infect();
 				bitten = true;
 				reference = reference + "We were careful, but not careful enough - she managed to bite " + survivor.Name + " before we could stop her. ";
 			}
 			else
 			{
-				reference = reference + "We were lucky. In a few moments the girl turned and tried to bite " + d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)].Name + ", but we stopped her. ";
+				reference = reference + "We were lucky. In a few moments the girl turned and tried to bite " + d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)].Name + ", but we stopped her. ";
 			}
 		}
 		else if (GameManager.Random.Next(0, 3) > 1)
 		{
-			survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)];
+			survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)];
 			survivor.Infect();
 			bitten = true;
 			reference = reference + "We were reckless - the girl had been bitten and turned on us. We killed her but " + survivor.Name + " was bitten. ";
@@ -189,14 +189,14 @@ public class ZafehouseScript_Dilemma_GirlScout
 			firstString += "She looked like she'd been bitten and we weren't taking any chances. But she knew what we were about to do and started screaming for help. ";
 			if (GameManager.Random.Next(0, 10) > 8)
 			{
-				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)];
+				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)];
 				survivor.Infect();
 				bitten = true;
 				reference = reference + "In just a few moments she turned. She managed to bite " + survivor.Name + " before we could stop her. ";
 			}
 			else
 			{
-				reference = reference + "In a few moments the girl turned and tried to bite " + d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)].Name + ", but we stopped her. ";
+				reference = reference + "In a few moments the girl turned and tried to bite " + d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)].Name + ", but we stopped her. ";
 			}
 		}
 		else
@@ -204,7 +204,7 @@ public class ZafehouseScript_Dilemma_GirlScout
 			firstString += "Something didn't feel right about her - we decided to kill her. She knew what we were planning and started screaming for help. ";
 			if (GameManager.Random.Next(0, 3) > 1)
 			{
-				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)];
+				survivor = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)];
 				survivor.Infect();
 				bitten = true;
 				reference = reference + "Her screams quickly turned to groans - it turned out she was bitten. She came at us and managed to bite " + survivor.Name + " before we could stop her. ";

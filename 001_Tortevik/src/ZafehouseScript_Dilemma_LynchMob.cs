@@ -1221,7 +1221,7 @@ public class ZafehouseScript_Dilemma_LynchMob
     {
         if (d_location.Survivors.Count > 0)
         {
-            GameState.Globals["LynchMob_Survivor"] = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count)];
+            GameState.Globals["LynchMob_Survivor"] = d_location.Survivors[GameManager.Random.Next(0, d_location.Survivors.Count - 1)];
         }
     }
 

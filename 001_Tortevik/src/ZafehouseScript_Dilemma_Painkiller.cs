@@ -189,7 +189,7 @@ public class ZafehouseScript_Dilemma_Painkiller {
     SurvivorCollection sc = new SurvivorCollection();
     sc.AddRange(d_location.Survivors);
     sc.Remove(GetAddicted());
-    return sc[GameManager.Random.Next(0, sc.Count)];
+    return sc[GameManager.Random.Next(0, sc.Count - 1)];
   }
 
   private static string CauseInjury(Survivor s)

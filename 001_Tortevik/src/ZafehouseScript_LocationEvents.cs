@@ -525,7 +525,7 @@ public class ZafehouseScript_LocationEvents
 
                 for (int spawnCount = 0; spawnCount < howMany; spawnCount++)
                 {
-                    Item i = ItemDatabase.GetItemWithName(itemBin[GameManager.Random.Next(0, itemBin.Count)]).Clone(true);
+                    Item i = ItemDatabase.GetItemWithName(itemBin[GameManager.Random.Next(0, itemBin.Count - 1)]).Clone(true);
 
                     spawnedContent.Add(i);
 

@@ -117,12 +117,12 @@ public class ZafehouseScript_Rescue {
 		}
 		else {
 			//Show triggers at random locations
-			selected_location = survivor_locs[Tortevik.GameManager.Random.Next(0,survivor_locs.Count)];
+			selected_location = survivor_locs[Tortevik.GameManager.Random.Next(0,survivor_locs.Count - 1)];
 		}
 
 		//CHOPPER COMING SOON
 		if (ts.Days >= 1 && ts.Days <= 2 && Tortevik.GameManager.Random.Next(0,300) == 0) {
-			Tortevik.SurvivorManager.Survivor reporter = selected_location.Survivors[Tortevik.GameManager.Random.Next(0, selected_location.Survivors.Count)];
+			Tortevik.SurvivorManager.Survivor reporter = selected_location.Survivors[Tortevik.GameManager.Random.Next(0, selected_location.Survivors.Count - 1)];
 			output = TriggerComingSoon(ts.Days, reporter, selected_location);
 		}
 		//TWO HOUR

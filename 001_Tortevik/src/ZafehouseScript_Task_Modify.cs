@@ -746,13 +746,13 @@ internal class ZafehouseScript_Task_Modify {
 
             if (modifications.Count == 0 || modifications == null) { return null; }
 
-            modification_strategy = modifications[GameManager.Random.Next(0, modifications.Count)];
+            modification_strategy = modifications[GameManager.Random.Next(0, modifications.Count - 1)];
 
         }
 
         List<string> modifiable_properties = strategy_dict[modification_strategy];
 
-        string target_property = modifiable_properties[GameManager.Random.Next(0, modifiable_properties.Count)];
+        string target_property = modifiable_properties[GameManager.Random.Next(0, modifiable_properties.Count - 1)];
 
         return target_property;
 
