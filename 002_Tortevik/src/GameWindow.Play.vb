@@ -13,6 +13,12 @@ Partial Public Class GameWindow
     Private Sub StartPlay()
         RemoveHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
         AddHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
+        ' The diary's way to the town map, which the view changes hide and show.
+        If WidgetManager.GetWidget("Map") Is Nothing Then
+            Dim map As New Widget("Map", pn_Game, New Point(16, 680)) With {.Size = New Size(160, 40), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Color.White}
+            map.EnableGlowOnHover()
+            AddHandler map.Click, Sub() If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary AndAlso Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
+        End If
         If Not DataManager.LoadingGame AndAlso Not InterfaceManager.DiaryReadingMode Then EventsManager.DoFirstEvents()
     End Sub
 
@@ -33,10 +39,10 @@ Partial Public Class GameWindow
             Case Keys.Right, Keys.PageDown
                 InterfaceManager.PlayTurnPageAnimation(InterfaceManager.PageTurnDirection.Forwards)
             Case Keys.Escape
-                If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.SystemMenu Then
+                If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary Then
+                    If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.SystemMenu)
+                ElseIf InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.EndGame Then
                     InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary)
-                ElseIf InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary AndAlso Not EventsManager.IsSimulationRunning Then
-                    InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.SystemMenu)
                 End If
         End Select
         ForceRedraw()
