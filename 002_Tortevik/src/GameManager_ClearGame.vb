@@ -19,6 +19,18 @@ Partial Public Class GameManager
         _gameOver = False
         _victoryState = GameVictoryStates.None
         DataManager.ResultsSent = False
+        RecordKeeper.Clear()
     End Sub
+
+    Partial Public Class RecordKeeper
+        ''' <summary>The records of the game put away, so that the next one starts its own.</summary>
+        Friend Shared Sub Clear()
+            Values.Clear()
+            ScoreCollections.Clear()
+            CombatActivities.Clear()
+            FinalGameStatistics.Clear()
+            CustomValues.Clear()
+        End Sub
+    End Class
 
 End Class

@@ -233,14 +233,59 @@ Public Class MapManager
     ''' </summary>
     Public Class TownMap
         Public Buildings As New List(Of Building)
-        Public GridSize As Integer
+        <Core.Save> Public GridSize As Integer
         Public GridInformation As TownBit(,)
         ''' <summary>
         ''' 255 where the way is open (the streets) and 0 where it is closed, the values of
         ''' PathFinder.CollisionGrid.
         ''' </summary>
         Public CollisionGrid As Byte(,)
-        Public MajorEntries As New List(Of Point)
+        <Core.Save> Public MajorEntries As New List(Of Point)
+
+        ''' <summary>
+        ''' The grids go into the saved game cell by cell, column after column, with their width.
+        ''' </summary>
+        Public Sub SaveState(ByRef saver As DataManager.ObjectSaver)
+            saver.Save("Width", GridInformation.GetLength(0))
+            saver.Save("Cells", GridInformation.Cast(Of TownBit).ToList)
+            saver.Save("Collision", CollisionGrid.Cast(Of Byte).ToList)
+            saver.Save("Buildings", Buildings)
+        End Sub
+
+        ''' <summary>
+        ''' Rebuilds the grids and ties each building to the cells in front of it.
+        ''' </summary>
+        Public Shared Sub LoadState(ByRef loader As DataManager.ObjectLoader(Of TownMap))
+            Dim map = loader.GameObject, width = loader.Load(Of Integer)("Width")
+            Dim cells = loader.Load(Of List(Of TownBit))("Cells"), collision = loader.Load(Of List(Of Byte))("Collision")
+            Dim height As Integer = cells.Count \ width
+            ReDim map.GridInformation(width - 1, height - 1)
+            ReDim map.CollisionGrid(width - 1, height - 1)
+            For i = 0 To cells.Count - 1
+                map.GridInformation(i \ height, i Mod height) = cells(i)
+                map.CollisionGrid(i \ height, i Mod height) = collision(i)
+            Next
+            map.Buildings = loader.Load(Of List(Of Building))("Buildings")
+            For Each b In map.Buildings
+                For Each p In b.AdjacentPoints
+                    b.AdjacentTownBits.Add(map.GridInformation(p.X, p.Y))
+                    map.GridInformation(p.X, p.Y).AdjacentBuilding = b
+                Next
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Once the locations and zombies are back, the buildings get their locations and the
+        ''' cells their zombies.
+        ''' </summary>
+        Public Shared Sub PostLoadState(ByRef gameObject As Object)
+            For Each b As Building In DirectCast(gameObject, TownMap).Buildings
+                If b.LocationIndex <> -1 Then b.Location = LocationManager.Locations(b.LocationIndex)
+            Next
+            For Each z In ZombieManager.Zombies
+                If z.CurrentTownBit IsNot Nothing Then z.CurrentTownBit.Zombies.Add(z)
+            Next
+        End Sub
 
         ''' <summary>
         ''' Runs once a simulated minute.
@@ -257,18 +302,18 @@ Public Class MapManager
     ''' carry the zombies, survivor groups and noise of the streets.
     ''' </summary>
     Public Class TownBit
-        Public Location As Point
+        <Core.Save> Public Location As Point
         Public Zombies As New ZombieManager.ZombieCollection
         Public Survivors As New List(Of SurvivorManager.Survivor)
         Public DeadSurvivors As New List(Of SurvivorManager.Survivor)
         Public Items As New ItemManager.ItemCollection
-        Public Corpses As Integer
-        Public Blocked As Boolean
-        Public Noise As Single
+        <Core.Save> Public Corpses As Integer
+        <Core.Save> Public Blocked As Boolean
+        <Core.Save> Public Noise As Single
         ''' <summary>
         ''' Scales how fast the noise fades; it goes back to 1 once the cell is quiet.
         ''' </summary>
-        Public NoiseFadeRate As Single = 1
+        <Core.Save> Public NoiseFadeRate As Single = 1
         ''' <summary>
         ''' True for the minute after the cell grew louder.
         ''' </summary>
@@ -394,17 +439,30 @@ Public Class MapManager
         ''' The open cells touching the building: the stretch of street in front of it.
         ''' </summary>
         Public AdjacentTownBits As New List(Of TownBit)
-        Public IsCompound As Boolean
-        Public IsMajor As Boolean
-        Public RoadName As String
-        Public BoundingBox As Rectangle
-        Public BuildingShapeType As BuildingShapeTypes
-        Public ConnectedToRoad As String
+        <Core.Save> Public IsCompound As Boolean
+        <Core.Save> Public IsMajor As Boolean
+        <Core.Save> Public RoadName As String
+        <Core.Save> Public BoundingBox As Rectangle
+        <Core.Save> Public BuildingShapeType As BuildingShapeTypes
+        <Core.Save> Public ConnectedToRoad As String
         ''' <summary>
         ''' The door: the cell in the middle of the side facing the street, in pixels.
         ''' </summary>
-        Public EntryPoint As Point
-        Private _mapSymbols As New List(Of MapSymbolNames)
+        <Core.Save> Public EntryPoint As Point
+        <Core.Save> Private _mapSymbols As New List(Of MapSymbolNames)
+        ''' <summary>From the saved game, until the map ties the building up again.</summary>
+        Friend LocationIndex As Integer = -1, AdjacentPoints As New List(Of Point)
+
+        ''' <summary>The location and the cells in front go into the saved game by index and point.</summary>
+        Public Sub SaveState(ByRef saver As DataManager.ObjectSaver)
+            saver.Save("Location", LocationManager.Locations.IndexOf(Location))
+            saver.Save("Adjacent", AdjacentTownBits.Select(Function(tb) tb.Location).ToList)
+        End Sub
+
+        Public Shared Sub LoadState(ByRef loader As DataManager.ObjectLoader(Of Building))
+            loader.GameObject.LocationIndex = loader.Load(Of Integer)("Location")
+            loader.GameObject.AdjacentPoints = loader.Load(Of List(Of Point))("Adjacent")
+        End Sub
 
         Public Enum BuildingShapeTypes
             Small

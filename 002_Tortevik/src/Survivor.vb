@@ -81,9 +81,9 @@ Partial Public Class SurvivorManager
                 ' A custom texture overrides the asset portrait. If a custom file name is set but
                 ' is not registered in CustomAssets, random_portrait.jpg is used instead.
                 If s.PortraitAssetName IsNot Nothing Then portrait = InterfaceManager.TextureAssets(s.PortraitAssetName)
-                If s.UserCustomTextureFileName IsNot Nothing And CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) Then
+                If s.UserCustomTextureFileName IsNot Nothing AndAlso CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) Then
                     portrait = CustomContentManager.CustomAssets(s.UserCustomTextureFileName).Texture
-                ElseIf s.UserCustomTextureFileName IsNot Nothing And CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) = False Then
+                ElseIf s.UserCustomTextureFileName IsNot Nothing AndAlso CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) = False Then
                     portrait = InterfaceManager.TextureAssets("random_portrait.jpg")
                 End If
 
