@@ -25,7 +25,7 @@ Public Class CMWC
 
     <System.Diagnostics.DebuggerStepThrough()>
     Public Function [Next]() As Integer
-        Return CInt(GenerateRandom())
+        Return CInt(GenerateRandom() >> 1)
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()>

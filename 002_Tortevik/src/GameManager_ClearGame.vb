@@ -20,6 +20,9 @@ Partial Public Class GameManager
         _victoryState = GameVictoryStates.None
         DataManager.ResultsSent = False
         RecordKeeper.Clear()
+        InterfaceManager.InitialiseSurvivorTokens()
+        StartDate = Nothing
+        CurrentDate = Nothing
     End Sub
 
     Partial Public Class RecordKeeper

@@ -1,0 +1,98 @@
+''' <summary>
+''' Playing as the game window joins it: a new game made by the load worker and opened on day one,
+''' a turn, leaving for the main menu and continuing, and the end of the game.
+''' </summary>
+<Collection("Game state")>
+Public Class PlayTests
+
+    ''' <summary>The game started once, as from its main menu.</summary>
+    Private Shared Sub StartUpOnce()
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "PlayTests")).FullName
+        If InterfaceManager.MainWindow Is Nothing Then Call New Main().Show()
+        ' A dilemma waits for the player's choice, which is not these tests' part.
+        DebugManager.GeneralDebugOptions.DisableDilemmas = True
+    End Sub
+
+    ''' <summary>The load worker's path, new or saved game, then the game window opens on it.</summary>
+    Private Shared Sub MakeGame(loading As Boolean, Optional mode As GameManager.GameModes = GameManager.GameModes.Rescue)
+        StartUpOnce()
+        GameManager.ClearGame()
+        ' The scripts set up their item sets once a run; each test's new game is a run of its own.
+        Dim itemSets = AppDomain.CurrentDomain.GetAssemblies.Select(Function(a) a.GetType("ItemSetHelper")).FirstOrDefault(Function(t) t IsNot Nothing)
+        itemSets?.GetField("initialised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        DataManager.LoadingGame = loading
+        If Not loading Then EditorTests.Run(GetType(GameManager), "SetGameMode", mode)
+        CType(EditorTests.Member(GetType(GameManager), "GameLoadWorker"), ComponentModel.BackgroundWorker).WorkerReportsProgress = True
+        EditorTests.Run(GetType(GameManager), "GameLoadWorker_DoWork", Nothing, New ComponentModel.DoWorkEventArgs(Nothing))
+        InterfaceManager.GameWindow.OpenGame()
+    End Sub
+
+    ''' <summary>Ends the turn with the watch and lets the window take the simulation's end.</summary>
+    Private Shared Sub EndTurn()
+        EditorTests.Run(InterfaceManager.GameWindow, "EndTurn")
+        Dim until = Date.Now.AddSeconds(60)
+        Do While EventsManager.IsSimulationRunning AndAlso Date.Now < until
+            Windows.Forms.Application.DoEvents()
+        Loop
+    End Sub
+
+    <Theory>
+    <InlineData(GameManager.GameModes.Rescue)>
+    <InlineData(GameManager.GameModes.Repair)>
+    <InlineData(GameManager.GameModes.Survive)>
+    Public Sub ANewGameReachesDayOneWithSurvivorsItemsAndATown(mode As GameManager.GameModes)
+        MakeGame(False, mode)
+        Assert.Equal(mode, GameManager.CurrentGameMode)
+        Assert.NotEmpty(GameState.Survivors.AllSurvivors)
+        Assert.True(MapManager.GameMap.Buildings.Count > 5)
+        Assert.NotEmpty(GameState.Locations.StartingLocation.GetAllItems)
+        Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.DiaryDay)
+        Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.StaticDiaryEntry)
+    End Sub
+
+    <Fact>
+    Public Sub ASurvivorOnATaskAndTheWatchAdvanceTheClockAndWriteTheTask()
+        MakeGame(False)
+        Dim s = GameState.Survivors.AllSurvivors.First(Function(x) TaskManager.GetOrderedListOfIdleTasksForSurvivor(x).Any(Function(t) t.Name = "Exercise"))
+        Dim exercise = TaskManager.GetOrderedListOfIdleTasksForSurvivor(s).First(Function(t) t.Name = "Exercise")
+        s.StartPerformingIdleTask(exercise)
+        Dim before = GameState.Time.Now, entries = DiaryManager.DiaryEntries.Count
+        EndTurn()
+        Assert.Equal(before.AddHours(1), GameState.Time.Now)
+        Assert.Contains(DiaryManager.DiaryEntries.Skip(entries).OfType(Of DiaryManager.StaticDiaryEntry), Function(e) e.StaticText.Contains(s.Name.Split(" "c)(0)) AndAlso e.StaticText.Contains("exercise"))
+    End Sub
+
+    <Fact>
+    Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
+        MakeGame(False)
+        EndTurn()
+        Dim names = GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList, now = GameState.Time.Now, page = DiaryManager.Renderer.ViewingPageIndex
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        Assert.Empty(GameState.Survivors.AllSurvivors)
+        MakeGame(True)
+        Assert.Equal(names, GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList)
+        Assert.Equal(now, GameState.Time.Now)
+        Assert.Equal(page, DiaryManager.Renderer.ViewingPageIndex)
+        EndTurn()
+        Assert.Equal(now.AddHours(1), GameState.Time.Now)
+    End Sub
+
+    <Fact>
+    Public Sub LosingEverySurvivorEndsTheGameWithTheStatisticsPage()
+        MakeGame(False)
+        For Each s In GameState.Survivors.AllSurvivors.ToList
+            s.Kill("test")
+        Next
+        EndTurn()
+        Assert.True(GameManager.IsGameOver)
+        Assert.Equal(GameManager.GameVictoryStates.Lost, GameManager.GameVictoryState)
+        Assert.False(IO.File.Exists(IO.Path.Combine(DataManager.GameUserDataPath, "savegame.xml")))
+        Dim until = Date.Now.AddSeconds(20)
+        Do While InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.EndGame AndAlso Date.Now < until
+            Windows.Forms.Application.DoEvents()
+        Loop
+        Assert.Equal(InterfaceManager.GameViewStates.EndGame, InterfaceManager.GameViewState)
+        Assert.NotEmpty(GameManager.RecordKeeper.FinalGameStatistics)
+    End Sub
+
+End Class
