@@ -1,0 +1,39 @@
+Partial Public Class GameManager
+
+    ''' <summary>
+    ''' Puts away the game played, each manager clearing its own part, so that another game can be
+    ''' made or the saved one loaded in its place.
+    ''' </summary>
+    Public Shared Sub ClearGame()
+        EventsManager.ClearGame()
+        LocationManager.ClearGame()
+        SurvivorManager.ClearGame()
+        ZombieManager.ClearGame()
+        GameState.ClearGame()
+        SurvivorManager.SurvivorPool.Clear()
+        SurvivorManager.DeadSurvivors.Clear()
+        MapManager.GameMap = Nothing
+        DiaryManager.DiaryEntries.Clear()
+        ItemManager.GameModeStartingItems.Clear()
+        SurvivorCausesOfDeath.Clear()
+        _gameOver = False
+        _victoryState = GameVictoryStates.None
+        DataManager.ResultsSent = False
+        RecordKeeper.Clear()
+        InterfaceManager.InitialiseSurvivorTokens()
+        StartDate = Nothing
+        CurrentDate = Nothing
+    End Sub
+
+    Partial Public Class RecordKeeper
+        ''' <summary>The records of the game put away, so that the next one starts its own.</summary>
+        Friend Shared Sub Clear()
+            Values.Clear()
+            ScoreCollections.Clear()
+            CombatActivities.Clear()
+            FinalGameStatistics.Clear()
+            CustomValues.Clear()
+        End Sub
+    End Class
+
+End Class
