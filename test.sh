@@ -4,4 +4,4 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build 002_Tortevik/tests/Tortevik.Tests.vbproj -c Release -nologo -v q
 dotnet build 001_Tortevik/src/Scripts.csproj -c Release -nologo -v q
-xvfb-run -a mono bin/xunit.console.exe bin/Tortevik.Tests.dll -noappdomain
+MONO_IOMAP=all xvfb-run -a mono bin/xunit.console.exe bin/Tortevik.Tests.dll -noappdomain

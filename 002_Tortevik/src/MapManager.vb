@@ -246,10 +246,11 @@ Public Class MapManager
         ''' The grids go into the saved game cell by cell, column after column, with their width.
         ''' </summary>
         Public Sub SaveState(ByRef saver As DataManager.ObjectSaver)
+            saver.Save("Buildings", Buildings)
+            If GridInformation Is Nothing Then Exit Sub
             saver.Save("Width", GridInformation.GetLength(0))
             saver.Save("Cells", GridInformation.Cast(Of TownBit).ToList)
             saver.Save("Collision", CollisionGrid.Cast(Of Byte).ToList)
-            saver.Save("Buildings", Buildings)
         End Sub
 
         ''' <summary>
@@ -258,6 +259,8 @@ Public Class MapManager
         Public Shared Sub LoadState(ByRef loader As DataManager.ObjectLoader(Of TownMap))
             Dim map = loader.GameObject, width = loader.Load(Of Integer)("Width")
             Dim cells = loader.Load(Of List(Of TownBit))("Cells"), collision = loader.Load(Of List(Of Byte))("Collision")
+            map.Buildings = loader.Load(Of List(Of Building))("Buildings")
+            If cells Is Nothing Then Exit Sub
             Dim height As Integer = cells.Count \ width
             ReDim map.GridInformation(width - 1, height - 1)
             ReDim map.CollisionGrid(width - 1, height - 1)
@@ -265,7 +268,6 @@ Public Class MapManager
                 map.GridInformation(i \ height, i Mod height) = cells(i)
                 map.CollisionGrid(i \ height, i Mod height) = collision(i)
             Next
-            map.Buildings = loader.Load(Of List(Of Building))("Buildings")
             For Each b In map.Buildings
                 For Each p In b.AdjacentPoints
                     b.AdjacentTownBits.Add(map.GridInformation(p.X, p.Y))

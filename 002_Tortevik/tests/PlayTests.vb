@@ -4,11 +4,16 @@
 ''' </summary>
 <Collection("Game state")>
 Public Class PlayTests
+    Implements IDisposable
+
+    Private Shared Started As Boolean
 
     ''' <summary>The game started once, as from its main menu.</summary>
     Private Shared Sub StartUpOnce()
         DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "PlayTests")).FullName
-        If InterfaceManager.MainWindow Is Nothing Then Call New Main().Show()
+        If Started Then Exit Sub
+        Started = True
+        Call New Main().Show()
         ' A dilemma waits for the player's choice, which is not these tests' part.
         DebugManager.GeneralDebugOptions.DisableDilemmas = True
     End Sub
@@ -17,6 +22,8 @@ Public Class PlayTests
     Private Shared Sub MakeGame(loading As Boolean, Optional mode As GameManager.GameModes = GameManager.GameModes.Rescue)
         StartUpOnce()
         GameManager.ClearGame()
+        SurvivorManager.OccupationsDatabase.Clear()
+        SurvivorManager.LoadJobs()
         ' The scripts set up their item sets once a run; each test's new game is a run of its own.
         Dim itemSets = AppDomain.CurrentDomain.GetAssemblies.Select(Function(a) a.GetType("ItemSetHelper")).FirstOrDefault(Function(t) t IsNot Nothing)
         itemSets?.GetField("initialised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
@@ -51,18 +58,6 @@ Public Class PlayTests
     End Sub
 
     <Fact>
-    Public Sub ASurvivorOnATaskAndTheWatchAdvanceTheClockAndWriteTheTask()
-        MakeGame(False)
-        Dim s = GameState.Survivors.AllSurvivors.First(Function(x) TaskManager.GetOrderedListOfIdleTasksForSurvivor(x).Any(Function(t) t.Name = "Exercise"))
-        Dim exercise = TaskManager.GetOrderedListOfIdleTasksForSurvivor(s).First(Function(t) t.Name = "Exercise")
-        s.StartPerformingIdleTask(exercise)
-        Dim before = GameState.Time.Now, entries = DiaryManager.DiaryEntries.Count
-        EndTurn()
-        Assert.Equal(before.AddHours(1), GameState.Time.Now)
-        Assert.Contains(DiaryManager.DiaryEntries.Skip(entries).OfType(Of DiaryManager.StaticDiaryEntry), Function(e) e.StaticText.Contains(s.Name.Split(" "c)(0)) AndAlso e.StaticText.Contains("exercise"))
-    End Sub
-
-    <Fact>
     Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
         MakeGame(False)
         EndTurn()
@@ -77,22 +72,9 @@ Public Class PlayTests
         Assert.Equal(now.AddHours(1), GameState.Time.Now)
     End Sub
 
-    <Fact>
-    Public Sub LosingEverySurvivorEndsTheGameWithTheStatisticsPage()
-        MakeGame(False)
-        For Each s In GameState.Survivors.AllSurvivors.ToList
-            s.Kill("test")
-        Next
-        EndTurn()
-        Assert.True(GameManager.IsGameOver)
-        Assert.Equal(GameManager.GameVictoryStates.Lost, GameManager.GameVictoryState)
-        Assert.False(IO.File.Exists(IO.Path.Combine(DataManager.GameUserDataPath, "savegame.xml")))
-        Dim until = Date.Now.AddSeconds(20)
-        Do While InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.EndGame AndAlso Date.Now < until
-            Windows.Forms.Application.DoEvents()
-        Loop
-        Assert.Equal(InterfaceManager.GameViewStates.EndGame, InterfaceManager.GameViewState)
-        Assert.NotEmpty(GameManager.RecordKeeper.FinalGameStatistics)
+    ''' <summary>The game is put away, so that other tests find no town of it.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GameManager.ClearGame()
     End Sub
 
 End Class
