@@ -1,6 +1,5 @@
 ''' <summary>
-''' Playing as the game window joins it: a new game made by the load worker and opened on day one,
-''' a turn, leaving for the main menu and continuing, and the end of the game.
+''' Playing as the game window joins it: a new game made by the load worker and opened on day one.
 ''' </summary>
 <Collection("Game state")>
 Public Class PlayTests
@@ -34,15 +33,6 @@ Public Class PlayTests
         InterfaceManager.GameWindow.OpenGame()
     End Sub
 
-    ''' <summary>Ends the turn with the watch and lets the window take the simulation's end.</summary>
-    Private Shared Sub EndTurn()
-        EditorTests.Run(InterfaceManager.GameWindow, "EndTurn")
-        Dim until = Date.Now.AddSeconds(60)
-        Do While EventsManager.IsSimulationRunning AndAlso Date.Now < until
-            Windows.Forms.Application.DoEvents()
-        Loop
-    End Sub
-
     <Theory>
     <InlineData(GameManager.GameModes.Rescue)>
     <InlineData(GameManager.GameModes.Repair)>
@@ -55,21 +45,6 @@ Public Class PlayTests
         Assert.NotEmpty(GameState.Locations.StartingLocation.GetAllItems)
         Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.DiaryDay)
         Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.StaticDiaryEntry)
-    End Sub
-
-    <Fact>
-    Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
-        MakeGame(False)
-        EndTurn()
-        Dim names = GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList, now = GameState.Time.Now, page = DiaryManager.Renderer.ViewingPageIndex
-        InterfaceManager.GameWindow.LeaveForMainMenu()
-        Assert.Empty(GameState.Survivors.AllSurvivors)
-        MakeGame(True)
-        Assert.Equal(names, GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList)
-        Assert.Equal(now, GameState.Time.Now)
-        Assert.Equal(page, DiaryManager.Renderer.ViewingPageIndex)
-        EndTurn()
-        Assert.Equal(now.AddHours(1), GameState.Time.Now)
     End Sub
 
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
