@@ -296,9 +296,11 @@ Partial Public Class GameManager
 
             'Generate map and seed items
             If MapManager.GameMap Is Nothing Then
-                ' Maps are regenerated until they have more than five major entries. A map
-                ' that already exists is kept.
+                ' Maps are regenerated until they have more than five major entries, each
+                ' without the locations and zombies of the one before. A map that already
+                ' exists is kept.
                 Do
+                    LocationManager.ClearGame() : ZombieManager.ClearGame()
                     MapManager.GameMap = MapManager.GenerateTownMap()
                 Loop While MapManager.GameMap.MajorEntries.Count <= 5
             End If

@@ -247,7 +247,7 @@ Public Class MapManager
         ''' </summary>
         Public Sub SaveState(ByRef saver As DataManager.ObjectSaver)
             saver.Save("Buildings", Buildings)
-            If GridInformation Is Nothing Then Exit Sub
+            If GridInformation Is Nothing OrElse CollisionGrid Is Nothing Then Exit Sub
             saver.Save("Width", GridInformation.GetLength(0))
             saver.Save("Cells", GridInformation.Cast(Of TownBit).ToList)
             saver.Save("Collision", CollisionGrid.Cast(Of Byte).ToList)
