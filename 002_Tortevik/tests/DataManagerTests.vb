@@ -40,6 +40,8 @@ Public Class DataManagerTests
         GameState.Globals("target") = farm
 
         DataManager.SaveGame()
+        ' The game writes the diary's file with every diary update; the saved game reads it back.
+        DiaryManager.Export(Nothing, Nothing)
         freshGame()
         DataManager.LoadGame()
 

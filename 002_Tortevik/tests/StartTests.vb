@@ -12,6 +12,19 @@ Public Class StartTests
 
     <Fact>
     Public Sub TheStartEndsOnTheMenuWithTheVersion()
+        ' In a domain of its own, so that the interface it starts is gone with it.
+        Dim domain = AppDomain.CreateDomain("Menu", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf ShowMenu)
+            Assert.True(domain.GetData("visible"))
+            Assert.Equal("Version " & EditorTests.Member(GetType(Main).Assembly.GetType("Tortevik.Core"), "GameVersion"), domain.GetData("version"))
+            Assert.True(domain.GetData("startItem"))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub ShowMenu()
         NewPlayerFolder()
         ' A refusal (Scripts.dll missing or changed) is told in a message box, which would halt the run.
         Dim dismiss = DebugTests.DismissMessageBoxes()
@@ -19,9 +32,9 @@ Public Class StartTests
         ' Load runs the start sequence, whose CheckRequirements finds the Scripts.dll built beside the tests.
         m.Show()
         dismiss.Dispose()
-        Assert.True(m.Visible)
-        Assert.Equal("Version " & EditorTests.Member(GetType(Main).Assembly.GetType("Tortevik.Core"), "GameVersion"), CType(EditorTests.Member(m, "lbl_Version"), Windows.Forms.Label).Text)
-        Assert.NotNull(WidgetManager.GetWidget("mainmenu_startnewgame.png"))
+        AppDomain.CurrentDomain.SetData("visible", m.Visible)
+        AppDomain.CurrentDomain.SetData("version", CType(EditorTests.Member(m, "lbl_Version"), Windows.Forms.Label).Text)
+        AppDomain.CurrentDomain.SetData("startItem", WidgetManager.GetWidget("mainmenu_startnewgame.png") IsNot Nothing)
         m.Close()
     End Sub
 
