@@ -63,7 +63,7 @@ Public Class GameWindow
         For Each k As Keys In [Enum].GetValues(GetType(Keys))
             KeysHeld(k) = False
         Next
-        Watch = New Widget("Watch", pn_Game, New Point(16, 728)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
+        Watch = New Widget("Watch", pn_Game, New Point(16, 696)) With {.Size = New Size(110, 30), .Font = InterfaceManager.DigitalFont, .TextColour = Color.FromArgb(192, 0, 0)}
         Watch.EnableGlowOnHover()
         AddHandler Watch.Click, Sub() EndTurn()
         InitialiseViews()
