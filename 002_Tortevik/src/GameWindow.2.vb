@@ -48,6 +48,7 @@ Partial Public Class GameWindow
             Case InterfaceManager.GameViewStates.VictoryItems : DrawVictoryItems(g)
             Case Else
                 DX9Renderer.FinaliseDrawableDX9Graphic(g).Dispose()
+                If inDiary Then GameView = Nothing
                 Exit Sub
         End Select
         Select Case InterfaceManager.GameViewState

@@ -305,7 +305,7 @@ Public Class MapManager
     ''' </summary>
     Public Class TownBit
         <Core.Save> Public Location As Point
-        Public Zombies As New ZombieManager.ZombieCollection
+        Public Property Zombies As New ZombieManager.ZombieCollection
         Public Survivors As New List(Of SurvivorManager.Survivor)
         Public DeadSurvivors As New List(Of SurvivorManager.Survivor)
         Public Items As New ItemManager.ItemCollection
