@@ -9,13 +9,8 @@ Public Module PathFinderModule
     ''' </summary>
     Public Function CreatePath(start As Point, finish As Point) As List(Of Point)
         Dim map As MapManager.TownMap = MapManager.GameMap
-        Dim finder As New PathFinder With {.GridDivider = map.GridSize,
-            .CollisionGrid = New Byte(map.CollisionGrid.GetUpperBound(0), map.CollisionGrid.GetUpperBound(1)) {}}
-        For x = 0 To map.CollisionGrid.GetUpperBound(0)
-            For y = 0 To map.CollisionGrid.GetUpperBound(1)
-                If map.CollisionGrid(x, y) Then finder.CollisionGrid(x, y) = 255
-            Next
-        Next
+        ' The map's grid holds PathFinder's own values (255 open, 0 closed), and the search only reads it.
+        Dim finder As New PathFinder With {.GridDivider = map.GridSize, .CollisionGrid = map.CollisionGrid}
         Return finder.FindPath(start, finish)
     End Function
 
