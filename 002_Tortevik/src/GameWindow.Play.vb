@@ -60,18 +60,34 @@ Partial Public Class GameWindow
 
 #Region "Task view"
     ''' <summary>
-    ''' The tasks the survivor can take up where they are, best first, each with a dot coloured by
-    ''' the survivor's stars for it; the one chosen is the survivor's task until it is done.
+    ''' The tasks the survivor can be set to where they are (their idle tasks they choose
+    ''' themselves), each with a dot coloured by the survivor's stars for it; the one chosen is the
+    ''' survivor's task until it is done.
     ''' </summary>
     Public Sub ShowTaskMenu(s As SurvivorManager.Survivor)
-        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary OrElse EventsManager.IsSimulationRunning OrElse s.Dead Then Exit Sub
+        If InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary OrElse EventsManager.IsSimulationRunning OrElse s.Dead OrElse s.Location Is Nothing Then Exit Sub
         InterfaceManager.SharedContextMenuConfigurer.Clear()
-        For Each t In TaskManager.GetOrderedListOfIdleTasksForSurvivor(s)
-            Dim task As TaskManager.Task = t
+        ' The tasks' conditions read the selected location.
+        SetSelectedLocation(s.Location)
+        For Each template In TaskManager.TaskDatabase.Values.Where(Function(t) Not t.IsIdleTask AndAlso Not t.IsRestTask).ToList
+            Dim task As TaskManager.Task = template.Clone
+            task.Location = s.Location
+            task.AssignedSurvivors.Add(s)
+            If Not task.ConditionsMet Then Continue For
             Dim stars As Integer = TaskManager.GetStarCountForTaskForSurvivor(s, task)
-            InterfaceManager.SharedContextMenuConfigurer.AddItem(task.Name & " " & New String("*"c, stars), New TaskView.TaskWidgetData With {.colorData = InterfaceManager.ColourFromPercentage(stars, 5)}, Sub() s.StartPerformingIdleTask(task))
+            InterfaceManager.SharedContextMenuConfigurer.AddItem(task.Name & " " & New String("*"c, stars), New TaskView.TaskWidgetData With {.colorData = InterfaceManager.ColourFromPercentage(stars, 5)}, Sub() AssignTask(s, task))
         Next
         InterfaceManager.SharedContextMenu.Show(pn_Game, pn_Game.PointToClient(Cursor.Position))
+    End Sub
+
+    ''' <summary>The survivor leaves their task for this one, joining whoever already does it there.</summary>
+    Private Shared Sub AssignTask(s As SurvivorManager.Survivor, task As TaskManager.Task)
+        s.StopPerformingIdleTask()
+        For Each t In s.Location.ActiveTasks
+            t.AssignedSurvivors.Remove(s)
+        Next
+        Dim same = s.Location.ActiveTasks.FirstOrDefault(Function(t) t.Name = task.Name)
+        If same Is Nothing Then s.Location.ActiveTasks.Add(task) Else same.AssignedSurvivors.Add(s)
     End Sub
 #End Region
 

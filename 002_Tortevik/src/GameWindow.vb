@@ -100,7 +100,6 @@ Public Class GameWindow
 
     Private Sub DrawFrame()
         If Not DX9Renderer.CanRender Then Exit Sub
-        LastFrame = Environment.TickCount
         DX9Renderer.StartDrawing()
         If GameView IsNot Nothing Then DX9Renderer.DrawToGraphics(GameView, GameView.GetBounds, Point.Empty)
         DrawView()
@@ -110,6 +109,8 @@ Public Class GameWindow
         InterfaceManager.DrawLightning()
         If _fade > 0 Then DX9Renderer.PaintToGraphics(FrameArea, Color.Black, _fade / 255.0F)
         DX9Renderer.EndDrawing(Nothing, FrameArea, FrameArea)
+        ' Counted from the frame's end: a frame slower than 15 ms still leaves the reports between frames cheap.
+        LastFrame = Environment.TickCount
     End Sub
 
     ''' <summary>

@@ -225,10 +225,10 @@ Public Class Main
         If Not Visible OrElse lbl_Progress.Visible OrElse Environment.TickCount - LastFrame < 15 Then Exit Sub
         If Redraw OrElse InterfaceManager.Animator.GetRunningAnimations.Exists(Function(a) a <> "MainMenuClouds") Then
             Redraw = False
-            LastFrame = Environment.TickCount
             DX9Renderer.StartDrawing()
             WidgetManager.QueueWidgets(pn_Menu)
             DX9Renderer.EndDrawing(Nothing, FrameArea, FrameArea)
+            LastFrame = Environment.TickCount
         End If
     End Sub
 

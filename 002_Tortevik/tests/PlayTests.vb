@@ -1,5 +1,6 @@
 ''' <summary>
-''' Playing as the game window joins it: a new game made by the load worker and opened on day one.
+''' Playing as the game window joins it: a new game made by the load worker and opened on day one,
+''' its tasks and turns, saving and continuing, and its end.
 ''' </summary>
 <Collection("Game state")>
 Public Class PlayTests
@@ -21,6 +22,8 @@ Public Class PlayTests
     Private Shared Sub MakeGame(loading As Boolean, Optional mode As GameManager.GameModes = GameManager.GameModes.Rescue)
         StartUpOnce()
         GameManager.ClearGame()
+        ' What a load outside the worker left waiting would be finished on this game's map.
+        DataManager.GameObjectsWaitingPostLoad.Clear()
         SurvivorManager.OccupationsDatabase.Clear()
         SurvivorManager.LoadJobs()
         ' The scripts set up their item sets once a run; each test's new game is a run of its own.
@@ -31,6 +34,27 @@ Public Class PlayTests
         CType(EditorTests.Member(GetType(GameManager), "GameLoadWorker"), ComponentModel.BackgroundWorker).WorkerReportsProgress = True
         EditorTests.Run(GetType(GameManager), "GameLoadWorker_DoWork", Nothing, New ComponentModel.DoWorkEventArgs(Nothing))
         InterfaceManager.GameWindow.OpenGame()
+    End Sub
+
+    ''' <summary>
+    ''' Waits, with the window's messages served, until done or 60 s pass; a message box is closed.
+    ''' A modal loop, not DoEvents: that one does not return while the animator's frames keep coming.
+    ''' </summary>
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim dismiss = DebugTests.DismissMessageBoxes(), until = Date.Now.AddSeconds(60)
+        Using waiter As New Windows.Forms.Form With {.ShowInTaskbar = False, .StartPosition = Windows.Forms.FormStartPosition.Manual, .Location = New Drawing.Point(-200, -200), .Size = New Drawing.Size(10, 10)},
+              check As New Windows.Forms.Timer With {.Interval = 20}
+            AddHandler check.Tick, Sub() If done() OrElse Date.Now > until Then waiter.Close()
+            AddHandler waiter.Shown, Sub() check.Start()
+            waiter.ShowDialog()
+        End Using
+        dismiss.Dispose()
+    End Sub
+
+    ''' <summary>Ends the turn with the watch and waits for the simulation's end.</summary>
+    Private Shared Sub EndTurn()
+        EditorTests.Run(InterfaceManager.GameWindow, "EndTurn")
+        WaitFor(Function() Not EventsManager.IsSimulationRunning)
     End Sub
 
     <Theory>
@@ -45,6 +69,46 @@ Public Class PlayTests
         Assert.NotEmpty(GameState.Locations.StartingLocation.GetAllItems)
         Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.DiaryDay)
         Assert.Contains(DiaryManager.DiaryEntries, Function(e) TypeOf e Is DiaryManager.StaticDiaryEntry)
+    End Sub
+
+    <Fact>
+    Public Sub ASurvivorOnATaskAndTheWatchAdvanceTheClockAndWriteTheTask()
+        MakeGame(False)
+        Dim s = GameState.Survivors.AllSurvivors.First
+        InterfaceManager.GameWindow.ShowTaskMenu(s)
+        InterfaceManager.SharedContextMenu.Items.Cast(Of Windows.Forms.ToolStripItem).First(Function(i) i.Text.StartsWith("CreateDistraction")).PerformClick()
+        Assert.Equal("CreateDistraction", s.AssignedToTask.Name)
+        Dim before = GameState.Time.Now, entries = DiaryManager.DiaryEntries.Count
+        EndTurn()
+        Assert.Equal(before.AddHours(1), GameState.Time.Now)
+        Assert.Contains(DiaryManager.DiaryEntries.Skip(entries).OfType(Of DiaryManager.StaticDiaryEntry), Function(e) e.StaticText.Contains(s.Name & " created a minor distraction"))
+    End Sub
+
+    <Fact>
+    Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
+        MakeGame(False)
+        EndTurn()
+        Dim names = GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList, now = GameState.Time.Now
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        Assert.Empty(GameState.Survivors.AllSurvivors)
+        MakeGame(True)
+        Assert.Equal(names, GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList)
+        Assert.Equal(now, GameState.Time.Now)
+    End Sub
+
+    <Fact>
+    Public Sub LosingEverySurvivorEndsTheGameWithTheStatisticsPage()
+        MakeGame(False)
+        DataManager.SaveGame()
+        For Each s In GameState.Survivors.AllSurvivors.ToList
+            s.Kill("test")
+        Next
+        EndTurn()
+        Assert.Equal(GameManager.GameVictoryStates.Lost, GameManager.GameVictoryState)
+        WaitFor(Function() InterfaceManager.GameViewState = InterfaceManager.GameViewStates.EndGame)
+        Assert.Equal(InterfaceManager.GameViewStates.EndGame, InterfaceManager.GameViewState)
+        Assert.NotEmpty(GameManager.RecordKeeper.FinalGameStatistics)
+        Assert.False(IO.File.Exists(DataManager.SavedGamePath))
     End Sub
 
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
