@@ -124,8 +124,9 @@ Partial Public Class GameWindow
         g.FillRectangle(New SolidBrush(Color.FromArgb(230, Paper)), Strip)
         Dim selected As LocationManager.Location = GameState.Locations.SelectedLocation
         If selected Is Nothing Then Exit Sub
-        g.DrawString(selected.Name & ":", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 16, Strip.Top + 6)
-        Dim left As Integer = 24 + CInt(g.MeasureString(selected.Name & ":", InterfaceManager.HandwritingFontBold).Width)
+        ' Right of the watch, which stays over the strip.
+        g.DrawString(selected.Name & ":", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 140, Strip.Top + 6)
+        Dim left As Integer = 148 + CInt(g.MeasureString(selected.Name & ":", InterfaceManager.HandwritingFontBold).Width)
         For Each s In selected.Survivors.ToList
             Dim survivor As SurvivorManager.Survivor = s
             Dim mark As String = If(MoveGroup.Contains(s), "[x] ", "[ ] ") & s.Name & If(s.DestinationLocation IsNot Nothing, " (to " & s.DestinationLocation.Name & ")", "")

@@ -8,9 +8,10 @@ Public Class MapManager
     Public Shared GameMap As TownMap
 
     ''' <summary>
-    ''' 64 by 48 cells of 16 pixels cover the 1024 by 768 screen.
+    ''' 52 by 43 cells of 16 pixels cover the 1024 by 768 screen left of the survivors' photos and
+    ''' above the town map's strip.
     ''' </summary>
-    Private Const GridWidth As Integer = 64, GridHeight As Integer = 48, CellSize As Integer = 16
+    Private Const GridWidth As Integer = 52, GridHeight As Integer = 43, CellSize As Integer = 16
     ''' <summary>
     ''' Two fixed and nine civic types fill eleven of these; LocationManager.PopulateTownMap
     ''' houses the rest.

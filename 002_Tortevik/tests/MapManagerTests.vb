@@ -59,7 +59,7 @@ Public Class MapManagerTests
             Assert.Equal(If(tb.Blocked, 0, 255), CInt(map.CollisionGrid(tb.Location.X, tb.Location.Y)))
         Next
         For Each e In map.MajorEntries
-            Assert.True(e.X = 0 OrElse e.Y = 0 OrElse e.X = 63 OrElse e.Y = 47)
+            Assert.True(e.X = 0 OrElse e.Y = 0 OrElse e.X = map.GridInformation.GetUpperBound(0) OrElse e.Y = map.GridInformation.GetUpperBound(1))
         Next
         Assert.Contains(MapManager.GetRandomOuterCell().Location, map.MajorEntries)
 
