@@ -322,7 +322,7 @@ Partial Public Class GameWindow
         If l Is Nothing Then Exit Sub
         g.DrawString(l.Name & ": supplies (click to junk)", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 40, 30)
         Dim y As Integer = 70
-        For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(28)
+        For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(27)
             Dim item As ItemManager.Item = i
             AddViewButton(If(i.MarkForJunk, "[junk] ", "") & i.Name & If(i.Quantity > 1, " x" & i.Quantity, ""), New Point(40, y), Sub()
                                                                                                                   item.MarkForJunk = Not item.MarkForJunk

@@ -20,7 +20,11 @@ Partial Public Class GameWindow
             map.EnableGlowOnHover()
             AddHandler map.Click, Sub() If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary AndAlso Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
         End If
-        If Not DataManager.LoadingGame AndAlso Not InterfaceManager.DiaryReadingMode Then EventsManager.DoFirstEvents()
+        If Not DataManager.LoadingGame AndAlso Not InterfaceManager.DiaryReadingMode Then
+            ' The town map, the supplies and the tasks' conditions start at the survivors' house.
+            SetSelectedLocation(GameState.Locations.StartingLocation)
+            EventsManager.DoFirstEvents()
+        End If
     End Sub
 
     ''' <summary>The view's own drawing, under the widgets.</summary>
