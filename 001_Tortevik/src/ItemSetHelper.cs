@@ -12,7 +12,8 @@ public static class ItemSetHelper
 
     public static void Initialise()
     {
-        if (initialised) throw new Exception("ItemSetHelper already initialised");
+        // A new game after another in the same run: the game state, and the sets with it, were cleared.
+        if (initialised) { KeyCheck(); return; }
 
         if (!Globals.ContainsKey(itemSetsUndiscoveredKey))
         {

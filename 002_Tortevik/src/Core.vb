@@ -526,7 +526,7 @@ Module Core
         Else
             ' A Scripts.dll that does not match this fixed hash string stops startup the same way
             ' a missing file does.
-            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "E5FAFDC833B8F7F2A562A5548E2E820253469FC1") = False Then
+            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "896A9FF32E838E2B13E391BDEC128487EE8F4C75") = False Then
                 MsgBox("The integrity of ""Scripts.dll"" could not be determined. Please reinstall the game.", MsgBoxStyle.Critical, "Zafehouse: Diares")
                 Application.Exit()
                 CanContinue = False

@@ -35,8 +35,9 @@ Partial Public Class GameWindow
         End SyncLock
         ViewWidgets.Clear()
         Dim inDiary As Boolean = InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary
-        WidgetManager.GetWidget("Map").Visible = inDiary
-        WidgetManager.GetWidget("VictoryItems").Visible = inDiary And GameManager.CurrentGameMode <> GameManager.GameModes.Survive
+        ' A diary opened to read has neither.
+        WidgetManager.GetWidget("Map").Visible = inDiary And Not InterfaceManager.DiaryReadingMode
+        WidgetManager.GetWidget("VictoryItems").Visible = WidgetManager.GetWidget("Map").Visible And GameManager.CurrentGameMode <> GameManager.GameModes.Survive
         Dim g As Graphics = DX9Renderer.CreateDrawableDX9Graphic(FrameArea.Size)
         g.Clear(Paper)
         Select Case InterfaceManager.GameViewState

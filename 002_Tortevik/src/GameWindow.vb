@@ -82,6 +82,8 @@ Public Class GameWindow
         Next
         ConsolidateSurvivorPhotoWidgets()
         StartPlay()
+        ' The view, and the diary's ways out of it, as the game opens; the last game may have left another.
+        RenderView()
         DoWatchUpdate(True)
     End Sub
 

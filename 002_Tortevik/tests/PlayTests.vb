@@ -26,9 +26,6 @@ Public Class PlayTests
         DataManager.GameObjectsWaitingPostLoad.Clear()
         SurvivorManager.OccupationsDatabase.Clear()
         SurvivorManager.LoadJobs()
-        ' The scripts set up their item sets once a run; each test's new game is a run of its own.
-        Dim itemSets = AppDomain.CurrentDomain.GetAssemblies.Select(Function(a) a.GetType("ItemSetHelper")).FirstOrDefault(Function(t) t IsNot Nothing)
-        itemSets?.GetField("initialised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
         DataManager.LoadingGame = loading
         If Not loading Then EditorTests.Run(GetType(GameManager), "SetGameMode", mode)
         CType(EditorTests.Member(GetType(GameManager), "GameLoadWorker"), ComponentModel.BackgroundWorker).WorkerReportsProgress = True
