@@ -79,7 +79,10 @@ Partial Public Class GameWindow
             task.AssignedSurvivors.Add(s)
             If Not task.ConditionsMet Then Continue For
             Dim stars As Integer = TaskManager.GetStarCountForTaskForSurvivor(s, task)
-            InterfaceManager.SharedContextMenuConfigurer.AddItem(task.Name & " " & New String("*"c, stars), New TaskView.TaskWidgetData With {.colorData = InterfaceManager.ColourFromPercentage(stars, 5)}, Sub() AssignTask(s, task))
+            Dim colour As Color = InterfaceManager.ColourFromPercentage(stars, 5)
+            InterfaceManager.SharedContextMenuConfigurer.AddItem(task.Name & " " & New String("*"c, stars), New TaskView.TaskWidgetData With {.colorData = colour}, Sub() AssignTask(s, task))
+            ' The renderer leaves white items without their dot, and the menu's items are white.
+            InterfaceManager.SharedContextMenu.Items(InterfaceManager.SharedContextMenu.Items.Count - 1).ForeColor = colour
         Next
         InterfaceManager.SharedContextMenu.Show(pn_Game, pn_Game.PointToClient(Cursor.Position))
     End Sub
