@@ -20,10 +20,10 @@ Partial Public Class GameWindow
 
     ''' <summary>Makes the diary's ways to the town map and the victory items, and follows the view's changes.</summary>
     Private Sub InitialiseViews()
-        ' A diary opened to read has neither.
-        Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink, .Visible = Not InterfaceManager.DiaryReadingMode}
+        ' RenderView shows them as the game opens.
+        Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
         AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
-        Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink, .Visible = map.Visible And GameManager.CurrentGameMode <> GameManager.GameModes.Survive}
+        Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink}
         AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
         AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
     End Sub

@@ -14,12 +14,6 @@ Partial Public Class GameWindow
     Private Sub StartPlay()
         RemoveHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
         AddHandler InterfaceManager.StateChangeCompleted, AddressOf ViewChanged
-        ' The diary's way to the town map, which the view changes hide and show.
-        If WidgetManager.GetWidget("Map") Is Nothing Then
-            Dim map As New Widget("Map", pn_Game, New Point(16, 680)) With {.Size = New Size(160, 40), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Color.White}
-            map.EnableGlowOnHover()
-            AddHandler map.Click, Sub() If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.Diary AndAlso Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
-        End If
         If Not DataManager.LoadingGame AndAlso Not InterfaceManager.DiaryReadingMode Then
             ' The town map, the supplies and the tasks' conditions start at the survivors' house.
             SetSelectedLocation(GameState.Locations.StartingLocation)
@@ -64,8 +58,8 @@ Partial Public Class GameWindow
 
 #Region "Task view"
     ''' <summary>
-    ''' The tasks the survivor can be set to where they are (their idle tasks they choose
-    ''' themselves), each with a dot coloured by the survivor's stars for it; the one chosen is the
+    ''' The tasks the survivor can be set to where they are (idle tasks they choose themselves),
+    ''' each with a dot coloured by the survivor's stars for it; the one chosen is the
     ''' survivor's task until it is done.
     ''' </summary>
     Public Sub ShowTaskMenu(s As SurvivorManager.Survivor)
