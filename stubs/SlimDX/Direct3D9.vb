@@ -493,9 +493,12 @@ Namespace SlimDX.Direct3D9
         End Function
 
         Public Shared Sub ToFile(texture As BaseTexture, fileName As String, format As ImageFileFormat)
-            SyncLock Gdi.Gate
-                texture.Bitmap.Save(fileName, Gdi.ToGdiFormat(format))
-            End SyncLock
+            ' Through System.IO, which maps the game's Windows paths under mono; GDI+ would not.
+            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
+                SyncLock Gdi.Gate
+                    texture.Bitmap.Save(fs, Gdi.ToGdiFormat(format))
+                End SyncLock
+            End Using
         End Sub
 
         Protected Overrides Sub OnDispose()
