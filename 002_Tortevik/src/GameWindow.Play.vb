@@ -46,6 +46,8 @@ Partial Public Class GameWindow
                 ElseIf InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.EndGame Then
                     InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.Diary)
                 End If
+            Case Keys.F12
+                DX9Renderer.TakePNGScreenshot(Me)
         End Select
         ForceRedraw()
     End Sub
