@@ -58,6 +58,20 @@ Partial Public Class GameWindow
         EventsManager.StartSimulation(60)
     End Sub
 
+    ''' <summary>
+    ''' With social sharing on, a written entry clicked on the diary's page is offered to be posted,
+    ''' unless a post is under way or the entry was shared already.
+    ''' </summary>
+    Private Sub pn_Game_MouseClick(sender As Object, e As MouseEventArgs) Handles pn_Game.MouseClick
+        Dim r = DiaryManager.Renderer
+        If Not GameManager.GameOptions.EnableSocialMediaIntegration OrElse InterfaceManager.GameViewState <> InterfaceManager.GameViewStates.Diary OrElse r.ViewingPageIndex < 0 OrElse r.ViewingPageIndex >= r.Pages.Count Then Exit Sub
+        Dim item = r.Pages(r.ViewingPageIndex).Items.FirstOrDefault(Function(i) TypeOf i.Entry Is DiaryManager.StaticDiaryEntry AndAlso i.Bounds.Contains(e.X - PageLocation.X, e.Y - PageLocation.Y))
+        If item Is Nothing OrElse SocialMediaManager.PostingInProgress OrElse SocialMediaManager.CheckIfDiaryEntryAlreadyShared(item.Entry) Then Exit Sub
+        If MessageBox.Show("Share this diary entry on Facebook?", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
+        item.Entry.SocialPostInProgress = True
+        SocialMediaManager.ShareDiaryEntryViaFacebook(item.Entry)
+    End Sub
+
 #Region "Task view"
     ''' <summary>
     ''' The tasks the survivor can be set to where they are (idle tasks they choose themselves),
