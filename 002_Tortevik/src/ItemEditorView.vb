@@ -326,9 +326,8 @@ Partial Public Class ItemEditorView
             End If
             If CurrentEditingItem.GetProperty(Of ItemManager.Item.ToolProperties) IsNot Nothing Then
                 Dim ToolProperties As ItemManager.Item.ToolProperties = CurrentEditingItem.GetProperty(Of ItemManager.Item.ToolProperties)
-                ' Comparing a number with Nothing tests for zero. Only when both protection
-                ' bonuses are zero is this treated as a real tool.
-                If ToolProperties.RangedProtectionBonus = Nothing And ToolProperties.MeleeProtectionBonus = Nothing Then 'Protection stuff uses toolproperty, but isn't an actual tool
+                ' Only when both protection bonuses are zero is this treated as a real tool.
+                If ToolProperties.RangedProtectionBonus = 0 And ToolProperties.MeleeProtectionBonus = 0 Then 'Protection stuff uses toolproperty, but isn't an actual tool
                     If Not tc_Properties.TabPages.Contains(ToolTabPage) Then tc_Properties.TabPages.Add(ToolTabPage)
                     check_ToolOnly.Checked = CurrentEditingItem.GetProperty(Of ItemManager.Item.WeaponProperties) Is Nothing
                     cb_NoiseOnUse.Enabled = True

@@ -77,9 +77,9 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>
-    ''' An item editor on a form, with a new weapon made through New item and its dialog.
+    ''' An item editor on a form, with a new item made through New item and its dialog's type button.
     ''' </summary>
-    Private Shared Function EditorWithNewWeapon() As ItemEditorView
+    Private Shared Function EditorWithNewItem(typeButton As String) As ItemEditorView
         Dim editor As New ItemEditorView
         Dim host As New Form With {.ClientSize = editor.Size}
         host.Controls.Add(editor)
@@ -87,7 +87,7 @@ Public Class EditorTests
         Dim chooser As New Timer With {.Interval = 50}
         AddHandler chooser.Tick, Sub()
                                      For Each f As Form In Application.OpenForms
-                                         If TypeOf f Is NewItemDialog Then chooser.Stop() : CType(Member(f, "btn_Weapon"), Button).PerformClick() : Exit For
+                                         If TypeOf f Is NewItemDialog Then chooser.Stop() : CType(Member(f, typeButton), Button).PerformClick() : Exit For
                                      Next
                                  End Sub
         chooser.Start()
@@ -97,7 +97,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub NewWeaponExportedAsPackImportsBackTheSame()
-        Dim editor = EditorWithNewWeapon()
+        Dim editor = EditorWithNewItem("btn_Weapon")
         CType(Member(editor, "tb_ItemName"), TextBox).Text = "Test spear"
         CType(Member(editor, "tb_ItemNamePlural"), TextBox).Text = "Test spears"
         CType(Member(editor, "nup_CloseCombat"), NumericUpDown).Value = 4
@@ -125,11 +125,21 @@ Public Class EditorTests
 
     <Fact>
     Public Sub SettingRarityForAllLocationsSetsEveryLocation()
-        Dim editor = EditorWithNewWeapon()
+        Dim editor = EditorWithNewItem("btn_Weapon")
         CType(Member(editor, "cb_SetRarityAll"), ComboBox).SelectedItem = "Rare"
         Dim item As ItemManager.Item = CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0)
         Assert.Equal([Enum].GetValues(GetType(LocationManager.LocationTypes)).Length - 3, item.DistributionRules.Count)
         Assert.All(item.DistributionRules, Sub(r) Assert.Equal(ItemManager.Item.ItemDistributionRule.Rarity.Rare, r.ItemRarity))
+    End Sub
+
+    <Fact>
+    Public Sub NewToolsToolOnlyBoxSwitchesItsWeaponPart()
+        Dim editor = EditorWithNewItem("btn_Tool")
+        Dim item As ItemManager.Item = CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0)
+        CType(Member(editor, "check_ToolOnly"), CheckBox).Checked = True
+        Assert.Null(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
+        CType(Member(editor, "check_ToolOnly"), CheckBox).Checked = False
+        Assert.NotNull(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
     End Sub
 
 End Class
