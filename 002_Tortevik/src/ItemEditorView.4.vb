@@ -141,7 +141,7 @@ Partial Public Class ItemEditorView
             If p.CanWrite AndAlso p.GetIndexParameters.Length = 0 AndAlso (TypeOf obj Is ItemManager.Item.ItemDistributionRule OrElse p.IsDefined(GetType(Core.Save), True)) Then
                 Dim Value As Object = p.GetValue(obj, Nothing)
                 If TypeOf Value Is List(Of String) Then
-                    node.SetAttribute(p.Name, String.Join("|", Value))
+                    node.SetAttribute(p.Name, String.Join("|", CType(Value, List(Of String))))
                 ElseIf Value IsNot Nothing AndAlso (TypeOf Value Is String OrElse TypeOf Value Is ItemManager.VariableInteger OrElse Value.GetType.IsPrimitive OrElse Value.GetType.IsEnum) Then
                     node.SetAttribute(p.Name, Convert.ToString(Value, CultureInfo.InvariantCulture))
                 End If

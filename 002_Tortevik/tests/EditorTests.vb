@@ -142,4 +142,18 @@ Public Class EditorTests
         Assert.NotNull(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
     End Sub
 
+    ''' <summary>Save changes writes the custom items file, which the editor made at the next start reads.</summary>
+    <Fact>
+    Public Sub SavedMedicineKeepsItsInjuriesAfterARestart()
+        DataManager.GameUserDataPath = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        Dim editor = EditorWithNewItem("btn_Medicine")
+        CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0).GetProperty(Of ItemManager.Item.MedicineProperties)().TreatsInjuries.AddRange({"broken arm", "burn"})
+        Run(editor, "ExportItems", Nothing, "")
+
+        Dim other As New ItemEditorView
+        Run(other, "ImportItems", CType(Nothing, String))
+        Dim medicine = CType(Member(other, "CustomItems"), ItemManager.ItemCollection)(0).GetProperty(Of ItemManager.Item.MedicineProperties)()
+        Assert.Equal({"broken arm", "burn"}, medicine.TreatsInjuries)
+    End Sub
+
 End Class
