@@ -473,13 +473,16 @@ Partial Public Class ItemEditorView
     End Sub
 
     ''' <summary>
-    ''' This clears the global item database and cached ratings first. Afterwards, only checked rows
-    ''' in lv_Items are added back, so an unchecked row, or one not currently listed, ends up
-    ''' absent.
+    ''' This clears the custom items from the global item database and the ratings first; the
+    ''' scripts' built-in items, which load once a run, stay and are rated again. Afterwards, only
+    ''' checked rows in lv_Items are added back, so an unchecked row, or one not currently listed,
+    ''' ends up absent.
     ''' </summary>
     Public Sub RefreshCustomItems()
-        ItemManager.ItemDatabase.Clear()
         ItemManager.ClearItemRatings()
+        For Each Item As ItemManager.Item In ItemManager.ItemDatabase.ToList
+            If Item.IsBuiltIn Then ItemManager.ProcessItemRatings(Item) Else ItemManager.ItemDatabase.Remove(Item)
+        Next
 
         For Each ListItem As ListViewItem In lv_Items.Items
             If ListItem.Checked Then
@@ -495,6 +498,7 @@ Partial Public Class ItemEditorView
                 End If
 
                 ItemManager.ItemDatabase.AddOne(CustomItem)
+                ItemManager.ProcessItemRatings(CustomItem)
             End If
         Next
     End Sub

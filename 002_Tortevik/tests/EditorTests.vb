@@ -156,4 +156,15 @@ Public Class EditorTests
         Assert.Equal({"broken arm", "burn"}, medicine.TreatsInjuries)
     End Sub
 
+    ''' <summary>The scripts' items, which the first game loaded, stay for the next when the custom items are saved.</summary>
+    <Fact>
+    Public Sub SavingCustomItemsKeepsTheBuiltInItems()
+        Dim builtIn As New ItemManager.Item("9mm round", "9mm rounds") With {.IsBuiltIn = True}
+        ItemManager.ItemDatabase.AddOne(builtIn)
+        Dim editor = EditorWithNewItem("btn_Weapon")
+        editor.RefreshCustomItems()
+        Assert.Contains(builtIn, ItemManager.ItemDatabase)
+        Assert.Contains(CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0), ItemManager.ItemDatabase)
+    End Sub
+
 End Class
