@@ -196,10 +196,10 @@ Public Class CustomContentManager
                         ' Textures that are already set, such as ones added during this
                         ' session, are kept rather than reloaded.
                         If element.Texture Is Nothing Then
-                            ' The Using releases the Bitmap, and with it the file lock that
-                            ' Bitmap.FromFile holds. That lets SaveCustomContent later delete
-                            ' and rewrite this file.
-                            Using bmp As Bitmap = Bitmap.FromFile(elementPath)
+                            ' Read through System.IO, which maps the Windows path under mono.
+                            ' The Using releases the stream and the Bitmap, and with them the
+                            ' file, so SaveCustomContent can later delete and rewrite it.
+                            Using fs As New FileStream(elementPath, FileMode.Open, FileAccess.Read), bmp As Bitmap = Bitmap.FromStream(fs)
                                 Dim bmpGraphic As Drawing.Graphics = DX9Renderer.CreateDrawableDX9Graphic(bmp.Size)
                                 bmpGraphic.DrawImageUnscaled(bmp, New Point(0, 0))
                                 element.Texture = DX9Renderer.FinaliseDrawableDX9Graphic(bmpGraphic)
