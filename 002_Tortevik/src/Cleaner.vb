@@ -135,7 +135,9 @@ Partial Public Class GameManager
 
             If toIgnore.Count = 0 Then
 
-                toIgnore.Add(GetType(SurvivorManager.Survivor), New List(Of String))
+                ' The portrait a survivor is made from is lent to it: a shared asset or a custom photo.
+                ' Both the property and its backing field are scanned, so both are named.
+                toIgnore.Add(GetType(SurvivorManager.Survivor), New List(Of String) From {"LoadingSurvivorPortraitTexture", "_LoadingSurvivorPortraitTexture"})
 
                 basicTypes.Add(GetType(System.Drawing.Region))
                 basicTypes.Add(GetType(System.Drawing.Drawing2D.GraphicsPath))

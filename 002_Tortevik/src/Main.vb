@@ -57,6 +57,7 @@ Public Class Main
         InterfaceManager.Initialise()
         InterfaceManager.InitialiseAssets()
         InterfaceManager.Animator.Initialise()
+        GameManager.Cleaner.Initialise()
         CustomContentManager.Initialise()
         SurvivorManager.LoadJobs()
         SurvivorManager.LoadCustomJobs()
