@@ -976,7 +976,7 @@ Partial Class ItemEditorView
         'ItemEditorView
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.Black
         Me.Controls.Add(Me.Label28)
         Me.Controls.Add(Me.Label25)
