@@ -201,7 +201,7 @@ Partial Class ItemEditorView
         Me.cb_TypeFilter.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.cb_TypeFilter.ForeColor = System.Drawing.Color.White
         Me.cb_TypeFilter.FormattingEnabled = True
-        Me.cb_TypeFilter.Items.AddRange(New Object() {"All types", "Weapons", "Tools", "Food", "Medicine", "Protection gear"})
+        Me.cb_TypeFilter.Items.AddRange(New Object() {"All types", "Weapons", "Tools", "Food", "Medicine", "Furniture", "Protection gear"})
         Me.cb_TypeFilter.Location = New System.Drawing.Point(88, 43)
         Me.cb_TypeFilter.Name = "cb_TypeFilter"
         Me.cb_TypeFilter.Size = New System.Drawing.Size(192, 21)

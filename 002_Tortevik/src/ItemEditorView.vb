@@ -84,7 +84,6 @@ Partial Public Class ItemEditorView
         cb_Ammunition.Items.Remove("None")
         cb_ReloadSpeed.Items.Remove("Average")
         cb_WornOnBody.Items.Remove("None")
-        cb_Value.Items.Remove("None")
         cb_Value.SelectedIndex = 0
         cb_MeleeDamageType.Items.Remove("Burning")
         cb_MeleeDamageType.SelectedIndex = 0
