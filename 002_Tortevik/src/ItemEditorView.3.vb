@@ -125,10 +125,10 @@ Partial Public Class ItemEditorView
     Private Sub tb_ItemName_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_ItemName.Leave
         tb_ItemName.Text = tb_ItemName.Text.Trim()
 
-        ' Validation is skipped while either name box still has focus, so moving between the
+        ' Validation is skipped when focus moves to either name box, so moving between the
         ' singular and plural boxes does not trigger it. On failure, focus goes back to the box
         ' being left.
-        If tb_ItemName.Focused = False And tb_ItemNamePlural.Focused = False Then
+        If ActiveControl IsNot tb_ItemName And ActiveControl IsNot tb_ItemNamePlural Then
             If AreNamesValid(False) = False Then tb_ItemName.Focus()
         End If
     End Sub
@@ -146,7 +146,7 @@ Partial Public Class ItemEditorView
     Private Sub tb_ItemNamePlural_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_ItemNamePlural.Leave
         tb_ItemNamePlural.Text = tb_ItemNamePlural.Text.Trim()
 
-        If tb_ItemName.Focused = False And tb_ItemNamePlural.Focused = False Then
+        If ActiveControl IsNot tb_ItemName And ActiveControl IsNot tb_ItemNamePlural Then
             If AreNamesValid(False) = False Then tb_ItemNamePlural.Focus()
         End If
     End Sub
