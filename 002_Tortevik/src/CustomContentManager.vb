@@ -44,8 +44,7 @@ Public Class CustomContentManager
         End Set
     End Property
     ''' <summary>
-    ''' These lists are only ever added to, so each element is handed out at most once while the
-    ''' program runs.
+    ''' Each element is handed out at most once a game; ClearGame empties these lists for the next.
     ''' </summary>
     Private Shared UsedSurvivorElements As New List(Of CustomContentElement)
     Private Shared UsedLocationElements As New List(Of CustomContentElement)
@@ -429,6 +428,13 @@ Public Class CustomContentManager
 
         ' Runs last so that the content folder path is already set.
         LoadCustomAssets()
+    End Sub
+    ''' <summary>
+    ''' A "Use in every game" photo comes back in the next game.
+    ''' </summary>
+    Public Shared Sub ClearGame()
+        UsedSurvivorElements.Clear()
+        UsedLocationElements.Clear()
     End Sub
     Public Shared Sub DeleteCustomAsset(ByVal key As String)
         ' The key must exist. The texture is disposed here, so callers must drop any reference

@@ -10,6 +10,7 @@ Partial Public Class GameManager
         SurvivorManager.ClearGame()
         ZombieManager.ClearGame()
         GameState.ClearGame()
+        CustomContentManager.ClearGame()
         SurvivorManager.SurvivorPool.Clear()
         SurvivorManager.DeadSurvivors.Clear()
         MapManager.GameMap = Nothing
