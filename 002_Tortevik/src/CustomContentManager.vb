@@ -44,8 +44,7 @@ Public Class CustomContentManager
         End Set
     End Property
     ''' <summary>
-    ''' These lists are only ever added to, so each element is handed out at most once while the
-    ''' program runs.
+    ''' Each element is handed out at most once a game; ClearGame empties these lists for the next.
     ''' </summary>
     Private Shared UsedSurvivorElements As New List(Of CustomContentElement)
     Private Shared UsedLocationElements As New List(Of CustomContentElement)
@@ -196,10 +195,10 @@ Public Class CustomContentManager
                         ' Textures that are already set, such as ones added during this
                         ' session, are kept rather than reloaded.
                         If element.Texture Is Nothing Then
-                            ' The Using releases the Bitmap, and with it the file lock that
-                            ' Bitmap.FromFile holds. That lets SaveCustomContent later delete
-                            ' and rewrite this file.
-                            Using bmp As Bitmap = Bitmap.FromFile(elementPath)
+                            ' Read through System.IO, which maps the Windows path under mono.
+                            ' The Using releases the stream and the Bitmap, and with them the
+                            ' file, so SaveCustomContent can later delete and rewrite it.
+                            Using fs As New FileStream(elementPath, FileMode.Open, FileAccess.Read), bmp As Bitmap = Bitmap.FromStream(fs)
                                 Dim bmpGraphic As Drawing.Graphics = DX9Renderer.CreateDrawableDX9Graphic(bmp.Size)
                                 bmpGraphic.DrawImageUnscaled(bmp, New Point(0, 0))
                                 element.Texture = DX9Renderer.FinaliseDrawableDX9Graphic(bmpGraphic)
@@ -429,6 +428,13 @@ Public Class CustomContentManager
 
         ' Runs last so that the content folder path is already set.
         LoadCustomAssets()
+    End Sub
+    ''' <summary>
+    ''' A "Use in every game" photo comes back in the next game.
+    ''' </summary>
+    Public Shared Sub ClearGame()
+        UsedSurvivorElements.Clear()
+        UsedLocationElements.Clear()
     End Sub
     Public Shared Sub DeleteCustomAsset(ByVal key As String)
         ' The key must exist. The texture is disposed here, so callers must drop any reference

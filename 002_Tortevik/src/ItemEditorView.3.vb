@@ -125,10 +125,10 @@ Partial Public Class ItemEditorView
     Private Sub tb_ItemName_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_ItemName.Leave
         tb_ItemName.Text = tb_ItemName.Text.Trim()
 
-        ' Validation is skipped while either name box still has focus, so moving between the
+        ' Validation is skipped when focus moves to either name box, so moving between the
         ' singular and plural boxes does not trigger it. On failure, focus goes back to the box
         ' being left.
-        If tb_ItemName.Focused = False And tb_ItemNamePlural.Focused = False Then
+        If ActiveControl IsNot tb_ItemName And ActiveControl IsNot tb_ItemNamePlural Then
             If AreNamesValid(False) = False Then tb_ItemName.Focus()
         End If
     End Sub
@@ -146,7 +146,7 @@ Partial Public Class ItemEditorView
     Private Sub tb_ItemNamePlural_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_ItemNamePlural.Leave
         tb_ItemNamePlural.Text = tb_ItemNamePlural.Text.Trim()
 
-        If tb_ItemName.Focused = False And tb_ItemNamePlural.Focused = False Then
+        If ActiveControl IsNot tb_ItemName And ActiveControl IsNot tb_ItemNamePlural Then
             If AreNamesValid(False) = False Then tb_ItemNamePlural.Focus()
         End If
     End Sub
@@ -473,13 +473,16 @@ Partial Public Class ItemEditorView
     End Sub
 
     ''' <summary>
-    ''' This clears the global item database and cached ratings first. Afterwards, only checked rows
-    ''' in lv_Items are added back, so an unchecked row, or one not currently listed, ends up
-    ''' absent.
+    ''' This clears the custom items from the global item database and the ratings first; the
+    ''' scripts' built-in items, which load once a run, stay and are rated again. Afterwards, only
+    ''' checked rows in lv_Items are added back, so an unchecked row, or one not currently listed,
+    ''' ends up absent.
     ''' </summary>
     Public Sub RefreshCustomItems()
-        ItemManager.ItemDatabase.Clear()
         ItemManager.ClearItemRatings()
+        For Each Item As ItemManager.Item In ItemManager.ItemDatabase.ToList
+            If Item.IsBuiltIn Then ItemManager.ProcessItemRatings(Item) Else ItemManager.ItemDatabase.Remove(Item)
+        Next
 
         For Each ListItem As ListViewItem In lv_Items.Items
             If ListItem.Checked Then
@@ -495,6 +498,7 @@ Partial Public Class ItemEditorView
                 End If
 
                 ItemManager.ItemDatabase.AddOne(CustomItem)
+                ItemManager.ProcessItemRatings(CustomItem)
             End If
         Next
     End Sub

@@ -77,9 +77,9 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>
-    ''' An item editor on a form, with a new weapon made through New item and its dialog.
+    ''' An item editor on a form, with a new item made through New item and its dialog's type button.
     ''' </summary>
-    Private Shared Function EditorWithNewWeapon() As ItemEditorView
+    Private Shared Function EditorWithNewItem(typeButton As String) As ItemEditorView
         Dim editor As New ItemEditorView
         Dim host As New Form With {.ClientSize = editor.Size}
         host.Controls.Add(editor)
@@ -87,7 +87,7 @@ Public Class EditorTests
         Dim chooser As New Timer With {.Interval = 50}
         AddHandler chooser.Tick, Sub()
                                      For Each f As Form In Application.OpenForms
-                                         If TypeOf f Is NewItemDialog Then chooser.Stop() : CType(Member(f, "btn_Weapon"), Button).PerformClick() : Exit For
+                                         If TypeOf f Is NewItemDialog Then chooser.Stop() : CType(Member(f, typeButton), Button).PerformClick() : Exit For
                                      Next
                                  End Sub
         chooser.Start()
@@ -97,7 +97,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub NewWeaponExportedAsPackImportsBackTheSame()
-        Dim editor = EditorWithNewWeapon()
+        Dim editor = EditorWithNewItem("btn_Weapon")
         CType(Member(editor, "tb_ItemName"), TextBox).Text = "Test spear"
         CType(Member(editor, "tb_ItemNamePlural"), TextBox).Text = "Test spears"
         CType(Member(editor, "nup_CloseCombat"), NumericUpDown).Value = 4
@@ -125,11 +125,46 @@ Public Class EditorTests
 
     <Fact>
     Public Sub SettingRarityForAllLocationsSetsEveryLocation()
-        Dim editor = EditorWithNewWeapon()
+        Dim editor = EditorWithNewItem("btn_Weapon")
         CType(Member(editor, "cb_SetRarityAll"), ComboBox).SelectedItem = "Rare"
         Dim item As ItemManager.Item = CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0)
         Assert.Equal([Enum].GetValues(GetType(LocationManager.LocationTypes)).Length - 3, item.DistributionRules.Count)
         Assert.All(item.DistributionRules, Sub(r) Assert.Equal(ItemManager.Item.ItemDistributionRule.Rarity.Rare, r.ItemRarity))
+    End Sub
+
+    <Fact>
+    Public Sub NewToolsToolOnlyBoxSwitchesItsWeaponPart()
+        Dim editor = EditorWithNewItem("btn_Tool")
+        Dim item As ItemManager.Item = CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0)
+        CType(Member(editor, "check_ToolOnly"), CheckBox).Checked = True
+        Assert.Null(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
+        CType(Member(editor, "check_ToolOnly"), CheckBox).Checked = False
+        Assert.NotNull(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
+    End Sub
+
+    ''' <summary>Save changes writes the custom items file, which the editor made at the next start reads.</summary>
+    <Fact>
+    Public Sub SavedMedicineKeepsItsInjuriesAfterARestart()
+        DataManager.GameUserDataPath = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        Dim editor = EditorWithNewItem("btn_Medicine")
+        CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0).GetProperty(Of ItemManager.Item.MedicineProperties)().TreatsInjuries.AddRange({"broken arm", "burn"})
+        Run(editor, "ExportItems", Nothing, "")
+
+        Dim other As New ItemEditorView
+        Run(other, "ImportItems", CType(Nothing, String))
+        Dim medicine = CType(Member(other, "CustomItems"), ItemManager.ItemCollection)(0).GetProperty(Of ItemManager.Item.MedicineProperties)()
+        Assert.Equal({"broken arm", "burn"}, medicine.TreatsInjuries)
+    End Sub
+
+    ''' <summary>The scripts' items, which the first game loaded, stay for the next when the custom items are saved.</summary>
+    <Fact>
+    Public Sub SavingCustomItemsKeepsTheBuiltInItems()
+        Dim builtIn As New ItemManager.Item("9mm round", "9mm rounds") With {.IsBuiltIn = True}
+        ItemManager.ItemDatabase.AddOne(builtIn)
+        Dim editor = EditorWithNewItem("btn_Weapon")
+        editor.RefreshCustomItems()
+        Assert.Contains(builtIn, ItemManager.ItemDatabase)
+        Assert.Contains(CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0), ItemManager.ItemDatabase)
     End Sub
 
 End Class
