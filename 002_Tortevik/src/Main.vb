@@ -278,11 +278,19 @@ Public Class Main
         InterfaceManager.GameWindow.OpenGame()
     End Sub
 
-    ''' <summary>A diary written out by a game, read in and shown in the game window to read.</summary>
+    ''' <summary>
+    ''' A diary written out by a game, read in and shown in the game window to read. A file that is
+    ''' not one is refused with a word, and the menu stays.
+    ''' </summary>
     Private Sub ReadDiary()
-        Using d As New OpenFileDialog
+        Using d As New OpenFileDialog With {.InitialDirectory = DataManager.GameUserDataPath, .Filter = "XML files (*.xml)|*.xml|All files (*.*)|*.*"}
             If d.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
-            DiaryManager.Import(d.FileName)
+            Try
+                DiaryManager.Import(d.FileName)
+            Catch ex As Exception
+                MessageBox.Show("""" & IO.Path.GetFileName(d.FileName) & """ is not a diary that can be read.", Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End Try
         End Using
         InterfaceManager.DiaryReadingMode = True
         ClearMenu()

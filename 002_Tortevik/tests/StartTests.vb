@@ -166,4 +166,42 @@ Public Class StartTests
         GameManager.GameOptions.MilitaryTimeFormat = before
     End Sub
 
+    ''' <summary>
+    ''' Read diary on the menu, answered with the player's options.cfg: the player is told, in the
+    ''' menu's message box, and the menu stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ReadDiaryRefusesAFileThatIsNoDiary()
+        Dim domain = AppDomain.CreateDomain("Diary", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf ReadOptionsAsDiary)
+            Assert.Equal("Tortevik", domain.GetData("told"))
+            Assert.True(domain.GetData("menu"))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub ReadOptionsAsDiary()
+        NewPlayerFolder()
+        Dim m As New Main
+        m.Show()
+        Dim answer As New Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                                        If f.GetType.Name = "MessageBoxForm" Then
+                                            AppDomain.CurrentDomain.SetData("told", f.Text)
+                                            f.Close()
+                                        ElseIf f.GetType.Name = "DialogForm" Then
+                                            f.Controls.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = IO.Path.Combine(DataManager.GameUserDataPath, "options.cfg")
+                                            f.AcceptButton.PerformClick()
+                                        End If
+                                    Next
+                                End Sub
+        WidgetManager.GetWidget("mainmenu_readdiary.png").PerformClick()
+        answer.Dispose()
+        AppDomain.CurrentDomain.SetData("menu", m.Visible AndAlso Not InterfaceManager.DiaryReadingMode AndAlso WidgetManager.GetWidget("mainmenu_readdiary.png") IsNot Nothing)
+        m.Close()
+    End Sub
+
 End Class
