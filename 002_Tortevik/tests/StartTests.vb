@@ -166,6 +166,30 @@ Public Class StartTests
         GameManager.GameOptions.MilitaryTimeFormat = before
     End Sub
 
+    <Fact>
+    Public Sub TheTextOptionsChosenInTheDialogAreReadBackFromTheirFile()
+        DataManager.GameUserDataPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "StartTests")).FullName
+        Dim names As String() = {"ZombieFlowRate", "ZombiesInLocation", "AmmoDistribution", "FoodDistribution", "MedicineDistribution", "SurvivorsFight"}
+        Dim chosen As New Dictionary(Of String, Object)
+        Using d As New OptionsDialog
+            d.Show()
+            For Each name In names
+                Dim box As Windows.Forms.ComboBox = d.Controls.Find(name, True).Single
+                box.SelectedIndex = box.Items.Count - 1
+                chosen(name) = box.SelectedItem
+            Next
+            d.Controls.OfType(Of Windows.Forms.Button).First.PerformClick()
+        End Using
+        For Each name In names
+            GetType(GameManager.GameOptions).GetProperty(name).SetValue(Nothing, "default", Nothing)
+        Next
+        GameManager.GameOptions.Load()
+        For Each name In names
+            Assert.Equal(chosen(name), GetType(GameManager.GameOptions).GetProperty(name).GetValue(Nothing, Nothing))
+            GetType(GameManager.GameOptions).GetProperty(name).SetValue(Nothing, "default", Nothing)
+        Next
+    End Sub
+
     ''' <summary>
     ''' Read diary on the menu, answered with the player's options.cfg: the player is told, in the
     ''' menu's message box, and the menu stays.
