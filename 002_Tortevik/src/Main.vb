@@ -35,6 +35,8 @@ Public Class Main
         ' Read first, as reading clears it: a restarted game has asked for updates already.
         Dim restarting As Boolean = Core.IsRestarting()
         GameManager.GameOptions.Load()
+        ' Started with -debug, the game is in developer mode and opens the debug window.
+        If My.Application.CommandLineArgs.Contains("-debug") Then DebugManager.InternalDebugOptions.DeveloperMode = True
         DebugManager.Initialise()
         If Not Core.CheckRequirements() Then Return False
         If Not restarting AndAlso Not GameManager.GameOptions.DisableUpdate Then Core.CheckForUpdates()
