@@ -183,7 +183,15 @@ Partial Public Class DebugWindow
                         Item.MarkAsFound(Location)
                     Next
                 Case sender Is btn_TriggerDilemma
-                    EventsManager.StartDilemma(cb_Dilemmas.Text, Location, Nothing)
+                    ' Handed to the simulation, which brings it up in the next turn, at the location and
+                    ' with the variables that the game's starters give: the survivors there arriving
+                    ' with its items (CoreFunctions' arrivals) and fighting its zombies (Overwhelmed).
+                    Dim Chosen As EventsManager.Dilemma = EventsManager.DilemmaDatabase(cb_Dilemmas.Text)
+                    Dim Here As New SurvivorManager.SurvivorCollection(Location.Survivors)
+                    Chosen.Location = Location
+                    Chosen.Variables = New Dictionary(Of String, Object) From {{"items", Location.GetAllItems}, {"arriving_ss", Here}, {"origin_loc", Location}, {"first_ss", Here},
+                        {"lagging_ss", New SurvivorManager.SurvivorCollection}, {"survivors", Here}, {"zombies", Location.GetZombies}, {"location", Location}}
+                    DebugManager.GeneralDebugOptions.DebugDilemma = Chosen
                 Case sender Is btn_AddZombiesToLocation
                     ' One more zombie in every room, listed in the town's zombies as seeding does.
                     For Each Room As LocationManager.Location.Room In Location.Rooms

@@ -3248,7 +3248,9 @@ Public Class EventsManager
                                             ElseIf DebugManager.GeneralDebugOptions.DebugDilemma IsNot Nothing Then
                                                 ' The debug dilemma is queued at the first dilemma
                                                 ' that does not fire here, then cleared, so it is
-                                                ' queued only once.
+                                                ' queued only once. Its conditions run first for what
+                                                ' they set up; it comes up whatever they answer.
+                                                DebugManager.GeneralDebugOptions.DebugDilemma.ConditionsMet()
                                                 UnresolvedDilemmas.Add(DebugManager.GeneralDebugOptions.DebugDilemma)
                                                 DebugManager.GeneralDebugOptions.DebugDilemma = Nothing
 

@@ -74,6 +74,29 @@ Public Class DebugTests
         Assert.IsType(Of ItemManager.ItemCollection)(GameState.Globals("TestGlobal"))
     End Sub
 
+    ''' <summary>
+    ''' Trigger dilemma hands the dilemma to the next turn's simulation, which brings it up with the
+    ''' variables of the selected location; its choice runs and the turn goes on.
+    ''' </summary>
+    <Fact>
+    Public Sub TriggerDilemmaBringsTheDilemmaUpInTheNextTurn()
+        PlayTests.MakeGame(False)
+        DebugManager.GeneralDebugOptions.DisableDilemmas = False
+        Dim window = ShowDebugWindowAt("tp_Cheats")
+        CType(Member(window, "cb_Dilemmas"), ComboBox).SelectedItem = "GirlScout"
+        CType(Member(window, "btn_TriggerDilemma"), Button).PerformClick()
+        Assert.DoesNotContain("[Cheat]", CType(Member(window, "tb_Debug"), RichTextBox).Text)
+        window.Dispose()
+
+        EditorTests.Run(InterfaceManager.GameWindow, "EndTurn")
+        PlayTests.WaitFor(Function() EventsManager.CurrentDilemma IsNot Nothing)
+        Assert.Equal("GirlScout", EventsManager.CurrentDilemma.ShortDescription)
+        Assert.Equal(GameState.Locations.SelectedLocation.Survivors.Count, CType(EventsManager.CurrentDilemma.Variables("arriving_ss"), SurvivorManager.SurvivorCollection).Count)
+        InterfaceManager.GameWindow.ChooseDilemmaOption(EventsManager.CurrentDilemma.ChildDilemmas(0))
+        PlayTests.WaitFor(Function() Not EventsManager.IsSimulationRunning)
+        Assert.False(EventsManager.IsSimulationRunning)
+    End Sub
+
     <Fact>
     Public Sub ImpromptuSimulationReportsItsResults()
         ' Without the game's data the name lists announce their failure in a message box.

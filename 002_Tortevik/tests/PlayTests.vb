@@ -19,7 +19,7 @@ Public Class PlayTests
     End Sub
 
     ''' <summary>The load worker's path, new or saved game, then the game window opens on it.</summary>
-    Private Shared Sub MakeGame(loading As Boolean, Optional mode As GameManager.GameModes = GameManager.GameModes.Rescue)
+    Friend Shared Sub MakeGame(loading As Boolean, Optional mode As GameManager.GameModes = GameManager.GameModes.Rescue)
         StartUpOnce()
         GameManager.ClearGame()
         ' What a load outside the worker left waiting would be finished on this game's map.
@@ -37,7 +37,7 @@ Public Class PlayTests
     ''' Waits, with the window's messages served, until done or 60 s pass; a message box is closed.
     ''' A modal loop, not DoEvents: that one does not return while the animator's frames keep coming.
     ''' </summary>
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
+    Friend Shared Sub WaitFor(done As Func(Of Boolean))
         Dim dismiss = DebugTests.DismissMessageBoxes(), until = Date.Now.AddSeconds(60)
         Using waiter As New Windows.Forms.Form With {.ShowInTaskbar = False, .StartPosition = Windows.Forms.FormStartPosition.Manual, .Location = New Drawing.Point(-200, -200), .Size = New Drawing.Size(10, 10)},
               check As New Windows.Forms.Timer With {.Interval = 20}
