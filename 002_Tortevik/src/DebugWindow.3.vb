@@ -226,6 +226,7 @@ Partial Public Class DebugWindow
         DebugManager.TownMapDebugOptions.MakeNoise = cb_MakeNoise.Checked
         DebugManager.TownMapDebugOptions.PlotCircle = cb_PlotCircle.Checked
         DebugManager.TownMapDebugOptions.SetMapSymbols = cb_MapSymbols.Checked
+        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.TownMap Then InterfaceManager.GameWindow.RenderView()
     End Sub
 
 #Region "Battles"

@@ -121,6 +121,21 @@ Partial Public Class GameWindow
             For Each s In GameState.Survivors.LivingSurvivors
                 If s.DestinationLocation IsNot Nothing AndAlso s.Location IsNot Nothing AndAlso s.Location.Building IsNot Nothing Then g.DrawLine(Pens.SteelBlue, s.Location.Building.EntryPoint, s.DestinationLocation.Building.EntryPoint)
             Next
+            ' The debug window's town map switches: the closed cells, the cells in front of each
+            ' building, each cell's zombies and noise, and the groups on the move with their paths.
+            For Each tb As MapManager.TownBit In map.GridInformation
+                Dim r As New Rectangle(tb.Location.X * cell, tb.Location.Y * cell, cell - 1, cell - 1)
+                If DebugManager.TownMapDebugOptions.DrawCollision AndAlso map.CollisionGrid(tb.Location.X, tb.Location.Y) = 0 Then g.FillRectangle(New SolidBrush(Color.FromArgb(80, Color.Black)), r)
+                If DebugManager.TownMapDebugOptions.DrawTownBits AndAlso tb.AdjacentBuilding IsNot Nothing Then g.DrawRectangle(Pens.Green, r)
+                If DebugManager.TownMapDebugOptions.DrawNoise AndAlso tb.Noise > 0 Then g.FillRectangle(New SolidBrush(Color.FromArgb(CInt(Math.Min(200, tb.Noise * 2)), Color.Orange)), r)
+                If DebugManager.TownMapDebugOptions.DrawZombieCounts AndAlso tb.Zombies.Count > 0 Then g.DrawString(tb.Zombies.Count.ToString, SystemFonts.DefaultFont, red, r.Location)
+            Next
+            If DebugManager.TownMapDebugOptions.DrawSurvivorGroups Then
+                For Each group In SurvivorManager.SurvivorMoveGroups.ToList
+                    If group.Path IsNot Nothing AndAlso group.Path.Count > 1 Then g.DrawLines(Pens.Blue, group.Path.ToArray)
+                    If group.CurrentTownBit IsNot Nothing Then g.DrawString(group.Survivors.Count.ToString, SystemFonts.DefaultFont, Brushes.Blue, group.CurrentTownBit.Location.X * cell, group.CurrentTownBit.Location.Y * cell)
+                Next
+            End If
         End Using
         g.FillRectangle(New SolidBrush(Color.FromArgb(230, Paper)), Strip)
         Dim selected As LocationManager.Location = GameState.Locations.SelectedLocation
@@ -139,8 +154,14 @@ Partial Public Class GameWindow
                                                                                       End Sub)
     End Sub
 
-    ''' <summary>Selects the location, or sends the move group there when it is another one.</summary>
+    ''' <summary>
+    ''' Selects the location, or sends the move group there when it is another one. With the debug
+    ''' window's Make noise on, the click makes a very loud noise in front of it first; with Plot
+    ''' circle, the cells that its zombie radius (1.5) reaches are painted into the noise.
+    ''' </summary>
     Private Sub ClickLocation(l As LocationManager.Location)
+        If DebugManager.TownMapDebugOptions.MakeNoise Then l.MakeNoise(MapManager.Loudness.VeryHigh)
+        If DebugManager.TownMapDebugOptions.PlotCircle Then l.GetZombiesInRadiusAroundLocation(1.5F, True)
         If MoveGroup.Count > 0 AndAlso l IsNot GameState.Locations.SelectedLocation Then SendMoveGroup(l)
         SetSelectedLocation(l)
         RenderView()
