@@ -239,7 +239,7 @@ Partial Public Class DebugWindow
         If Core.Scar = "DEVNO" Then
             Me.Close()
         ElseIf tc_DebugOptions.SelectedTab Is tp_Battle Then
-            pn_BattleLocation.Invalidate()
+            If Not DebugManager.GeneralDebugOptions.DisableBattleMap Then pn_BattleLocation.Invalidate()
         ElseIf tc_DebugOptions.SelectedTab Is tp_BattleResults Then
             Dim Text As New System.Text.StringBuilder
             For Each Result As KeyValuePair(Of LocationManager.Location, BattleManager.BattleResult) In BattleManager.CumulativeBattleResults.ToArray
