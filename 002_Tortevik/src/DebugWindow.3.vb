@@ -106,15 +106,15 @@ Partial Public Class DebugWindow
     End Sub
 
     ''' <summary>
-    ''' One node per public property, "Name: value". Collections list their elements, and other
-    ''' objects open one level further while depth remains.
+    ''' One node per public field and property, "Name: value". Collections list their elements, and
+    ''' other objects open one level further while depth remains.
     ''' </summary>
     Private Sub AddPropertyNodes(nodes As TreeNodeCollection, obj As Object, depth As Integer)
-        For Each p As PropertyInfo In obj.GetType.GetProperties
-            If p.GetIndexParameters.Length > 0 Then Continue For
+        For Each p As MemberInfo In obj.GetType.GetMembers.Where(Function(m) TypeOf m Is FieldInfo OrElse TypeOf m Is PropertyInfo)
+            If TypeOf p Is PropertyInfo AndAlso CType(p, PropertyInfo).GetIndexParameters.Length > 0 Then Continue For
             Dim Value As Object
             Try
-                Value = p.GetValue(obj, Nothing)
+                Value = If(TypeOf p Is FieldInfo, CType(p, FieldInfo).GetValue(obj), CType(p, PropertyInfo).GetValue(obj, Nothing))
             Catch ex As Exception
                 Value = ex.GetBaseException.Message
             End Try
