@@ -106,15 +106,15 @@ Partial Public Class DebugWindow
     End Sub
 
     ''' <summary>
-    ''' One node per public property, "Name: value". Collections list their elements, and other
-    ''' objects open one level further while depth remains.
+    ''' One node per public field and property, "Name: value". Collections list their elements, and
+    ''' other objects open one level further while depth remains.
     ''' </summary>
     Private Sub AddPropertyNodes(nodes As TreeNodeCollection, obj As Object, depth As Integer)
-        For Each p As PropertyInfo In obj.GetType.GetProperties
-            If p.GetIndexParameters.Length > 0 Then Continue For
+        For Each p As MemberInfo In obj.GetType.GetMembers.Where(Function(m) TypeOf m Is FieldInfo OrElse TypeOf m Is PropertyInfo)
+            If TypeOf p Is PropertyInfo AndAlso CType(p, PropertyInfo).GetIndexParameters.Length > 0 Then Continue For
             Dim Value As Object
             Try
-                Value = p.GetValue(obj, Nothing)
+                Value = If(TypeOf p Is FieldInfo, CType(p, FieldInfo).GetValue(obj), CType(p, PropertyInfo).GetValue(obj, Nothing))
             Catch ex As Exception
                 Value = ex.GetBaseException.Message
             End Try
@@ -183,7 +183,15 @@ Partial Public Class DebugWindow
                         Item.MarkAsFound(Location)
                     Next
                 Case sender Is btn_TriggerDilemma
-                    EventsManager.StartDilemma(cb_Dilemmas.Text, Location, Nothing)
+                    ' Handed to the simulation, which brings it up in the next turn, at the location and
+                    ' with the variables that the game's starters give: the survivors there arriving
+                    ' with its items (CoreFunctions' arrivals) and fighting its zombies (Overwhelmed).
+                    Dim Chosen As EventsManager.Dilemma = EventsManager.DilemmaDatabase(cb_Dilemmas.Text)
+                    Dim Here As New SurvivorManager.SurvivorCollection(Location.Survivors)
+                    Chosen.Location = Location
+                    Chosen.Variables = New Dictionary(Of String, Object) From {{"items", Location.GetAllItems}, {"arriving_ss", Here}, {"origin_loc", Location}, {"first_ss", Here},
+                        {"lagging_ss", New SurvivorManager.SurvivorCollection}, {"survivors", Here}, {"zombies", Location.GetZombies}, {"location", Location}}
+                    DebugManager.GeneralDebugOptions.DebugDilemma = Chosen
                 Case sender Is btn_AddZombiesToLocation
                     ' One more zombie in every room, listed in the town's zombies as seeding does.
                     For Each Room As LocationManager.Location.Room In Location.Rooms
@@ -218,6 +226,7 @@ Partial Public Class DebugWindow
         DebugManager.TownMapDebugOptions.MakeNoise = cb_MakeNoise.Checked
         DebugManager.TownMapDebugOptions.PlotCircle = cb_PlotCircle.Checked
         DebugManager.TownMapDebugOptions.SetMapSymbols = cb_MapSymbols.Checked
+        If InterfaceManager.GameViewState = InterfaceManager.GameViewStates.TownMap Then InterfaceManager.GameWindow.RenderView()
     End Sub
 
 #Region "Battles"
@@ -230,7 +239,7 @@ Partial Public Class DebugWindow
         If Core.Scar = "DEVNO" Then
             Me.Close()
         ElseIf tc_DebugOptions.SelectedTab Is tp_Battle Then
-            pn_BattleLocation.Invalidate()
+            If Not DebugManager.GeneralDebugOptions.DisableBattleMap Then pn_BattleLocation.Invalidate()
         ElseIf tc_DebugOptions.SelectedTab Is tp_BattleResults Then
             Dim Text As New System.Text.StringBuilder
             For Each Result As KeyValuePair(Of LocationManager.Location, BattleManager.BattleResult) In BattleManager.CumulativeBattleResults.ToArray
