@@ -15,6 +15,7 @@ Partial Public Class GameManager
         MapManager.GameMap = Nothing
         DiaryManager.DiaryEntries.Clear()
         ItemManager.GameModeStartingItems.Clear()
+        ItemManager.EquipmentLoadouts.Clear()
         SurvivorCausesOfDeath.Clear()
         _gameOver = False
         _victoryState = GameVictoryStates.None

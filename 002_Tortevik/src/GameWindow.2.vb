@@ -160,16 +160,26 @@ Partial Public Class GameWindow
 
     ''' <summary>
     ''' Sends the move group to the destination during the next turn with the raid action; the
-    ''' action's loadout of ammunition goes with them from their location's supplies.
+    ''' action's loadout goes with them from their location's supplies: its weapons and tools that
+    ''' are there, and its rounds as far as the supplies have them.
     ''' </summary>
     Public Sub SendMoveGroup(destination As LocationManager.Location)
         For Each s In MoveGroup
             Dim origin As LocationManager.Location = s.Location
             origin.RaidActions(destination) = MoveAction
             If ItemManager.EquipmentLoadouts.ContainsKey(MoveAction) AndAlso Not origin.MoveItemPools.ContainsKey(destination) Then
-                Dim names = ItemManager.EquipmentLoadouts(MoveAction).Select(Function(i) i.Name).ToList
                 Dim pool As New ItemManager.ItemCollection
-                pool.DumbAddRange(origin.GetAllItems.Where(Function(i) names.Contains(i.Name)).ToList)
+                For Each i In ItemManager.EquipmentLoadouts(MoveAction)
+                    Dim item As ItemManager.Item = i
+                    If Not item.Stacks Then
+                        If origin.GetAllItems.Contains(item) Then pool.Add(item)
+                    Else
+                        ' A stack of its own: the departure takes its quantity from the supplies by name.
+                        Dim rounds As ItemManager.Item = item.Clone(False)
+                        rounds.Quantity = Math.Min(item.Quantity, origin.GetAllItems.Where(Function(o) o.Name = item.Name).Sum(Function(o) o.Quantity))
+                        pool.Add(rounds)
+                    End If
+                Next
                 origin.MoveItemPools(destination) = pool
             End If
             LocationManager.SetNewLocationForCurrentMoveGroup(origin)
@@ -315,13 +325,14 @@ Partial Public Class GameWindow
     End Sub
 
     ''' <summary>
-    ''' The supplies of the selected location: a click marks an item for junk (or unmarks it),
-    ''' and each survivor there can be equipped with the best weapon at hand.
+    ''' The supplies of the selected location: a click marks an item for junk (or unmarks it), and
+    ''' its "+" puts it in the loadout of the raid action shown on the right (the town map's), which
+    ''' a group sent with that action takes along; a click on the loadout's entry takes it out.
     ''' </summary>
     Private Sub DrawSupplies(g As Graphics)
         Dim l As LocationManager.Location = GameState.Locations.SelectedLocation
         If l Is Nothing Then Exit Sub
-        g.DrawString(l.Name & ": supplies (click to junk)", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 40, 30)
+        g.DrawString(l.Name & ": supplies (click to junk, + for the raid)", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 40, 30)
         Dim y As Integer = 70
         For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(27)
             Dim item As ItemManager.Item = i
@@ -329,26 +340,45 @@ Partial Public Class GameWindow
                                                                                                                   item.MarkForJunk = Not item.MarkForJunk
                                                                                                                   RenderView()
                                                                                                               End Sub)
+            AddViewButton("+", New Point(470, y), Sub()
+                                                      ToggleLoadoutItem(MoveAction, item)
+                                                      RenderView()
+                                                  End Sub)
             y += 23
         Next
-        y = 70
-        For Each s In l.Survivors.ToList
-            Dim survivor As SurvivorManager.Survivor = s
-            AddViewButton(s.Name & ": " & String.Join(", ", s.Items.Select(Function(i) i.Name)) & "  [equip]", New Point(520, y), Sub()
-                                                                                                                                    EquipSurvivor(survivor)
-                                                                                                                                    RenderView()
-                                                                                                                                End Sub)
-            y += 30
+        AddViewButton("Raid: " & MoveAction.ToString, New Point(520, 70), Sub()
+                                                                              MoveAction = CType((MoveAction + 1) Mod [Enum].GetValues(GetType(LocationManager.RaidActions)).Length, LocationManager.RaidActions)
+                                                                              RenderView()
+                                                                          End Sub)
+        If Not ItemManager.EquipmentLoadouts.ContainsKey(MoveAction) Then Exit Sub
+        y = 100
+        For Each i In ItemManager.EquipmentLoadouts(MoveAction).ToList
+            Dim item As ItemManager.Item = i
+            AddViewButton("- " & i.Name & If(i.Stacks, " x" & i.Quantity, ""), New Point(520, y), Sub()
+                                                                                                      ToggleLoadoutItem(MoveAction, item)
+                                                                                                      RenderView()
+                                                                                                  End Sub)
+            y += 23
         Next
     End Sub
 
-    ''' <summary>The survivor takes the best weapon among their location's supplies, which carry it no more.</summary>
-    Public Shared Sub EquipSurvivor(s As SurvivorManager.Survivor)
-        Dim l As LocationManager.Location = s.Location
-        If Not New ItemManager.Equipper(l.GetAllItems, ItemManager.Item.GameItemTypes.Weapon, "AccuracyNear").Equip(s) Then Exit Sub
-        For Each i In s.Items.ToList
-            If l.GetAllItems.Contains(i) Then l.RemoveItem(i)
-        Next
+    ''' <summary>
+    ''' Puts the item in the raid action's loadout (ItemManager.EquipmentLoadouts), or takes out what
+    ''' the loadout holds of it. A weapon or tool goes itself, the action in its LoadoutGroups, which
+    ''' its save keeps; rounds go as a stack of their own, as many as the stack clicked holds, which
+    ''' the game's save keeps by their type (GameManager.StateInformation).
+    ''' </summary>
+    Public Shared Sub ToggleLoadoutItem(action As LocationManager.RaidActions, item As ItemManager.Item)
+        If Not ItemManager.EquipmentLoadouts.ContainsKey(action) Then ItemManager.EquipmentLoadouts.Add(action, New ItemManager.ItemCollection)
+        Dim loadout As ItemManager.ItemCollection = ItemManager.EquipmentLoadouts(action)
+        Dim held As ItemManager.Item = loadout.FirstOrDefault(Function(i) i Is item OrElse (item.Stacks AndAlso i.Name = item.Name))
+        If held IsNot Nothing Then
+            loadout.Remove(held)
+            held.LoadoutGroups.Remove(action)
+        Else
+            If Not item.Stacks Then item.LoadoutGroups.Add(action)
+            loadout.Add(item)
+        End If
     End Sub
 
     ''' <summary>The victory items found so far, each with its text, over the whole page: the photos come back with the diary.</summary>

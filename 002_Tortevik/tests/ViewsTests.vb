@@ -140,16 +140,29 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
-    Public Sub AnEquippedWeaponIsCarriedAndLeavesTheSupplies()
+    Public Sub ALoadoutSetInTheSuppliesGoesWithARaidInItsPool()
         Dim s = SurvivorAtHome("Cy")
         Dim axe As New ItemManager.Item("Test axe", "Test axes")
         axe.AddProperty(New ItemManager.Item.WeaponProperties With {.AccuracyNear = 5})
         Home.AddItem(axe)
+        Home.AddItem(New ItemManager.Item("Test round", "Test rounds") With {.Stacks = True, .Quantity = 12})
+        Dim school As New LocationManager.Location With {.Name = "School"}
 
-        GameWindow.EquipSurvivor(s)
+        ' Each supply's "+" in the supplies view.
+        For Each i In Home.GetAllItems.ToList
+            GameWindow.ToggleLoadoutItem(LocationManager.RaidActions.Breach, i)
+        Next
+        With InterfaceManager.GameWindow
+            .MoveAction = LocationManager.RaidActions.Breach
+            .MoveGroup.Add(s)
+            .SendMoveGroup(school)
+        End With
+        Dim group As New SurvivorManager.SurvivorGroup With {.StartLocation = Home, .EndLocation = school}
+        EditorTests.Run(GetType(SurvivorManager), "SortOutSurvivorMoveGroupItems", group)
 
-        Assert.Contains(axe, s.Items)
-        Assert.DoesNotContain(axe, Home.GetAllItems)
+        Assert.Contains(axe, group.ItemPool)
+        Assert.Equal(12, group.ItemPool.GetItemWithName("Test round").Quantity)
+        Assert.Empty(Home.GetAllItems)
     End Sub
 
     <Fact>
