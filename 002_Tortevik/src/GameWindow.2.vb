@@ -239,9 +239,10 @@ Partial Public Class GameWindow
         ''' diary comes back and the simulation resumes.
         ''' </summary>
         Public Sub Decide(accept As Boolean)
+            ' What they carry is told either way: the scripts' rejection names it too.
+            Dim hasClue As Boolean = False
+            Dim items As ItemManager.ItemCollection = SurvivorManager.GetNewSurvivorItems(Survivor, hasClue)
             If accept Then
-                Dim hasClue As Boolean = False
-                Dim items As ItemManager.ItemCollection = SurvivorManager.GetNewSurvivorItems(Survivor, hasClue)
                 SurvivorManager.ProcessNewSurvivorAccepted(Survivor, items, hasClue)
             Else
                 SurvivorManager.ProcessNewSurvivorRejected(Survivor)

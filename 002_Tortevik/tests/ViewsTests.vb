@@ -140,6 +140,24 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub ARejectedSurvivorIsToldWhatTheyCarriedAsAnAcceptedOneIs()
+        ' As the scripts: the offer notes what the survivor carries, and the rejection names it.
+        Dim offer As SurvivorManager.OnNewSurvivorItemsCreatedEventHandler = Sub(s, ByRef items, ByRef clue) s.CustomValues("items_carried") = ItemManager.Item.GameItemTypes.Food
+        Dim named As Object = Nothing
+        Dim reject As SurvivorManager.OnNewSurvivorRejectedEventHandler = Sub(s) named = s.CustomValues("items_carried")
+        AddHandler SurvivorManager.OnNewSurvivorItemsCreated, offer
+        AddHandler SurvivorManager.OnNewSurvivorRejected, reject
+        Try
+            InterfaceManager.GameWindow.NewSurvivorView.SetNewSurvivor(New SurvivorManager.Survivor With {.Name = "Bob"})
+            InterfaceManager.GameWindow.NewSurvivorView.Decide(False)
+        Finally
+            RemoveHandler SurvivorManager.OnNewSurvivorItemsCreated, offer
+            RemoveHandler SurvivorManager.OnNewSurvivorRejected, reject
+        End Try
+        Assert.Equal(ItemManager.Item.GameItemTypes.Food, named)
+    End Sub
+
+    <Fact>
     Public Sub ALoadoutSetInTheSuppliesGoesWithARaidInItsPool()
         Dim s = SurvivorAtHome("Cy")
         Dim axe As New ItemManager.Item("Test axe", "Test axes")
