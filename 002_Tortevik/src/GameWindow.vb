@@ -38,6 +38,11 @@ Public Class GameWindow
 
         Public Sub SetNewSurvivor(s As SurvivorManager.Survivor)
             Survivor = s
+            ' What each of the group would start with them, should they join (AddPoolSurvivorToGame).
+            SurvivorManager.StoredRelationshipScoresForNewSurvivor.Clear()
+            For Each other In GameState.Survivors.LivingSurvivors
+                SurvivorManager.StoredRelationshipScoresForNewSurvivor(other) = SurvivorManager.GetNewRelationshipScore(s, other)
+            Next
             InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.NewSurvivor)
         End Sub
     End Class

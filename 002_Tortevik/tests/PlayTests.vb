@@ -108,6 +108,29 @@ Public Class PlayTests
         Assert.False(IO.File.Exists(DataManager.SavedGamePath))
     End Sub
 
+    <Fact>
+    Public Sub ASecondNewcomerAfterAnAcceptedOneIsShown()
+        MakeGame(False)
+        ' One survivor and newcomers to find, as a survive game has.
+        For Each s In GameState.Survivors.AllSurvivors.Skip(1).ToList
+            s.Kill("test")
+        Next
+        SurvivorManager.GenerateSurvivorPool()
+        For Each s In SurvivorManager.SurvivorPool.Take(2).ToList
+            ' Found at the house, as the scripts' search finds a newcomer.
+            s.CustomValues("found_location") = GameState.Locations.StartingLocation
+            s.CustomValues("discoverers") = New SurvivorManager.SurvivorCollection
+            s.CustomValues("attracted") = True
+            SurvivorManager.PreparePoolSurvivorForNewSurvivorView(s)
+            InterfaceManager.GameWindow.NewSurvivorView.SetNewSurvivor(s)
+            ' The story on their page.
+            Assert.NotEmpty(SurvivorManager.GetNewSurvivorBiography(s))
+            InterfaceManager.GameWindow.NewSurvivorView.Decide(True)
+        Next
+        ' Left as a player leaves, so that the next game shows none of their photos.
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+    End Sub
+
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         GameManager.ClearGame()
