@@ -24,7 +24,13 @@ Partial Public Class GameWindow
         Dim map As New Widget("Map", pn_Game, New Point(16, 736)) With {.Size = New Size(110, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Town map", .TextColour = Ink}
         AddHandler map.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.TownMap)
         Dim victory As New Widget("VictoryItems", pn_Game, New Point(140, 736)) With {.Size = New Size(130, 26), .Font = InterfaceManager.HandwritingFont, .Text = "Victory items", .TextColour = Ink}
-        AddHandler victory.Click, Sub() If Not EventsManager.IsSimulationRunning Then InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
+        AddHandler victory.Click, Sub()
+                                      If EventsManager.IsSimulationRunning Then Exit Sub
+                                      InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.VictoryItems)
+                                      ' The change to the view completes once this has played (InterfaceManager.AnimationWatcher).
+                                      InterfaceManager.Animator.AddNewAnimation("ShiftViewToVictoryItems", Function() True)
+                                      InterfaceManager.Animator.PlayAnimation("ShiftViewToVictoryItems")
+                                  End Sub
         AddHandler InterfaceManager.StateChangeCompleted, Sub(n, o) If InvokeRequired Then Invoke(New MethodInvoker(AddressOf RenderView)) Else RenderView()
     End Sub
 
