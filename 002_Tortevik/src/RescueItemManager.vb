@@ -48,7 +48,10 @@ Public Class RescueItemManager
         ''' <summary>The game the item belongs to: "rescue" or "repair".</summary>
         Public RescueItemGroup As String
         Public Dock As RescueItemDockings
-        ''' <summary>The widget that shows the item once discovered, made by the game window.</summary>
+        ''' <summary>
+        ''' The item as it shows once discovered; a note in a game has its text written on it. The
+        ''' diary's notes and photos take its texture.
+        ''' </summary>
         Public UIWidget As Widget
 
         Private _sourceModule As String
@@ -66,6 +69,7 @@ Public Class RescueItemManager
             Me.Texture = texture
             Me.Font = font
             RescueItemGroup = group
+            UIWidget = New Widget("RescueItem_" & name, Nothing, Point.Empty, texture) With {.Visible = False}
         End Sub
 
         ''' <summary>The script library the item was loaded from.</summary>
@@ -92,8 +96,19 @@ Public Class RescueItemManager
         Public Sub AddToCurrentGame(Optional discover As Boolean = False)
             _isInGame = True
             _onGameAdd.Invoke(Me)
+            If RescueItemType = RescueItemTypes.Note AndAlso Texture IsNot Nothing Then UIWidget.Texture = WrittenTexture()
             If discover Then Me.Discover()
         End Sub
+
+        ''' <summary>The item's texture with its text written on it, within its margins, in its font.</summary>
+        Private Function WrittenTexture() As DX9Renderer.TexturePlus
+            Dim g As Graphics = DX9Renderer.CreateDrawableDX9Graphic(Texture.Width, Texture.Height)
+            Using b As Bitmap = Texture.ToGDIPlusBitmap
+                g.DrawImage(b, 0, 0, Texture.Width, Texture.Height)
+            End Using
+            g.DrawString(Text, InterfaceManager.GameFontToFont(Font), Brushes.Black, New RectangleF(Offset.Left, Offset.Top, Texture.Width - Offset.Horizontal, Texture.Height - Offset.Vertical))
+            Return DX9Renderer.FinaliseDrawableDX9Graphic(g)
+        End Function
 
         ''' <summary>
         ''' Lists the item as discovered and shows its widget, animating it in when animate is set.
