@@ -167,6 +167,13 @@ Public Class GameWindow
         SetKeyHeld(e, False)
     End Sub
 
+    ''' <summary>Keys let go in another window, such as a script's message box, are held no more.</summary>
+    Private Sub GameWindow_LostFocus(sender As Object, e As EventArgs) Handles Me.LostFocus
+        For Each k In KeysHeld.Keys.ToList
+            KeysHeld(k) = False
+        Next
+    End Sub
+
     ''' <summary>The modifiers count as keys of their own, as the chords name them (Keys.Shift).</summary>
     Private Sub SetKeyHeld(e As KeyEventArgs, held As Boolean)
         KeysHeld(e.KeyCode) = held
