@@ -38,6 +38,11 @@ Public Class GameWindow
 
         Public Sub SetNewSurvivor(s As SurvivorManager.Survivor)
             Survivor = s
+            ' What each of the group would start with them, should they join (AddPoolSurvivorToGame).
+            SurvivorManager.StoredRelationshipScoresForNewSurvivor.Clear()
+            For Each other In GameState.Survivors.LivingSurvivors
+                SurvivorManager.StoredRelationshipScoresForNewSurvivor(other) = SurvivorManager.GetNewRelationshipScore(s, other)
+            Next
             InterfaceManager.SetGameViewState(InterfaceManager.GameViewStates.NewSurvivor)
         End Sub
     End Class
@@ -160,6 +165,13 @@ Public Class GameWindow
 
     Private Sub GameWindow_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
         SetKeyHeld(e, False)
+    End Sub
+
+    ''' <summary>Keys let go in another window, such as a script's message box, are held no more.</summary>
+    Private Sub GameWindow_LostFocus(sender As Object, e As EventArgs) Handles Me.LostFocus
+        For Each k In KeysHeld.Keys.ToList
+            KeysHeld(k) = False
+        Next
     End Sub
 
     ''' <summary>The modifiers count as keys of their own, as the chords name them (Keys.Shift).</summary>
