@@ -377,7 +377,12 @@ Public Class DataManager
                 End If
                 Dim collection As Object = CreateObject(t)
                 For i = 0 To items.Count - 1 Step If(kind = "d", 2, 1)
-                    If kind = "d" Then collection.Add(items(i), items(i + 1)) Else collection.Add(items(i))
+                    ' A key that reads back as Nothing (a survivor who died, whose ToGlobal is -1) has no entry.
+                    If kind = "d" Then
+                        If items(i) IsNot Nothing Then collection.Add(items(i), items(i + 1))
+                    Else
+                        collection.Add(items(i))
+                    End If
                 Next
                 Return collection
             Case Else

@@ -38,6 +38,8 @@ Public Class DataManagerTests
         SurvivorManager.Survivors.Add(survivor)
         house.Survivors.Add(survivor)
         GameState.Globals("target") = farm
+        ' The scripts key what they keep by survivor; one who died since is in no list of the save.
+        GameState.Globals("gear") = New Dictionary(Of SurvivorManager.Survivor, Integer) From {{survivor, 1}, {New SurvivorManager.Survivor, 2}}
 
         DataManager.SaveGame()
         ' The game writes the diary's file with every diary update; the saved game reads it back.
@@ -55,6 +57,7 @@ Public Class DataManagerTests
         Assert.Equal(4, ZombieManager.Zombies(0).Aggression)
         Dim loadedSurvivor = Assert.Single(SurvivorManager.Survivors)
         Assert.Same(loadedSurvivor, loadedHouse.Survivors(0))
+        Assert.Same(loadedSurvivor, Assert.Single(DirectCast(GameState.Globals("gear"), Dictionary(Of SurvivorManager.Survivor, Integer))).Key)
         Assert.Equal(33, loadedSurvivor.Age)
         Dim loadedInjury = Assert.Single(loadedSurvivor.Injuries)
         Assert.Equal(36.5F, loadedInjury.InjuryDurationInHours)
