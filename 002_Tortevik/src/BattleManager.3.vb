@@ -63,8 +63,8 @@ Partial Public Class BattleManager
         End If
 
         ' MaxTargets is reduced by one because the loop bound below is inclusive: a weapon with
-        ' MaxTargets 3 runs k = 0, 1, 2, which is three attacks.
-        Dim maxTargets As Integer = weaponProperty.MaxTargets - 1
+        ' MaxTargets 3 runs k = 0, 1, 2, which is three attacks. A weapon without a count (0) strikes one.
+        Dim maxTargets As Integer = Math.Max(weaponProperty.MaxTargets, 1) - 1
 
         Dim targetsToHit As Integer = maxTargets
 

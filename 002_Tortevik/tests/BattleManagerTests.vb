@@ -70,6 +70,16 @@ Public Class BattleManagerTests
     End Sub
 
     <Fact>
+    Public Sub AnUnarmedSurvivorStrikesTheZombie()
+        ' Fists, like every weapon the scripts give no target count, strike one target.
+        Dim s = NewSurvivor(0)
+        Dim zombies As New ZombieManager.ZombieCollection
+        zombies.Add(New ZombieManager.Zombie(True) With {.Simulated = True, .AccuracyPenalty = 1})
+        Dim br = BattleManager.DoImpromptuBattleSimulation(New SurvivorManager.SurvivorCollection({s}), zombies, Nothing, 5)
+        Assert.NotEmpty(br.SurvivorBattleResults(s).AttacksAgainstZombiesResults)
+    End Sub
+
+    <Fact>
     Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
         Dim far = NewSurvivor(3), near = NewSurvivor(1)
         Dim both As New SurvivorManager.SurvivorCollection({far, near})
