@@ -318,11 +318,11 @@ Partial Public Class BattleManager
                     'this loop will be iterated over and over again until all survivors have been sorted
                     For Each rsElem As BestRoomElement In bestRoomsQ
                         Dim rset As LocationManager.Location.Room = rsElem.Room
-                        ' Only the first group enumerated (dictLevel 0) records rooms. A room goes
-                        ' into roomGroups if that group's key is the leader, otherwise into
-                        ' scoutGroup. The first room it walks is the top-ranked one, so
-                        ' roomGroups(0) is the room named in the narrative.
-                        If dictLevel = 0 Then
+                        ' Only the first two groups enumerated record rooms: the leader's (always
+                        ' dictLevel 0) into roomGroups, the next into scoutGroup. The first room
+                        ' each walks is its top-ranked one, so roomGroups(0) and scoutGroup(0) are
+                        ' the rooms named in the narrative.
+                        If dictLevel <= 1 Then
                             'for level 0 entries, it is a middle ground between aggressor and passive
                             If leaderFollowers.Key Is s Then
                                 roomGroups.Add(rset)

@@ -80,6 +80,27 @@ Public Class BattleManagerTests
     End Sub
 
     <Fact>
+    Public Sub SurvivorsWhoDoNotFollowTheLeaderArePlacedAndTold()
+        Dim l As New LocationManager.Location
+        For i = 1 To 3
+            l.Rooms.Add(New LocationManager.Location.Room With {.RoomSize = LocationManager.Location.Room.RoomSizes.Large})
+        Next
+        Dim ss = {NewSurvivor(0), NewSurvivor(0), NewSurvivor(0)}
+        l.Survivors.AddRange(ss)
+        ' Nobody gets on with anybody, so nobody follows the leader.
+        SurvivorManager.Relationships.Clear()
+        For Each a In ss
+            For Each b In ss
+                If a IsNot b Then SurvivorManager.Relationships.Add(New SurvivorManager.Relationship(a, b) With {.Score = 0})
+            Next
+        Next
+        Dim br As New BattleManager.BattleResult
+        Assert.True(BattleManager.PositionSurvivorsWithinLocation(l, br))
+        Assert.Equal(3, l.Rooms.Sum(Function(r) r.Survivors.Count))
+        Assert.Contains(br.SurvivorCombatGroupStrings, Function(t) t.Contains("seeking refuge in the "))
+    End Sub
+
+    <Fact>
     Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
         Dim far = NewSurvivor(3), near = NewSurvivor(1)
         Dim both As New SurvivorManager.SurvivorCollection({far, near})
