@@ -5,11 +5,12 @@ Partial Public Class GameManager
     ''' made or the saved one loaded in its place.
     ''' </summary>
     Public Shared Sub ClearGame()
+        ' The Globals first: the dilemmas' set-up in EventsManager.ClearGame writes its own.
+        GameState.ClearGame()
         EventsManager.ClearGame()
         LocationManager.ClearGame()
         SurvivorManager.ClearGame()
         ZombieManager.ClearGame()
-        GameState.ClearGame()
         SurvivorManager.SurvivorPool.Clear()
         SurvivorManager.DeadSurvivors.Clear()
         MapManager.GameMap = Nothing
@@ -17,6 +18,7 @@ Partial Public Class GameManager
         ItemManager.GameModeStartingItems.Clear()
         SurvivorCausesOfDeath.Clear()
         _gameOver = False
+        EventsManager.EngageSimulation()
         _victoryState = GameVictoryStates.None
         DataManager.ResultsSent = False
         RecordKeeper.Clear()

@@ -108,6 +108,18 @@ Public Class PlayTests
         Assert.False(IO.File.Exists(DataManager.SavedGamePath))
     End Sub
 
+    <Fact>
+    Public Sub ANewGameAfterALostOneHasItsDilemmasSetUpAndItsTurnsRun()
+        MakeGame(False)
+        GameManager.LoseGame()
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(False)
+        Assert.Equal(False, GameState.Globals("GirlScout_Bitten"))
+        Dim s = GameState.Survivors.AllSurvivors.First, hunger = s.Hunger
+        EndTurn()
+        Assert.NotEqual(hunger, s.Hunger)
+    End Sub
+
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         GameManager.ClearGame()
