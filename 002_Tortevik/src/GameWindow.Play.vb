@@ -81,11 +81,14 @@ Partial Public Class GameWindow
         InterfaceManager.SharedContextMenu.Show(pn_Game, pn_Game.PointToClient(Cursor.Position))
     End Sub
 
-    ''' <summary>The survivor leaves their task for this one, joining whoever already does it there.</summary>
+    ''' <summary>
+    ''' The survivor leaves their task for this one, joining whoever already does it there. A task
+    ''' left with nobody leaves the location's active tasks.
+    ''' </summary>
     Private Shared Sub AssignTask(s As SurvivorManager.Survivor, task As TaskManager.Task)
         s.StopPerformingIdleTask()
-        For Each t In s.Location.ActiveTasks
-            t.AssignedSurvivors.Remove(s)
+        For Each t In s.Location.ActiveTasks.ToList
+            If t.AssignedSurvivors.Remove(s) AndAlso t.AssignedSurvivors.Count = 0 Then s.Location.ActiveTasks.Remove(t)
         Next
         Dim same = s.Location.ActiveTasks.FirstOrDefault(Function(t) t.Name = task.Name)
         If same Is Nothing Then s.Location.ActiveTasks.Add(task) Else same.AssignedSurvivors.Add(s)

@@ -82,6 +82,18 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub ATaskItsOnlySurvivorLeavesIsNoLongerRun()
+        MakeGame(False)
+        Dim s = GameState.Survivors.AllSurvivors.First
+        For Each pick In {True, False}
+            InterfaceManager.GameWindow.ShowTaskMenu(s)
+            InterfaceManager.SharedContextMenu.Items.Cast(Of Windows.Forms.ToolStripItem).First(Function(i) i.Text.StartsWith("CreateDistraction") = pick).PerformClick()
+        Next
+        Assert.NotEqual("CreateDistraction", s.AssignedToTask.Name)
+        Assert.DoesNotContain(s.Location.ActiveTasks, Function(t) t.Name = "CreateDistraction")
+    End Sub
+
+    <Fact>
     Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
         MakeGame(False)
         EndTurn()
