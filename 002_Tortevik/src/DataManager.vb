@@ -164,6 +164,8 @@ Public Class DataManager
         End If
         saver.Save("DilemmaTrackers", dilemmas)
         saver.SaveGlobal("Globals", GameState.Globals.BaseDictionary)
+        saver.Save("RescueItems", RescueItemManager.RescueItemDatabase.Values.Where(Function(r) r.IsInGame).Select(Function(r) r.ToGlobal).ToList)
+        saver.Save("DiscoveredRescueItems", RescueItemManager.DiscoveredRescueItems.Select(Function(r) r.ToGlobal).ToList)
         ' Last, because the objects above add their images while they are written.
         saver.Save("Images", CurrentSavedGame.Assets.ToDictionary(Function(a) a.Key, Function(a) TextureToPNGXML(a.Value)))
         saver.GetSaveNode.OwnerDocument.Save(SavedGamePath)
@@ -208,6 +210,13 @@ Public Class DataManager
         GameState.Globals.Clear()
         For Each g In game.Load(Of Dictionary(Of String, Object))("Globals")
             GameState.Globals(g.Key) = g.Value
+        Next
+        ' The rescue items' scripts write their text from the Globals.
+        For Each name In game.Load(Of List(Of String))("RescueItems")
+            RescueItemManager.RescueItem.FromGlobal(name).AddToCurrentGame()
+        Next
+        For Each name In game.Load(Of List(Of String))("DiscoveredRescueItems")
+            RescueItemManager.RescueItem.FromGlobal(name).Discover(False)
         Next
     End Sub
 

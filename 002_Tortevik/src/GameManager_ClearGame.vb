@@ -15,6 +15,7 @@ Partial Public Class GameManager
         SurvivorManager.DeadSurvivors.Clear()
         MapManager.GameMap = Nothing
         DiaryManager.DiaryEntries.Clear()
+        RescueItemManager.ClearGame()
         ItemManager.GameModeStartingItems.Clear()
         SurvivorCausesOfDeath.Clear()
         _gameOver = False

@@ -21,6 +21,13 @@ Public Class RescueItemManager
         Map
     End Enum
 
+    ''' <summary>The game's discovered items are lost with it, their widgets hidden.</summary>
+    Public Shared Sub ClearGame()
+        For Each ri In DiscoveredRescueItems.ToList
+            ri.Lose()
+        Next
+    End Sub
+
     Public Class RescueItem
 
         ''' <summary>Runs when the item is added to a game, so the script can fill in its text.</summary>
@@ -67,6 +74,15 @@ Public Class RescueItemManager
             Me.Font = font
             RescueItemGroup = group
         End Sub
+
+        ''' <summary>The item in the game's Globals and its saved game: its token name.</summary>
+        Public Function ToGlobal() As String
+            Return InternalTokenName
+        End Function
+
+        Public Shared Function FromGlobal(ByVal name As String) As RescueItem
+            Return RescueItemDatabase(name)
+        End Function
 
         ''' <summary>The script library the item was loaded from.</summary>
         Public Function GetSourceModule() As String

@@ -106,6 +106,19 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub ARescueItemFoundBeforeASaveIsFoundAfterContinueAndItsLocationHoldsIt()
+        MakeGame(False)
+        Dim held = Function() CType(GameState.Globals("RescueLocationDictionary"), Dictionary(Of LocationManager.Location, RescueItemManager.RescueItem))
+        Dim place = held().First, index = LocationManager.Locations.IndexOf(place.Key)
+        place.Value.Discover(False)
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        Assert.Empty(GameState.RescueItems.Discovered)
+        MakeGame(True)
+        Assert.Contains(place.Value, GameState.RescueItems.Discovered)
+        Assert.Same(place.Value, held()(LocationManager.Locations(index)))
+    End Sub
+
+    <Fact>
     Public Sub LosingEverySurvivorEndsTheGameWithTheStatisticsPage()
         MakeGame(False)
         DataManager.SaveGame()
