@@ -1398,6 +1398,11 @@ Public Class LocationManager
 
         sr.Dispose()
 
+        ' Each entrance knows its location, as the builder's do: the battles look their results up by it.
+        For Each ent In newLocation.Entrances
+            ent.Location = newLocation
+        Next
+
         ' The first definition text seen for a name is kept. Later definitions with the same name
         ' don't replace it.
         If LocationDefinitionCache.ContainsKey(newLocation.Name) = False Then

@@ -101,6 +101,18 @@ Public Class BattleManagerTests
     End Sub
 
     <Fact>
+    Public Sub ZombiesBreakIntoAHouseBuiltFromItsDefinition()
+        Dim house = LocationManager.LoadLocationDefinition(DataManager.GetString("locations/House.txt"))
+        Dim way = house.Entrances.First(Function(e) e.LeadsToRoom IsNot Nothing)
+        Dim z = FastZombie(), outside As New MapManager.TownBit
+        z.CurrentTownBit = outside
+        outside.Zombies.Add(z)
+        BattleManager.Reset()
+        BattleManager.AttackEntrance(outside.Zombies, way)
+        Assert.Contains(z, way.LeadsToRoom.Zombies)
+    End Sub
+
+    <Fact>
     Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
         Dim far = NewSurvivor(3), near = NewSurvivor(1)
         Dim both As New SurvivorManager.SurvivorCollection({far, near})
