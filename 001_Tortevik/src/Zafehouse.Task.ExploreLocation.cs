@@ -22,9 +22,9 @@ public class ZafehouseScript_Task_ExploreLocation
 	
 	public static bool Task_ExploreLocation_Conditions(ref Task _t)
 	{
-		//must have been found and not been explored yet
+		//must have been investigated (survivors hold it) and not been explored yet
 		//make sure no zombies are on the location
-		if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Discovered && UnfoundItemsAtLocation(_t) && _t.Location.GetZombieCount() == 0)
+		if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Investigated && UnfoundItemsAtLocation(_t) && _t.Location.GetZombieCount() == 0)
 			return true;
 		
 		return false;

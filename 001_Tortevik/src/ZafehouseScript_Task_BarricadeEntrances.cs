@@ -112,7 +112,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
 
         tracker.IncrementTaskVariable(tracker_key_barricades, 0);
 
-        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Discovered && GameState.Locations.SelectedLocation.Survivors.Count > 0)
+        if (GameState.Locations.SelectedLocation.DiscoveryState == LocationManager.DiscoveryStates.Investigated && GameState.Locations.SelectedLocation.Survivors.Count > 0)
         {
             if (GameState.Locations.SelectedLocation.GetAllItems().GetItemsOfType(Item.GameItemTypes.Barricade).Count > 0 || ItemManager.GetValidBarricadeFurnitureFromLocation(GameState.Locations.SelectedLocation).Count > 0)
                 return true;

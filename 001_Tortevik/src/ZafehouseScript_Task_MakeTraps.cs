@@ -71,8 +71,8 @@ internal class ZafehouseScript_Task_MakeTraps
             furniture = seen_items.GetItemsOfType(Tortevik.ItemManager.Item.GameItemTypes.Furniture, false);
         int num_scrap_furniture = scraps.Count + furniture.Count;
 
-        //First condition: The location must be discovered
-        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Discovered)
+        //First condition: The location must be investigated (survivors hold it)
+        if (_t.Location.DiscoveryState == Tortevik.LocationManager.DiscoveryStates.Investigated)
             //Second condition: There must be some seen scrap or furniture to build traps from
      
                 if (num_scrap_furniture > 0)

@@ -61,9 +61,9 @@ internal class ZafehouseScript_Task_Snipe
             tracker.IncrementTaskVariable(initial_tracker_variables[i], 0);
         }
 
-        // Requirement 1: The task is only shown if the location is discovered.
+        // Requirement 1: The task is only shown if the location is investigated (survivors hold it).
         // Requirement 2: Must have a firearm weapon and ammunition for that weapon (also applies to any other survivors at the location).
-        return GameState.Locations.SelectedLocation.DiscoveryState == DiscoveryStates.Discovered && CanSnipe(_t);
+        return GameState.Locations.SelectedLocation.DiscoveryState == DiscoveryStates.Investigated && CanSnipe(_t);
     }
 
     public static string Task_Snipe_Status(ref Task _t)
