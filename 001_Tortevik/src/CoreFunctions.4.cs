@@ -329,9 +329,9 @@ public partial class CoreFunctions
                 //
                 // Summary
                 //
-                string heavy_breaches_statement = heavy_breaches_details.GetStringSeq(0).ToLower();
+                string heavy_breaches_statement = (heavy_breaches_details.GetStringSeq(0) ?? "").ToLower();
 
-                string light_breaches_statement = light_breaches_details.GetStringSeq(0).ToLower();
+                string light_breaches_statement = (light_breaches_details.GetStringSeq(0) ?? "").ToLower();
 
                 //
                 //Create final statement

@@ -526,7 +526,7 @@ Module Core
         Else
             ' A Scripts.dll that does not match this fixed hash string stops startup the same way
             ' a missing file does.
-            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "38858E9B11BAE4BCAB6F4151B839B79A595C100B") = False Then
+            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "E389D6ACC240CB67E0C5530998AF61E168DC04E6") = False Then
                 MsgBox("The integrity of ""Scripts.dll"" could not be determined. Please reinstall the game.", MsgBoxStyle.Critical, "Zafehouse: Diares")
                 Application.Exit()
                 CanContinue = False
