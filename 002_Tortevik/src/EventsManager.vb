@@ -1031,6 +1031,23 @@ Public Class EventsManager
         End Function
 
         ''' <summary>
+        ''' The script's initialiser, which sets the event's globals; EventsManager.ClearGame runs it again.
+        ''' </summary>
+        Public Initialiser As MethodInfo
+
+        ''' <summary>
+        ''' Runs the initialiser again for the next game: its globals are set afresh and its first trigger
+        ''' date counts from no date, so the event fires as the next game's turns begin.
+        ''' </summary>
+        Public Sub Initialise()
+            Dim args(Initialiser.GetParameters.Length - 1) As Object
+            args(0) = Date.MinValue
+            If args.Length > 1 Then args(1) = New List(Of GameManager.GameModes)
+            Initialiser.Invoke(Nothing, args)
+            TriggerDateTime = args(0)
+        End Sub
+
+        ''' <summary>
         ''' Runs the periodic event
         ''' </summary>
         ''' <remarks>
@@ -4433,7 +4450,7 @@ SimulationComplete:
                                                     If critMeth Is Nothing = False Then isCritical = critMeth.Invoke(Nothing, Nothing)
 
                                                     ' Create the periodic event object
-                                                    Dim periodicEvent As New PeriodicGameEvent(uniqueName, triggerDate, [Delegate].CreateDelegate(GetType(PeriodicGameEvent.PeriodicEventOnTriggerDelegate), onTriggerMeth), isCritical)
+                                                    Dim periodicEvent As New PeriodicGameEvent(uniqueName, triggerDate, [Delegate].CreateDelegate(GetType(PeriodicGameEvent.PeriodicEventOnTriggerDelegate), onTriggerMeth), isCritical) With {.Initialiser = initMeth}
 
                                                     ' Remove the old copy & add the new version
                                                     PeriodicEventDatabase.Remove(methodName)
@@ -5302,6 +5319,10 @@ SimulationComplete:
         For Each d As Dilemma In DilemmaDatabase.Values
             ' Re-runs every dilemma's initialiser.
             d.Initialise()
+        Next
+        ' Reinitialise periodic events, whose initialisers set their globals
+        For Each p As PeriodicGameEvent In PeriodicEventDatabase.Values
+            p.Initialise()
         Next
 
 

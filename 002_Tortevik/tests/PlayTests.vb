@@ -140,6 +140,7 @@ Public Class PlayTests
         InterfaceManager.GameWindow.LeaveForMainMenu()
         MakeGame(False)
         Assert.Equal(False, GameState.Globals("GirlScout_Bitten"))
+        Assert.Equal(0, GameState.Globals("RainDuration"))
         Dim s = GameState.Survivors.AllSurvivors.First, hunger = s.Hunger
         EndTurn()
         Assert.NotEqual(hunger, s.Hunger)
