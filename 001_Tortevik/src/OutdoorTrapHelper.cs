@@ -12,7 +12,8 @@ public static class OutdoorTrapHelper
 
         public static void Initialise()
         {
-            if (initialised)
+            // A game cleared since (its globals with it) is set up again
+            if (initialised && GameState.Globals.ContainsKey(trapLocDictKey))
                 throw new Exception("OutdoorTrapHelper already initialised");
 
             if (!GameState.Globals.ContainsKey(trapLocDictKey))

@@ -526,7 +526,7 @@ Module Core
         Else
             ' A Scripts.dll that does not match this fixed hash string stops startup the same way
             ' a missing file does.
-            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "E389D6ACC240CB67E0C5530998AF61E168DC04E6") = False Then
+            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "82EBCD34FA3CD804BF4D47BC2845ABE47B6A9051") = False Then
                 MsgBox("The integrity of ""Scripts.dll"" could not be determined. Please reinstall the game.", MsgBoxStyle.Critical, "Zafehouse: Diares")
                 Application.Exit()
                 CanContinue = False

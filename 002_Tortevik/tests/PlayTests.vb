@@ -136,6 +136,7 @@ Public Class PlayTests
     <Fact>
     Public Sub ANewGameAfterALostOneHasItsDilemmasSetUpAndItsTurnsRun()
         MakeGame(False)
+        EndTurn()
         GameManager.LoseGame()
         InterfaceManager.GameWindow.LeaveForMainMenu()
         MakeGame(False)
