@@ -5,20 +5,23 @@ Partial Public Class GameManager
     ''' made or the saved one loaded in its place.
     ''' </summary>
     Public Shared Sub ClearGame()
+        ' The Globals first: the dilemmas' set-up in EventsManager.ClearGame writes its own.
+        GameState.ClearGame()
         EventsManager.ClearGame()
         LocationManager.ClearGame()
         SurvivorManager.ClearGame()
         ZombieManager.ClearGame()
-        GameState.ClearGame()
         CustomContentManager.ClearGame()
         SurvivorManager.SurvivorPool.Clear()
         SurvivorManager.DeadSurvivors.Clear()
         MapManager.GameMap = Nothing
         DiaryManager.DiaryEntries.Clear()
+        RescueItemManager.ClearGame()
         ItemManager.GameModeStartingItems.Clear()
         ItemManager.EquipmentLoadouts.Clear()
         SurvivorCausesOfDeath.Clear()
         _gameOver = False
+        EventsManager.EngageSimulation()
         _victoryState = GameVictoryStates.None
         DataManager.ResultsSent = False
         RecordKeeper.Clear()

@@ -70,6 +70,49 @@ Public Class BattleManagerTests
     End Sub
 
     <Fact>
+    Public Sub AnUnarmedSurvivorStrikesTheZombie()
+        ' Fists, like every weapon the scripts give no target count, strike one target.
+        Dim s = NewSurvivor(0)
+        Dim zombies As New ZombieManager.ZombieCollection
+        zombies.Add(New ZombieManager.Zombie(True) With {.Simulated = True, .AccuracyPenalty = 1})
+        Dim br = BattleManager.DoImpromptuBattleSimulation(New SurvivorManager.SurvivorCollection({s}), zombies, Nothing, 5)
+        Assert.NotEmpty(br.SurvivorBattleResults(s).AttacksAgainstZombiesResults)
+    End Sub
+
+    <Fact>
+    Public Sub SurvivorsWhoDoNotFollowTheLeaderArePlacedAndTold()
+        Dim l As New LocationManager.Location
+        For i = 1 To 3
+            l.Rooms.Add(New LocationManager.Location.Room With {.RoomSize = LocationManager.Location.Room.RoomSizes.Large})
+        Next
+        Dim ss = {NewSurvivor(0), NewSurvivor(0), NewSurvivor(0)}
+        l.Survivors.AddRange(ss)
+        ' Nobody gets on with anybody, so nobody follows the leader.
+        SurvivorManager.Relationships.Clear()
+        For Each a In ss
+            For Each b In ss
+                If a IsNot b Then SurvivorManager.Relationships.Add(New SurvivorManager.Relationship(a, b) With {.Score = 0})
+            Next
+        Next
+        Dim br As New BattleManager.BattleResult
+        Assert.True(BattleManager.PositionSurvivorsWithinLocation(l, br))
+        Assert.Equal(3, l.Rooms.Sum(Function(r) r.Survivors.Count))
+        Assert.Contains(br.SurvivorCombatGroupStrings, Function(t) t.Contains("seeking refuge in the "))
+    End Sub
+
+    <Fact>
+    Public Sub ZombiesBreakIntoAHouseBuiltFromItsDefinition()
+        Dim house = LocationManager.LoadLocationDefinition(DataManager.GetString("locations/House.txt"))
+        Dim way = house.Entrances.First(Function(e) e.LeadsToRoom IsNot Nothing)
+        Dim z = FastZombie(), outside As New MapManager.TownBit
+        z.CurrentTownBit = outside
+        outside.Zombies.Add(z)
+        BattleManager.Reset()
+        BattleManager.AttackEntrance(outside.Zombies, way)
+        Assert.Contains(z, way.LeadsToRoom.Zombies)
+    End Sub
+
+    <Fact>
     Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
         Dim far = NewSurvivor(3), near = NewSurvivor(1)
         Dim both As New SurvivorManager.SurvivorCollection({far, near})

@@ -82,6 +82,18 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub ATaskItsOnlySurvivorLeavesIsNoLongerRun()
+        MakeGame(False)
+        Dim s = GameState.Survivors.AllSurvivors.First
+        For Each pick In {True, False}
+            InterfaceManager.GameWindow.ShowTaskMenu(s)
+            InterfaceManager.SharedContextMenu.Items.Cast(Of Windows.Forms.ToolStripItem).First(Function(i) i.Text.StartsWith("CreateDistraction") = pick).PerformClick()
+        Next
+        Assert.NotEqual("CreateDistraction", s.AssignedToTask.Name)
+        Assert.DoesNotContain(s.Location.ActiveTasks, Function(t) t.Name = "CreateDistraction")
+    End Sub
+
+    <Fact>
     Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
         MakeGame(False)
         EndTurn()
@@ -91,6 +103,19 @@ Public Class PlayTests
         MakeGame(True)
         Assert.Equal(names, GameState.Survivors.AllSurvivors.Select(Function(s) s.Name).ToList)
         Assert.Equal(now, GameState.Time.Now)
+    End Sub
+
+    <Fact>
+    Public Sub ARescueItemFoundBeforeASaveIsFoundAfterContinueAndItsLocationHoldsIt()
+        MakeGame(False)
+        Dim held = Function() CType(GameState.Globals("RescueLocationDictionary"), Dictionary(Of LocationManager.Location, RescueItemManager.RescueItem))
+        Dim place = held().First, index = LocationManager.Locations.IndexOf(place.Key)
+        place.Value.Discover(False)
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        Assert.Empty(GameState.RescueItems.Discovered)
+        MakeGame(True)
+        Assert.Contains(place.Value, GameState.RescueItems.Discovered)
+        Assert.Same(place.Value, held()(LocationManager.Locations(index)))
     End Sub
 
     <Fact>
@@ -129,6 +154,20 @@ Public Class PlayTests
         Next
         ' Left as a player leaves, so that the next game shows none of their photos.
         InterfaceManager.GameWindow.LeaveForMainMenu()
+    End Sub
+
+    <Fact>
+    Public Sub ANewGameAfterALostOneHasItsDilemmasSetUpAndItsTurnsRun()
+        MakeGame(False)
+        EndTurn()
+        GameManager.LoseGame()
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(False)
+        Assert.Equal(False, GameState.Globals("GirlScout_Bitten"))
+        Assert.Equal(0, GameState.Globals("RainDuration"))
+        Dim s = GameState.Survivors.AllSurvivors.First, hunger = s.Hunger
+        EndTurn()
+        Assert.NotEqual(hunger, s.Hunger)
     End Sub
 
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
