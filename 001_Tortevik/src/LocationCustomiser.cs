@@ -81,8 +81,8 @@ public class LocationCustomiser
                         		.Where(item => 
                         			item.ItemTypes.Contains(Item.GameItemTypes.Weapon)
                         			&& (
-										item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
-										|| item.GetProperty<Item.ToolProperties>().ExerciseBonus.Value > 0
+										item.GetProperty<Item.ToolProperties>()?.RangedProtectionBonus.Value > 0
+										|| item.GetProperty<Item.ToolProperties>()?.ExerciseBonus.Value > 0
 									));
 									
 							guns.ToList().ForEach(item => item.Destroy());
@@ -96,8 +96,8 @@ public class LocationCustomiser
                         		.Where(item => 
                         			item.ItemTypes.Contains(Item.GameItemTypes.Weapon)
 									&& (
-										item.GetProperty<Item.ToolProperties>().RangedProtectionBonus.Value > 0
-										|| item.GetProperty<Item.ToolProperties>().ExerciseBonus.Value > 0
+										item.GetProperty<Item.ToolProperties>()?.RangedProtectionBonus.Value > 0
+										|| item.GetProperty<Item.ToolProperties>()?.ExerciseBonus.Value > 0
 									));
 									
 							guns_and_things.ToList().ForEach(item => item.Destroy());

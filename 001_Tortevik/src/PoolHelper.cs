@@ -32,7 +32,8 @@ public class PoolHelper
    }
 
    public static void Initialise() {
-      if (initialised) throw new Exception("Survivor pool already initialised");
+      // A game cleared since (its globals with it) is set up again
+      if (initialised && GameState.Globals.ContainsKey(survivor_locations_key)) throw new Exception("Survivor pool already initialised");
       initialised = true;
 
       if (!GameState.Globals.ContainsKey(survivor_locations_key)) {

@@ -2495,6 +2495,8 @@ Partial Public Class InterfaceManager
 
     Public Shared Sub InitialiseSurvivorTokens()
         AvailableSurvivorTokenTextureNames.Clear()
+        ' The portraits too are dealt again for each game.
+        usedPortraits.Clear()
         For Each key In TextureAssets.Keys
             If key.StartsWith("token_") Then AvailableSurvivorTokenTextureNames.Add(key)
         Next

@@ -158,11 +158,14 @@ Public Class PlayTests
 
     <Fact>
     Public Sub ANewGameAfterALostOneHasItsDilemmasSetUpAndItsTurnsRun()
-        MakeGame(False)
+        ' Survive games, whose start sets up the scripts' survivor pool.
+        MakeGame(False, GameManager.GameModes.Survive)
         EndTurn()
         GameManager.LoseGame()
         InterfaceManager.GameWindow.LeaveForMainMenu()
-        MakeGame(False)
+        MakeGame(False, GameManager.GameModes.Survive)
+        ' Day one is written.
+        Assert.NotEmpty(DiaryManager.DiaryEntries)
         Assert.Equal(False, GameState.Globals("GirlScout_Bitten"))
         Assert.Equal(0, GameState.Globals("RainDuration"))
         Dim s = GameState.Survivors.AllSurvivors.First, hunger = s.Hunger

@@ -46,6 +46,25 @@ Public Class ScriptsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub APoliceStationKeepsAWeaponMadeInTheItemEditor()
+        ' A weapon as the item editor makes one: weapon properties only.
+        Dim spear As New ItemManager.Item("Spear", "Spears")
+        spear.AddProperty(New ItemManager.Item.WeaponProperties)
+        Dim station As New LocationManager.Location With {.Name = "Police Station", .LocationType = LocationManager.LocationTypes.PoliceStation}
+        station.Rooms.Add(New LocationManager.Location.Room)
+        station.AddItem(spear)
+        Dim saved = LocationManager.Locations
+        LocationManager.Locations = New List(Of LocationManager.Location) From {station}
+        Try
+            Dim customiser = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("LocationCustomiser")
+            customiser.GetMethod("CustomiseLocations").Invoke(Nothing, {New List(Of LocationManager.LocationTypes) From {LocationManager.LocationTypes.PoliceStation}})
+            Assert.Contains(spear, station.GetAllItems)
+        Finally
+            LocationManager.Locations = saved
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The loaders as the start (CustomContentManager.Initialise) and EventsManager.Initialise run them, on the
     ''' Scripts.dll built beside the tests, in a domain of their own: what the scripts register and hook stays
