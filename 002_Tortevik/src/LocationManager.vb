@@ -1979,6 +1979,8 @@ Public Class LocationManager
             Try
                 ' The empty Catch lets saves without a BreachItems list load.
                 loader.GameObject.EquipmentBroughtForBreach.DumbAddRange(loader.GetList(Of ItemManager.Item)("BreachItems"))
+                ' They are the rooms' own items saved a second time: these copies join no raid loadout.
+                For Each i In loader.GameObject.EquipmentBroughtForBreach : i.LoadoutGroups.Clear() : Next
             Catch : End Try
 
             DataManager.SavedGame.References.Remove("currentLocation")

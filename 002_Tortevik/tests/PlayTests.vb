@@ -119,6 +119,18 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub ARaidLoadoutWeaponLeftByABreachIsInTheLoadoutOnceAfterContinue()
+        MakeGame(False)
+        Dim home = GameState.Locations.StartingLocation, gun = home.GetAllItems.First(Function(i) i.PrimaryItemType = ItemManager.Item.GameItemTypes.Weapon AndAlso Not i.Stacks)
+        GameWindow.ToggleLoadoutItem(LocationManager.RaidActions.Breach, gun)
+        ' As a group that breached the house with it left it in the rooms and in the breach's list.
+        home.EquipmentBroughtForBreach.Add(gun)
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(True)
+        Assert.Single(ItemManager.EquipmentLoadouts(LocationManager.RaidActions.Breach))
+    End Sub
+
+    <Fact>
     Public Sub LosingEverySurvivorEndsTheGameWithTheStatisticsPage()
         MakeGame(False)
         DataManager.SaveGame()
