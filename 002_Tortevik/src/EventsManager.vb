@@ -5317,6 +5317,10 @@ SimulationComplete:
 
     ' Clears the current game setup
     Public Shared Sub ClearGame()
+        ' The scripts' trackers count the game put away, and are saved with it.
+        For Each trackers In {ExternalEventTrackers, ExternalTaskTrackers, ExternalDilemmaTrackers}
+            If trackers IsNot Nothing Then trackers.Clear()
+        Next
         ' Reinitialise dilemmas
         For Each d As Dilemma In DilemmaDatabase.Values
             ' Re-runs every dilemma's initialiser.

@@ -106,6 +106,18 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub AGameSavedAfterAnotherInTheSameRunContinues()
+        ' The first game's task is counted by the scripts' tracker with its place.
+        ASurvivorOnATaskAndTheWatchAdvanceTheClockAndWriteTheTask()
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(False)
+        Dim now = GameState.Time.Now
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(True)
+        Assert.Equal(now, GameState.Time.Now)
+    End Sub
+
+    <Fact>
     Public Sub ARescueItemFoundBeforeASaveIsFoundAfterContinueAndItsLocationHoldsIt()
         MakeGame(False)
         Dim held = Function() CType(GameState.Globals("RescueLocationDictionary"), Dictionary(Of LocationManager.Location, RescueItemManager.RescueItem))
