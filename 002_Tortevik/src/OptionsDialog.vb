@@ -34,19 +34,23 @@ Public Class OptionsDialog
         Controls.Add(tlp_Choices)
         Controls.Add(btn_OK)
         AcceptButton = btn_OK
-        ' "MilitaryTimeFormat" is listed as "Military Time Format".
         For Each p In Switches
-            clb_Options.Items.Add(System.Text.RegularExpressions.Regex.Replace(p.Name, "(?<=[a-z0-9])([A-Z])", " $1"), CBool(p.GetValue(Nothing, Nothing)))
+            clb_Options.Items.Add(Spaced(p.Name), CBool(p.GetValue(Nothing, Nothing)))
         Next
         ' A value the file holds that no reader tests for shows no choice, and stays unless one is made.
         For Each c In Choices
             Dim box As New ComboBox With {.Name = c.Key, .DropDownStyle = ComboBoxStyle.DropDownList, .Dock = DockStyle.Fill}
             box.Items.AddRange(c.Value)
             box.SelectedItem = GetType(GameManager.GameOptions).GetProperty(c.Key).GetValue(Nothing, Nothing)
-            tlp_Choices.Controls.Add(New Label With {.Text = System.Text.RegularExpressions.Regex.Replace(c.Key, "(?<=[a-z0-9])([A-Z])", " $1"), .AutoSize = True, .Anchor = AnchorStyles.Left})
+            tlp_Choices.Controls.Add(New Label With {.Text = Spaced(c.Key), .AutoSize = True, .Anchor = AnchorStyles.Left})
             tlp_Choices.Controls.Add(box)
         Next
     End Sub
+
+    ''' <summary>"MilitaryTimeFormat" is listed as "Military Time Format".</summary>
+    Private Shared Function Spaced(name As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z0-9])([A-Z])", " $1")
+    End Function
 
     Private Sub btn_OK_Click(sender As Object, e As EventArgs) Handles btn_OK.Click
         For i = 0 To Switches.Length - 1
