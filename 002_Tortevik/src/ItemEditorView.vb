@@ -81,7 +81,6 @@ Partial Public Class ItemEditorView
         ' These entries are removed after the enum values are added. If a removed entry was the
         ' selected one, the combo box is left with no selection, hence the index resets below.
         cb_MeleeDamageType.Items.Remove("None")
-        cb_Ammunition.Items.Remove("None")
         cb_ReloadSpeed.Items.Remove("Average")
         cb_WornOnBody.Items.Remove("None")
         cb_Value.SelectedIndex = 0

@@ -142,6 +142,20 @@ Public Class EditorTests
         Assert.NotNull(item.GetProperty(Of ItemManager.Item.WeaponProperties)())
     End Sub
 
+    <Fact>
+    Public Sub NewWeaponTickedRangedTakesAmmunitionAndUntickedIsMeleeAgain()
+        Dim editor = EditorWithNewItem("btn_Weapon")
+        Dim weapon = CType(Member(editor, "CustomItems"), ItemManager.ItemCollection)(0).GetProperty(Of ItemManager.Item.WeaponProperties)()
+        Dim ranged As CheckBox = Member(editor, "check_Ranged")
+        ranged.Checked = True
+        CType(Member(editor, "cb_Ammunition"), ComboBox).SelectedItem = "Shotgun"
+        Assert.Equal(ItemManager.Item.WeaponProperties.MeleeDamageTypes.None, weapon.MeleeDamageType)
+        Assert.Equal(ItemManager.Item.WeaponProperties.AmmunitionTypes.Shotgun, weapon.AmmunitionType)
+        ranged.Checked = False
+        Assert.NotEqual(ItemManager.Item.WeaponProperties.MeleeDamageTypes.None, weapon.MeleeDamageType)
+        Assert.Equal(ItemManager.Item.WeaponProperties.AmmunitionTypes.None, weapon.AmmunitionType)
+    End Sub
+
     ''' <summary>Save changes writes the custom items file, which the editor made at the next start reads.</summary>
     <Fact>
     Public Sub SavedMedicineKeepsItsInjuriesAfterARestart()
