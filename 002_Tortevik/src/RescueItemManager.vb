@@ -21,10 +21,13 @@ Public Class RescueItemManager
         Map
     End Enum
 
-    ''' <summary>The game's discovered items are lost with it, their widgets hidden.</summary>
+    ''' <summary>The game's items leave it with it, the discovered ones lost, their widgets hidden.</summary>
     Public Shared Sub ClearGame()
         For Each ri In DiscoveredRescueItems.ToList
             ri.Lose()
+        Next
+        For Each ri In RescueItemDatabase.Values
+            ri._isInGame = False
         Next
     End Sub
 
@@ -63,7 +66,7 @@ Public Class RescueItemManager
 
         Private _sourceModule As String
         Private _onGameAdd As OnGameAddDelegate
-        Private _isInGame As Boolean
+        Friend _isInGame As Boolean
 
         Public Sub New(sourceModule As String, name As String, type As RescueItemTypes, text As String, offset As Padding,
                        texture As DX9Renderer.TexturePlus, onGameAdd As [Delegate], font As InterfaceManager.GameFonts, group As String)

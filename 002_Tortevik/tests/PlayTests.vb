@@ -118,6 +118,18 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub AGameOfAnotherModeAfterALeftOneIsSavedWithItsOwnRescueItemsAndContinues()
+        MakeGame(False, GameManager.GameModes.Rescue)
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(False, GameManager.GameModes.Repair)
+        InterfaceManager.GameWindow.LeaveForMainMenu()
+        MakeGame(True)
+        Dim inGame = RescueItemManager.RescueItemDatabase.Values.Where(Function(r) r.IsInGame).ToList
+        Assert.NotEmpty(inGame)
+        Assert.All(inGame, Sub(r) Assert.Equal("repair", r.RescueItemGroup))
+    End Sub
+
+    <Fact>
     Public Sub ARescueItemFoundBeforeASaveIsFoundAfterContinueAndItsLocationHoldsIt()
         MakeGame(False)
         Dim held = Function() CType(GameState.Globals("RescueLocationDictionary"), Dictionary(Of LocationManager.Location, RescueItemManager.RescueItem))
