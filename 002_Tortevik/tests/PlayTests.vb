@@ -16,6 +16,9 @@ Public Class PlayTests
         Call New Main().Show()
         ' A dilemma waits for the player's choice, which is not these tests' part.
         DebugManager.GeneralDebugOptions.DisableDilemmas = True
+        ' The periodic events' chances (an explorer stumbling on a zombie and dying ends the
+        ' turn's tasks) are not what the tests check, so no turn of theirs runs them.
+        DebugManager.GeneralDebugOptions.DisableEvents = True
     End Sub
 
     ''' <summary>The load worker's path, new or saved game, then the game window opens on it.</summary>
