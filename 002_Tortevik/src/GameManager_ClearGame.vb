@@ -14,6 +14,7 @@ Partial Public Class GameManager
         CustomContentManager.ClearGame()
         SurvivorManager.SurvivorPool.Clear()
         SurvivorManager.DeadSurvivors.Clear()
+        RandomNameGenerator.GeneratedNames.Clear()
         MapManager.GameMap = Nothing
         DiaryManager.DiaryEntries.Clear()
         RescueItemManager.ClearGame()

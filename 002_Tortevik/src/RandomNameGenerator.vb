@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Shared name pools, filled once by the shared constructor. GeneratedNames holds every first name
-''' handed out, so GenerateName never returns the same one twice.
+''' handed out in the game played, so GenerateName never returns the same one twice in a game.
 ''' </summary>
 Public Class RandomNameGenerator
     Public Shared RandomFirstNamesF As New List(Of String)
