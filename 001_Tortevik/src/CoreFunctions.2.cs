@@ -508,7 +508,7 @@ public partial class CoreFunctions
                         spotBonusToolBreach.Equip(s);
                     }
                     int totalBreachesMade = 0;
-                    for (int i = 0; i < breachAttempts; i++)
+                    for (int i = 0; i < breachAttempts && adjacentCellsScored.Count > 0; i++)
                     {
                         TownBit lowestZombieBit = null;
                         foreach (Survivor s in arrivingSurvivors)
@@ -906,6 +906,7 @@ public partial class CoreFunctions
                                             if (!result.Missed && zombie.IsDead)
                                             {
                                                 killedZombies.Add(zombie);
+                                                BattleManager.ConsumeAmmunition(equippedWep, 1, itemPool);
                                                 break;
                                             }
                                         }
