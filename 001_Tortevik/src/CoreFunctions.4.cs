@@ -39,8 +39,8 @@ public partial class CoreFunctions
                     {
                         foreach (Injury injury in dr.Injuries)
                         {
-                            if (!injuries_latest.Contains(injury.Description.TrimEnd('.').ToLower()) && injury.Description != ""
-                                && injury.Description != null && injury.Description != " ")
+                            if (injury.Description != null && injury.Description != "" && injury.Description != " "
+                                && !injuries_latest.Contains(injury.Description.TrimEnd('.').ToLower()))
                                 injuries_latest.Add(injury.Description.TrimEnd('.').ToLower());
                         }
                     }
