@@ -109,7 +109,7 @@ public class GearHelper {
 		}
 		
 		// remove best from the pool
-		if( best != null ) {
+		if( best != null && (best == f.head || best == f.chest || best == f.arms) ) {
 			combined_gear.Remove(best);
 		}
 		item_pool = new ItemCollection(combined_gear);
