@@ -262,6 +262,8 @@ public class HelperFunctions
 						if (GameManager.Random.Next(0,5) == 0)
 						{
 							text += victim.Name + " got trapped in the " + loc.GetRandomRoom().Name.ToLower() + " and didn't make it out alive. ";
+							victim.Kill("Dilemma | Trapped while escaping the fire");
+							escapees.Remove(victim);
 							text += "\n\n" + s_s.AdjustRelationshipsOnDeathWithString(victim);
 						}
 						else
@@ -293,6 +295,8 @@ public class HelperFunctions
 			if (GameManager.Random.Next(0,100) < mishap_chance)
 			{
 				text += s_s[0].Name + " became trapped in the " + loc.GetRandomRoom().Name.ToLower() + " and didn't make it alive. ";
+				escapees.Remove(s_s[0]);
+				s_s[0].Kill("Dilemma | Trapped while escaping the fire");
 			}
 			else
 			{
@@ -520,7 +524,7 @@ public class HelperFunctions
 		{
 			foreach (Entrance entrance in loc.Entrances)
 			{
-				if (entrance.LeadsToRoom == room && !rooms.Contains(room))
+				if (entrance.IsWindow && entrance.LeadsToRoom == room && !rooms.Contains(room))
 				{
 					rooms.Add(room);
 				}
@@ -1075,7 +1079,7 @@ public class HelperFunctions
 	}
 	public static void AdjustRelationshipOnDeathFromCombat(SurvivorCollection s_s, Survivor dead_s, BattleResult br)
 	{
-		SurvivorCollection mourners = s_s;
+		SurvivorCollection mourners = new SurvivorCollection(s_s);
 		SurvivorCollection prejudiced;
 		prejudiced = new SurvivorCollection();
 		if (mourners.Contains(dead_s))
