@@ -176,7 +176,7 @@ public class LocationCustomiser
 	        }
 			loc.GetZombies();
 	        
-	        float multiplier = (float)loc.GetZombies().Count * (float)GameManager.Random.Next(min, max);
+	        float multiplier = (float)GameManager.Random.Next(min, max);
 	        
 	        adjustZombieCountInLocation(loc, multiplier);
         }
