@@ -74,7 +74,7 @@ public class SurvivorDescribers
 			else if (GameState.Survivors.LivingSurvivors.Count == 1)
 				s_bio = "Another survivor has approached " + GameState.Survivors.LivingSurvivors.First() + ". " ;
 			
-			if (GameManager.Random.Next() > chanceOfInjury)
+			if (GameManager.Random.NextDouble() < chanceOfInjury)
 			{
 				s_bio += s.HeShe() + " has " + CauseStartingInjury(s).ToLower() + ". Despite that, " + s.HeShe().ToLower() + " looks " + strongestStat + ". ";
 			}
