@@ -212,7 +212,7 @@ namespace Tortevik
 
             if (snipeTask != null)
             {
-                Survivor lBestSniper = snipeTask.AssignedSurvivors.OrderByDescending(s => TaskManager.CalculateSurvivorEffectivenessForTask(snipeTask, s, 1f)).First();
+                Survivor lBestSniper = snipeTask.AssignedSurvivors.OrderByDescending(s => TaskManager.CalculateSurvivorEffectivenessForTask(snipeTask, s, 1f)).FirstOrDefault();
 
                 if (lBestSniper != null)
                 {
@@ -235,7 +235,9 @@ namespace Tortevik
             {
                 // OK then, find the most fortified entrance and degrade it some.
                 var lEntry = (from e in loc.Entrances
-                                where e.BarricadeStrength == e.MaxBarricadeStrength orderby e.BarricadeStrength descending select e).First();
+                                where e.BarricadeStrength == e.MaxBarricadeStrength orderby e.BarricadeStrength descending select e).FirstOrDefault();
+                if (lEntry == null)
+                    return false;
                 lEntry.BarricadeStrength = (int)Math.Ceiling(lEntry.BarricadeStrength * 0.25f);
                 lBuilder.AppendLine("Somehow, " + rejectedSurvivor + " managed to sabotage the " + (lEntry.IsWindow ? "window" : "door") + " leading to the " + lEntry.LeadsToRoom.Name.ToLower());
             }
