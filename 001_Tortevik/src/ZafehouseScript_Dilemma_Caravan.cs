@@ -210,9 +210,12 @@ public class ZafehouseScript_Dilemma_Caravan
             _d.Location = d_location;
         }
 
-        ItemManager.ItemCollection items_to_attract_banditts = GetItemsForBandits(d_location, 5);
+        ItemManager.ItemCollection items_to_attract_banditts = GetItemsForBandits(d_location, 0);
 
-        caravan_wants_type = items_to_attract_banditts[0].PrimaryItemType;
+        if (items_to_attract_banditts.Count > 0)
+        {
+            caravan_wants_type = items_to_attract_banditts[0].PrimaryItemType;
+        }
 
         string type_as_string = GetItemTypeAsString(caravan_wants_type);
 
