@@ -89,7 +89,7 @@ public class ZafehouseScript_Dilemma_MobyDick
     {
         foreach (var location in GameState.Locations.AllLocations)
         {
-            if (location.Survivors.Count > 1)
+            if (location.Survivors.Count > 1 && location.GetZombieCount() == 0 && location.Survivors.Where(s => s.BreachingCombatMode).Count() == 0)
             {
                 d_location = location;
                 _d.Location = location;
@@ -300,7 +300,7 @@ public class ZafehouseScript_Dilemma_MobyDick
                 else
                     att_on_dead += survivor_that_won.Name + " put in a heroic effort before " + HeShe(survivor_that_won).ToLower() + " perished. ";
 
-                att_on_dead += "Using a " + GetWeaponName(result, survivor_that_won).ToLower() + ", ";
+                att_on_dead += "Using a " + (GetWeaponName(result, survivor_that_won) ?? "weapon").ToLower() + ", ";
 
                 string major_blows1 = GetMajorBlowsOnZombie(result, survivor_that_won, impromptu_target);
                 if (major_blows1 != null)
