@@ -120,7 +120,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	public static string Dilemma_MobyDickStrike_LongDescription(ref EventsManager.Dilemma _d)
 	{
 		foreach(Location l in GameState.Locations.AllLocations){
-			if(l.Survivors.Count >= (int)1){
+			if(l.Survivors.Count >= (int)1 && (GameState.Globals["MobyDick_TargetLocation"] == null || l == (Location)GameState.Globals["MobyDick_TargetLocation"])){
 				d_location = l;
 				_d.Location = l;
 				break;
@@ -384,7 +384,8 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 					text_a = text_a+slain_survivor.Name+" put in a heroic effort before "+HeShe(slain_survivor).ToLower()+" perished. ";
 				}
 				
-				text_a = text_a + "Using a "+GetWeaponName(battle_result,slain_survivor).ToLower()+", ";
+				string slain_weapon = GetWeaponName(battle_result,slain_survivor);
+				text_a = text_a + (slain_weapon != null ? "Using a "+slain_weapon.ToLower()+", " : "In the struggle, ");
 
 				string slain_backstabbed = GetMajorBlowsOnZombie(battle_result,slain_survivor,z);
 				
