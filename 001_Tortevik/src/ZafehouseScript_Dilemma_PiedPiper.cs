@@ -184,7 +184,7 @@ public class ZafehouseScript_Dilemma_PiedPiper {
     static SurvivorManager.Survivor GetLeastPopularSurvivor(SurvivorManager.SurvivorCollection loc_survivors)
     {
         SurvivorManager.Survivor target = new SurvivorManager.Survivor();
-        int record = 51;
+        int record = int.MaxValue;
         // pick the least popular survivor
         foreach(SurvivorManager.Survivor s in loc_survivors)
         {
@@ -229,11 +229,14 @@ public class ZafehouseScript_Dilemma_PiedPiper {
                 ) // the Piper isn't interested
             {
                 give_items.Add(loc_items[i]);
-                d_location.RemoveItem(loc_items[i]);
             }
         }
         if(give_items.Count == max_items)
         {
+            foreach(ItemManager.Item item in give_items.ToList())
+            {
+                d_location.RemoveItem(item);
+            }
             return give_items;
         }
         else
