@@ -146,7 +146,7 @@ public class ZafehouseScript_Dilemma_Trader
 			_d.Location = d_location;
 		
 		ItemCollection trader_items = GetItemsForTrader( d_location, 0 );
-		trader_wants_type = trader_items[ 0 ].PrimaryItemType;
+		trader_wants_type = trader_items.Count > 0 ? trader_items[ 0 ].PrimaryItemType : Item.GameItemTypes.Weapon;
 		
 		string trader_wants_string = GetItemTypeAsString( trader_wants_type );
 
