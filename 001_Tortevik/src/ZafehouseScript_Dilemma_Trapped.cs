@@ -369,7 +369,7 @@ public class ZafehouseScript_Dilemma_Trapped
 
     private static Tortevik.SurvivorManager.Survivor GetLeastPopularSurvivor(Tortevik.SurvivorManager.SurvivorCollection loc_survivors)
     {
-        Tortevik.SurvivorManager.Survivor unpop = new Tortevik.SurvivorManager.Survivor();
+        Tortevik.SurvivorManager.Survivor unpop = null;
         int lowest_score = 51;
 
         foreach (Tortevik.SurvivorManager.Survivor s1 in loc_survivors)
