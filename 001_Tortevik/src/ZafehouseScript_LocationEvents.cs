@@ -79,6 +79,11 @@ public class ZafehouseScript_LocationEvents
                     else
                     {
                         entry = DoCorpseEvent(l);
+
+                        if (entry != null)
+                        {
+                            DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(entry, l, DiaryManager.DiaryEntry.DiaryEntryPriorities.None));
+                        }
                     }
 
                     String gritEntry = DoGritBoost(l);
