@@ -64,7 +64,8 @@ public class ZafehouseScript_MayorEvents
         if (location == null) 
             return;
 
-        if (ZafehouseScript_MayorEvents.GetKnownMayorLocs().Contains(location))
+        if (ZafehouseScript_MayorEvents.GetKnownMayorLocs().Contains(location) &&
+            !ZafehouseScript_MayorEvents.GetSearchedLocs().Contains(location))
         {
             SurvivorCollection survivors = new SurvivorCollection();
             survivors.Add(mayor);
