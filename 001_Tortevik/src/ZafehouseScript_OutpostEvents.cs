@@ -37,7 +37,10 @@ public class ZafehouseScript_OutpostEvents
 
     // Full attack is over
     if (hoursToAttack < 0)
+    {
       CompleteAttack();
+      return;
+    }
 
     // Too early for warning
     if (hoursToAttack > earlyWarning)
