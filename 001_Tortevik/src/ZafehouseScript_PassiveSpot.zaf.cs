@@ -26,7 +26,7 @@ public class ZafehouseScript_PassiveSpot
 			{
 				if (item.Name == "Motion sensor")
 				{
-					foreach (var zombie in loc.GetAdjacentZombies(Location.ZombieFilters.Spotted))
+					foreach (var zombie in loc.GetAdjacentZombies(Location.ZombieFilters.All))
 					{
 						zombie.Spot();
 					}
@@ -64,7 +64,7 @@ public class ZafehouseScript_PassiveSpot
 			lookoutMultiplier = 0.3F;
 		}
 		
-		int admittedZombieCount = loc.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count;
+		int admittedZombieCount = loc.GetAdjacentZombies(Location.ZombieFilters.All).Count;
 		
 		int numberOfZombiesSpotted = (int)Math.Ceiling(admittedZombieCount * (spotChance * relationshipMultiplier * lookoutMultiplier) * survivorsCount);
 		
@@ -78,16 +78,19 @@ public class ZafehouseScript_PassiveSpot
 		if (zombiesToUnspot < 0)
 		{
 			// Time to spot more zombies!!
-			ZombieCollection spottedZombies = loc.GetAdjacentZombies(Location.ZombieFilters.Spotted);
+			ZombieCollection spottedZombies = loc.GetAdjacentZombies(Location.ZombieFilters.All);
 		
 			if (spottedZombies.Count > 0)
 			{
 				int unSpotCount = Math.Min(Math.Abs(zombiesToUnspot), spottedZombies.Count);
 	
-				for (int i = 0; i < unSpotCount; i++)
+				for (int i = 0; i < spottedZombies.Count && unSpotCount > 0; i++)
 				{
+					if (spottedZombies[i].Spotted)
+						continue;
 					// spot this zombie
 					spottedZombies[i].Spotted = true;
+					unSpotCount--;
 				}		
 			}
 		}
