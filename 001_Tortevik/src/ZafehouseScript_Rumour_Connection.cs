@@ -287,7 +287,7 @@ using static Tortevik.SurvivorManager;
 			GameState.Globals["Rumour_Connection_Cousins"] = new List<string>();
 		}
 
-		List<string> cs = new List<string>();
+		List<string> cs = (List<string>)GameState.Globals["Rumour_Connection_Cousins"];
 		cs.Add(pair[0].UniqueKey + "|" + pair[1].UniqueKey);
 
 		GameState.Globals["Rumour_Connection_Cousins"] = cs;		
