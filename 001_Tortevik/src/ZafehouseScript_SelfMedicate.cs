@@ -18,7 +18,7 @@ public class ZafehouseScript_SelfMedicate
     {
         Dictionary<Location, SurvivorCollection> locationPairs = new Dictionary<Location, SurvivorCollection>();
         Dictionary<Location, SurvivorCollection> infectionLocationPairs = new Dictionary<Location, SurvivorCollection>();
-        ItemCollection medicineItems = new ItemCollection();
+        Dictionary<Location, ItemCollection> medicineItems = new Dictionary<Location, ItemCollection>();
         
         // Get all injured survivors with a location
         ScoreCollection<Survivor> injuredSurvivors = new ScoreCollection<Survivor>();
@@ -48,7 +48,11 @@ public class ZafehouseScript_SelfMedicate
                     var medProps = item.GetProperty<Item.MedicineProperties>();
                     if (medProps != null && medProps.SuppressPainDuration > 0 && medProps.SuppressPainMagnitude > 0)
                     {
-                        medicineItems.Add(item);
+                        if (!medicineItems.ContainsKey(l))
+                        {
+                            medicineItems.Add(l, new ItemCollection());
+                        }
+                        medicineItems[l].Add(item);
                         s.Treat(item);
 
                         if (s.ZombieInfectionProgression != Survivor.ZombieInfectionLevels.None)
@@ -84,7 +88,7 @@ public class ZafehouseScript_SelfMedicate
             // Diary Entry about treated survivors
             DiaryManager.AddEntry(l, new String[] {
                 locationPairs[l].ToString(),
-                " took " + medicineItems.ToGroupedString().ToLower() + " to deal with ",
+                " took " + medicineItems[l].ToGroupedString().ToLower() + " to deal with ",
                 locationPairs[l].HisHerTheir().ToLower(),
                 " injuries. ",
                 locationPairs[l].HeSheThey(),
