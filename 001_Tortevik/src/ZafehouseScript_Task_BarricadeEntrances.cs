@@ -594,20 +594,17 @@ public class ZafehouseScript_Task_BarricadeEntrances
         {
             if (_t.AssignedSurvivors.Count > 1 && entrances_to_barricade.Count > _t.AssignedSurvivors.Count)
             {
-                foreach (var entrance in entrances_to_barricade)
+                var current = s.GetCustomTaskValue<Tortevik.LocationManager.Location.Entrance>(_t, "!current_entrance");
+
+                if (!entrances_to_barricade.Contains(current) || IsEntranceTakenByOther(_t, s, current))
                 {
-                    foreach (var survivor in _t.AssignedSurvivors)
+                    foreach (var entrance in entrances_to_barricade)
                     {
-                        if (s != survivor && entrance != s.GetCustomTaskValue<Tortevik.LocationManager.Location.Entrance>(_t, "!current_entrance"))
+                        if (!IsEntranceTakenByOther(_t, s, entrance))
                         {
                             s.SetCustomTaskValue(_t, "!current_entrance", entrance);
                             break;
                         }
-                    }
-
-                    if (s.GetCustomTaskValue<Tortevik.LocationManager.Location.Entrance>(_t, "!current_entrance") != null)
-                    {
-                        break;
                     }
                 }
             }
@@ -625,6 +622,17 @@ public class ZafehouseScript_Task_BarricadeEntrances
         
         return e;
     }    
+
+    private static bool IsEntranceTakenByOther(Task _t, SurvivorManager.Survivor s, LocationManager.Location.Entrance entrance)
+    {
+        foreach (var survivor in _t.AssignedSurvivors)
+        {
+            if (s != survivor && entrance == survivor.GetCustomTaskValue<Tortevik.LocationManager.Location.Entrance>(_t, "!current_entrance"))
+                return true;
+        }
+
+        return false;
+    }
 
     private static GameManager.Collections.ScoreCollection<LocationManager.Location.Entrance> GetEntrancesToBarricade(LocationManager.Location loc)
     {
@@ -874,7 +882,8 @@ public class ZafehouseScript_Task_BarricadeEntrances
         List<Item.FurnitureProperties.FurnitureMaterials> _materials = (List<Item.FurnitureProperties.FurnitureMaterials>)_t.Location.CustomValues["!report_barricades_materials"];
 
         foreach (Item.FurnitureProperties.FurnitureMaterials material in materials)
-            _materials.Add(material);
+            for (int i = 0; i < (int)materials[material]; i++)
+                _materials.Add(material);
 
         _t.Location.CustomValues["!report_barricades_materials"] = _materials;
     }
