@@ -7,7 +7,7 @@ public class ZafehouseScript_Task_BuildFortifications
 {
     static TaskTracker tracker;
     static int demolitionAttemptsPerHour = 5;
-    static string bestToolPropertyKey = "BarricadeBonus";
+    static string bestToolPropertyKey = "BarricadingBonus";
     static string fortTypeWorkedOnKey = "fortification_being_worked_on";
     static string tracker_key_furniture = "Furniture destroyed";
     static string buildFortificationsKey = "Fortifications built";
