@@ -134,7 +134,7 @@ class ZafehouseScript_Task_CollectIngredients
             rollsBelowCumulative = 0;
 
 
-        int availableIngredients = FactoryManager.getResourceCount(Tortevik.GameState.Locations.SelectedLocation);
+        int availableIngredients = FactoryManager.getResourceCount(_t.Location);
 
         // handle there being no ingredients left
         if( availableIngredients < 1 ) {
