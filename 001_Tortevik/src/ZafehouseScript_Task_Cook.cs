@@ -295,7 +295,7 @@ internal class ZafehouseScript_Task_Cook
 				int toolBonus = (int)Math.Ceiling((double)(num_to_add * (_t.AssignedSurvivors.GetAllTotalItemBonusesForProperty(Items.Item.GameItemTypes.Tool, "CookingBonus") / 100f)));
 
 				num_to_add = (num_to_add + num_to_add) + toolBonus;
-				num_to_add = Math.Min(num_to_add, (int)base_food_value);
+				num_to_add = Math.Max(num_to_add, (int)base_food_value);
 
 				food_produced += (int)num_to_add;
 
