@@ -123,6 +123,7 @@ internal class ZafehouseScript_Task_Drink
             Intoxicate(_t);
             SetDrinkDelay(_t);
             DestroyVodka(_t);
+            _t.Location.CustomValues["!drink_progress"] = 0;
             _t.AssignedSurvivors.Clear();
 
         }
