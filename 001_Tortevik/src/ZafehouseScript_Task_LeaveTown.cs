@@ -180,13 +180,15 @@ internal class ZafehouseScript_Task_LeaveTown {
 					str4 += "The " + VehicleVictoryHelpers.GetVehicleName().ToLower() + " slammed into a pole, shattering one of the passenger windows. ";
 					if (GameManager.Random.Next(0, 10) < left_ss[0].Statistics.Acumen.Full) {
 						str4 += "A group of nearby zombies grabbed " + _t.AssignedSurvivors[0] + " and pulled " + _t.AssignedSurvivors[0].HimHer().ToLower() + " out the window. ";
-						str4 += _t.AssignedSurvivors[1] + " didn't hang around. ";
+						if (_t.AssignedSurvivors.Count > 1) {
+							str4 += _t.AssignedSurvivors[1] + " didn't hang around. ";
+						}
 						_t.AssignedSurvivors[0].Kill("Task | Pulled out of vehicle during Road Kill end-game");
 					} else {
-						str4 += "The damage wasn't too severe and " + _t.AssignedSurvivors[1] + " managed to regain control. ";
+						str4 += "The damage wasn't too severe and " + _t.AssignedSurvivors[Math.Min(1, _t.AssignedSurvivors.Count - 1)] + " managed to regain control. ";
 					}
 				} else {
-					str4 += "The " + bltString + "s missed and " + _t.AssignedSurvivors[1].Name + " managed to get the " + VehicleVictoryHelpers.GetVehicleName().ToLower() + " clear of the " + _t.Location.Name.ToLower() + ". ";
+					str4 += "The " + bltString + "s missed and " + _t.AssignedSurvivors[Math.Min(1, _t.AssignedSurvivors.Count - 1)].Name + " managed to get the " + VehicleVictoryHelpers.GetVehicleName().ToLower() + " clear of the " + _t.Location.Name.ToLower() + ". ";
 				}
 
 				b.AddString(str4);
@@ -236,6 +238,10 @@ internal class ZafehouseScript_Task_LeaveTown {
 					str10 += ", but " + s_asm[1].Name + " was quick to help and kicked the zombie away. ";
 				} else {
 					str10 += ". " + s_asm[1].Name + " wasn't thinking about the group and was too slow to help. The zombie bit into " + s_asm[0].Name + " and " + s_asm[1].Name + " had no choice but to push " + s_asm[0].Name + " out of the " + VehicleVictoryHelpers.GetVehicleName().ToLower() + ". ";
+					Survivor bitten = s_asm[0];
+					bitten.Kill("Task | Bitten during Road Kill end-game");
+					_t.AssignedSurvivors.Remove(bitten);
+					s_asm.Remove(bitten);
 				}
 			}
 		}
