@@ -176,7 +176,7 @@ internal class ZafehouseScript_Task_MakeTraps
             entBuilder.AddString("The location is now fully trapped.");
             _t.AssignedSurvivors.Clear();
         }
-        else if (trap_type == "regular traps" || trap_type == "experimental traps")
+        else if ((trap_type == "regular traps" || trap_type == "experimental traps") && RoomSlotsAvailable(_t) == null)
         {
             //If a room cannot be found, the last room has been trapped in this turn
             if (RoomSlotsAvailable(_t) == null)
