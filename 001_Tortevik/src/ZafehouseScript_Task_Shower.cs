@@ -82,7 +82,7 @@ internal class ZafehouseScript_Task_Shower {
 
             for (int i = 0; i < availableShowers.Count() && survivors.Count > 0; i++) {
                 cleanSurvivors.Add(survivors[0]);
-                usedSoap.Add(survivors[0]);
+                if (i < availableSoap.Count()) usedSoap.Add(survivors[0]);
                 survivors.Remove(survivors[0]);
             }
 
