@@ -72,12 +72,16 @@ internal class ZafehouseScript_Task_Solitaire
 			{
 				DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(s.Name + " finished playing a game of solitaire. " + s.HeShe() + " says " + s.HeShe().ToLower() + " feels mentally refreshed. ", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Low));
 				s.Statistics.Wits.AddModifier("Solitaire boost", 60 * 4, (int)Math.Ceiling(s.Statistics.Wits.BaseValue * 0.2));
+				s.CustomValues ["!game_completion"] = 0;
+				s.CustomValues ["!frustration"] = 0;
 				_t.AssignedSurvivors.Remove(s);
 				SetDelay(_t);
 			}
 			else if((int)s.CustomValues["!frustration"] == 2)
 			{
 				DiaryManager.AddEntry(new DiaryManager.StaticDiaryEntry(s.Name + " gave up playing solitaire.", _t.Location, DiaryManager.DiaryEntry.DiaryEntryPriorities.Low));
+				s.CustomValues ["!game_completion"] = 0;
+				s.CustomValues ["!frustration"] = 0;
 				_t.AssignedSurvivors.Remove(s);
 				SetDelay(_t);
 			}
