@@ -190,7 +190,7 @@ class ZafehouseScript_Task_Spot
             ScoreCollection<Zombie> zombies_in_range = _t.Location.GetZombiesInRadiusAroundLocation(spot_radius);
 
             zombies_in_range.SortMode = SortModes.Ascending;
-            ScoreCollection<Zombie> spotted_zombies = _t.Location.GetZombiesInRadiusAroundLocation(spot_radius);
+            List<Zombie> spotted_zombies = new List<Zombie>();
 
             foreach (Zombie zombie in zombies_in_range)
             {
