@@ -411,7 +411,7 @@ class ZafehouseScript_Task_Treat
         Survivor patient = _t.GetDynamicVariableObject<Survivor>( "injured_survivor" );
         
         // no patient? choose a new one
-        if( patient == null ) {
+        if( patient == null || patient.Dead ) {
             patient = GetTreatableSurvivors( _t )[ 0 ];
             debugHelper.Add( "Getting new patient", patient );
         }
