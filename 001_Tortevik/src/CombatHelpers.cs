@@ -1479,8 +1479,8 @@ public class CombatHelpers
                     {
                         foreach (Injury injury in att.Injuries)
                         {
-                            if (!injuries.Contains(injury.Description.TrimEnd('.').ToLower())
-                                && injury.Description != "" && injury.Description != null && injury.Description != " ")
+                            if (injury.Description != null && injury.Description != "" && injury.Description != " "
+                                && !injuries.Contains(injury.Description.TrimEnd('.').ToLower()))
                             {
                                 injuries.Add(injury.Description.TrimEnd('.').ToLower());
                             }
@@ -1594,8 +1594,8 @@ public class CombatHelpers
                     {
                         foreach (Injury injury in att.Injuries)
                         {
-                            if (!injuries.Contains(injury.Description.TrimEnd('.').ToLower())
-                                && injury.Description != "" && injury.Description != null && injury.Description != " ")
+                            if (injury.Description != null && injury.Description != "" && injury.Description != " "
+                                && !injuries.Contains(injury.Description.TrimEnd('.').ToLower()))
                             {
                                 injuries.Add(injury.Description.TrimEnd('.').ToLower());
                             }

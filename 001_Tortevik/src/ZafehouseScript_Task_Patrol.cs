@@ -457,7 +457,7 @@ internal class ZafehouseScript_Task_Patrol
                     {
                         foreach (SurvivorManager.Injury injxty in dr_x.Injuries)
                         {
-                            if (!injuries_received.Contains(injxty.Description.TrimEnd('.').ToLower()) && injxty.Description != "" && injxty.Description != null && injxty.Description != " ")
+                            if (injxty.Description != null && injxty.Description != "" && injxty.Description != " " && !injuries_received.Contains(injxty.Description.TrimEnd('.').ToLower()))
                             {
                                 injuries_received.Add(injxty.Description.TrimEnd('.').ToLower());
                             }
