@@ -667,7 +667,7 @@ public class ZafehouseScript_Dilemma_LynchMob
 
         // The friendly rampager
         SurvivorManager.Survivor friendlyRampager = SurvivorThatDidMostDamage(br, allGood)[0];
-        string friendlyRampagerWep = GetWeaponName(br, friendlyRampager);
+        string friendlyRampagerWep = GetWeaponName(br, friendlyRampager) ?? "weapon";
 
         // The epic hero
         SurvivorManager.Survivor epicHero = null;
