@@ -818,7 +818,7 @@ public class HelperFunctions
 		if (inj == null)
 		{
 			int index;
-			index = GameManager.Random.Next(0,injuries.Length);
+			index = GameManager.Random.Next(0,injuries.Length - 1);
 			inj = injuries[index];
 		}
 		;

@@ -204,7 +204,7 @@ public class ZafehouseScript_Dilemma_Painkiller {
       "Concussion"
     };
 
-    var index = GameManager.Random.Next(0, injuries.Length);
+    var index = GameManager.Random.Next(0, injuries.Length - 1);
     s.Inflict(InjuryDatabase[injuries[index]], false, "Dilemma | Killed fighting over painkillers");
     return InjuryDatabase[injuries[index]].Description;
   }

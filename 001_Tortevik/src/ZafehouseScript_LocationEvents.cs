@@ -357,7 +357,7 @@ public class ZafehouseScript_LocationEvents
                 "The place is filling up with corpses. It will be hard to get any work done. "
             };
 
-        return entryChoices.ElementAt(GameManager.Random.Next(0, entryChoices.Length));
+        return entryChoices.ElementAt(GameManager.Random.Next(0, entryChoices.Length - 1));
     }
 
     private static String DoUniversityEvent(Location loc)
@@ -408,7 +408,7 @@ public class ZafehouseScript_LocationEvents
 
         if (GameManager.Random.Next(0, 2) == 0) //Atmosphere
         {
-            entryString += atmosEvents[GameManager.Random.Next(0, atmosEvents.Length)];
+            entryString += atmosEvents[GameManager.Random.Next(0, atmosEvents.Length - 1)];
             ItemCollection weaponPool =
                 loc.GetAllItems()
                     .GetItemsOfType(Item.GameItemTypes.Weapon, true)
