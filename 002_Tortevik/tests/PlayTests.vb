@@ -97,6 +97,29 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub TwoSurvivorsBarricadingQuicklyTakeAnEntranceEachAndKeepAtIt()
+        MakeGame(False)
+        Dim home = GameState.Locations.StartingLocation, pair = home.Survivors.Take(2).ToList
+        ' No barricades in the house yet: chairs to break into some, so that neither runs out of material.
+        home.AddItem(ItemManager.ItemDatabase.GetItemWithName("Chair").Clone(True))
+        home.AddItem(ItemManager.ItemDatabase.GetItemWithName("Chair").Clone(True))
+        For Each s In pair
+            InterfaceManager.GameWindow.ShowTaskMenu(s)
+            InterfaceManager.SharedContextMenu.Items.Cast(Of Windows.Forms.ToolStripItem).First(Function(i) i.Text.StartsWith("BarricadeEntrances")).PerformClick()
+        Next
+        Dim task = pair(0).AssignedToTask
+        Assert.Equal("fast", task.GetDynamicVariableObject(Of String)("barricade_strategy"))
+        ' One tick, at the turn's end: the first breaks a chair (a barricade put up by a lucky roll could
+        ' reorder the entrances), so the second picks from the entrances as the first found them.
+        task.TickInterval = 60
+        EndTurn()
+        Assert.All(pair, Sub(s) Assert.Same(task, s.AssignedToTask))
+        Dim picks = pair.Select(Function(s) s.GetCustomTaskValue(Of LocationManager.Location.Entrance)(task, "!current_entrance")).ToList
+        Assert.All(picks, Sub(e) Assert.Contains(e, home.Entrances))
+        Assert.NotSame(picks(0), picks(1))
+    End Sub
+
+    <Fact>
     Public Sub ASavedGameContinuesWithTheSameSurvivorsAndDay()
         MakeGame(False)
         EndTurn()
@@ -210,6 +233,29 @@ Public Class PlayTests
         Dim s = GameState.Survivors.AllSurvivors.First, hunger = s.Hunger
         EndTurn()
         Assert.NotEqual(hunger, s.Hunger)
+    End Sub
+
+    <Fact>
+    Public Sub AMilitaryAttackWhoseHourHasPassedIsCalledOffWithoutABomb()
+        MakeGame(False)
+        EndTurn()
+        GameState.Globals("Outpost_Completed") = True
+        GameState.Globals("next_military_attack_date") = GameState.Time.Now.AddHours(-1)
+        Dim start = GameState.Locations.StartingLocation, survivors = start.Survivors.Count
+        DataManager.ScriptsAssembly.GetType("ZafehouseScript_OutpostEvents").GetMethod("PeriodicEvent_OutpostEvents_OnTrigger").Invoke(Nothing, {GameState.Time.Now})
+        Assert.False(start.Inaccessible)
+        Assert.Equal(survivors, start.Survivors.Count)
+        Assert.Null(GameState.Globals("next_military_attack_date"))
+    End Sub
+
+    <Fact>
+    Public Sub ASaboteurFindsNothingToSabotageWhereNoEntranceIsFullyBarricaded()
+        MakeGame(False, GameManager.GameModes.Survive)
+        Dim start = GameState.Locations.StartingLocation, entries = DiaryManager.DiaryEntries.Count
+        Assert.DoesNotContain(start.Entrances, Function(e) e.BarricadeStrength = e.MaxBarricadeStrength)
+        Dim unlock = DataManager.ScriptsAssembly.GetType("Tortevik.ZafehouseScript_PoolEvents").GetMethod("TriggerUnlockResult")
+        Assert.Equal(False, unlock.Invoke(Nothing, {start, "Rex"}))
+        Assert.Equal(entries, DiaryManager.DiaryEntries.Count)
     End Sub
 
     ''' <summary>The game is put away, so that other tests find no town of it.</summary>
