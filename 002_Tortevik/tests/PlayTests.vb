@@ -264,3 +264,47 @@ Public Class PlayTests
     End Sub
 
 End Class
+
+''' <summary>
+''' A repair game's end, in a process of its own: the scripts are loaded once, for the mode of the first
+''' game played, and only a repair game's load registers the task that leaves town.
+''' </summary>
+<Collection("Game state")>
+Public Class RepairEndTests
+    Implements IDisposable
+
+    <Fact>
+    Public Sub ASurvivorLeavingTownAloneAsTheOneLeftBehindShootsEndsTheGame()
+        PlayTests.MakeGame(False, GameManager.GameModes.Repair)
+        Dim home = GameState.Locations.StartingLocation, driver = home.Survivors.First
+        ' The vehicle found at the house and repaired, and the map found.
+        GameState.Globals("VehicleLocation") = home
+        Dim parts = CType(GameState.Globals("VehiclePartsInstallationProgress"), Dictionary(Of String, Integer))
+        For Each part In parts.Keys.ToList
+            parts(part) = 100
+        Next
+        RescueItemManager.RescueItemDatabase("RepairMap").Discover(False)
+        ' A handgun and a round found at the house for those left behind, all of the least acumen.
+        home.AddItem(ItemManager.ItemDatabase.GetItemWithName("Handgun").Clone(True))
+        home.AddItem(ItemManager.ItemDatabase.GetItemWithName("9mm round").Clone(True))
+        For Each i In home.GetAllItems
+            i.MarkAsFound(home)
+        Next
+        For Each s In home.Survivors
+            s.Statistics.Acumen.BaseValue = 0
+        Next
+        InterfaceManager.GameWindow.ShowTaskMenu(driver)
+        InterfaceManager.SharedContextMenu.Items.Cast(Of Windows.Forms.ToolStripItem).First(Function(i) i.Text.StartsWith("LeaveTown")).PerformClick()
+        EditorTests.Run(InterfaceManager.GameWindow, "EndTurn")
+        PlayTests.WaitFor(Function() Not EventsManager.IsSimulationRunning)
+        Assert.Null(EditorTests.Member(GetType(EventsManager), "SimulationError"))
+        Assert.True(GameManager.IsGameOver)
+        Assert.Contains(" fired at the ", GameManager.WinGameText & GameManager.LoseGameText)
+    End Sub
+
+    ''' <summary>The game is put away, so that other tests find no town of it.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GameManager.ClearGame()
+    End Sub
+
+End Class
