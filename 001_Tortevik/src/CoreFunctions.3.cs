@@ -168,7 +168,7 @@ public partial class CoreFunctions
 		var bnr = new Tortevik.BattleManager.BattleNarrativeParser(br, loc);
 
 		// one tiny (positive) point of experience for each individual survivor that killed a zombie
-		br.SurvivorsAlive.ApplyPositiveExperience(((float)0.1) * bnr.GetTotalZombiesKilled(), br);
+		br.SurvivorsAlive.ApplyPositiveExperience(0.1f * bnr.GetTotalZombiesKilled(), br);
 
 		// let the combat traumatise survivors
 		foreach (var s in br.SurvivorsAlive)
@@ -177,7 +177,7 @@ public partial class CoreFunctions
 			{
 				foreach (Tortevik.SurvivorManager.Survivor.DamageResult dr in br.SurvivorBattleResults[s].AttacksFromZombiesResults)
 				{
-					HelperFunctions.HatesEveryoneAtLocationFromCombat(loc, s, ((float)0.5) * dr.Injuries.Count, br);
+					HelperFunctions.HatesEveryoneAtLocationFromCombat(loc, s, 0.5f * dr.Injuries.Count, br);
 				}
 			}
 
@@ -426,7 +426,7 @@ public partial class CoreFunctions
 		}
 
 		// play audio associated with the fighting
-		CombatHelpers.PlayBattleAudio(br, bnr, everyone, loc, (bool)true);
+		CombatHelpers.PlayBattleAudio(br, bnr, everyone, loc, true);
 
 		#region diagnostic print
 
@@ -675,7 +675,7 @@ public partial class CoreFunctions
 		// update descriptions
 		br.InformationStrings["PreBattleSetupForLocation"] = whySurprised;
 
-		Tortevik.DebugManager.Log.Write("Pre-battle setup executed for location: " + whySurprised, (bool)false);
+		Tortevik.DebugManager.Log.Write("Pre-battle setup executed for location: " + whySurprised, false);
 
 		CombatHelpers.ApplyLocationOccupationCombatBonuses(loc, loc.Survivors);
 	}

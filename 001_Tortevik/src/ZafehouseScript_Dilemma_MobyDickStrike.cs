@@ -120,7 +120,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 	public static string Dilemma_MobyDickStrike_LongDescription(ref EventsManager.Dilemma _d)
 	{
 		foreach(Location l in GameState.Locations.AllLocations){
-			if(l.Survivors.Count >= (int)1 && (GameState.Globals["MobyDick_TargetLocation"] == null || l == (Location)GameState.Globals["MobyDick_TargetLocation"])){
+			if(l.Survivors.Count >= 1 && (GameState.Globals["MobyDick_TargetLocation"] == null || l == (Location)GameState.Globals["MobyDick_TargetLocation"])){
 				d_location = l;
 				_d.Location = l;
 				break;
@@ -148,9 +148,9 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		string success_text = "";
 		
 		ZombieManager.ZombieCollection z = new ZombieManager.ZombieCollection();
-		for(int i = 0; i < (int)1; i++)
+		for(int i = 0; i < 1; i++)
 		{
-			float power = (float)60;
+			float power = 60;
 			z.Add(new ZombieManager.Zombie(power,power,power,power));
 		}
 		
@@ -298,7 +298,7 @@ public class ZafehouseScript_Dilemma_MobyDickStrike
 		tracker.StorePreBattleItemLoadout(d_location.GetAllItems().GetItemsOfVisibility(Item.ItemDistributionRule.GameItemVisibility.Obvious));
 		
 		ZombieManager.ZombieCollection zombies = new ZombieManager.ZombieCollection();
-		for(int i = 0; i < (int)1; i++)
+		for(int i = 0; i < 1; i++)
 		{
 			float power = 60; // This is a high but feasibly attainable value
 			zombies.Add(new ZombieManager.Zombie(power,power,power,power));

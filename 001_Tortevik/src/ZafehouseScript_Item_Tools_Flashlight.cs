@@ -44,16 +44,16 @@ using Tortevik;
          newItem.NoiseOnUse = MapManager.Loudness.Low;
          newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Produce, 
                     ItemManager.Item.ItemDistributionRule.Rarity.Common,
-                    (int)1,  //min
-                    (int)1, //max
+                    1,  //min
+                    1, //max
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium);
 
          newItem.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Sleep,
                     ItemManager.Item.ItemDistributionRule.Rarity.Common,
-                    (int)1,  //min
-                    (int)1, //max
+                    1,  //min
+                    1, //max
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High,
                     ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Medium);

@@ -78,9 +78,9 @@ class ZafehouseScript_Task_Exercise
         }
 
         EntryBuilder eb = new EntryBuilder(_t.Location);
-        float bonus = (float)0.1;
-        float additionalBonus = (float)0.5;
-        float gymBonus = (float)0.5;
+        float bonus = 0.1f;
+        float additionalBonus = 0.5f;
+        float gymBonus = 0.5f;
         float athleteBonus = 1;
 
         ItemCollection tools = new ItemCollection(_t.Location.GetAllItems().Where(

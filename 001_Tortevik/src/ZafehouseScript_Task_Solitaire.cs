@@ -150,7 +150,7 @@ internal class ZafehouseScript_Task_Solitaire
 	{
 		if (!_t.Location.CustomValues.ContainsKey ("!solitaire_delay")) 
 		{
-			_t.Location.CustomValues.Add ("!solitaire_delay", (int)0);
+			_t.Location.CustomValues.Add ("!solitaire_delay", 0);
 		}
 
 		_t.Location.CustomValues ["!solitaire_delay"] = (int)delay;
