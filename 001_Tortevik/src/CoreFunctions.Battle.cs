@@ -540,11 +540,11 @@ public partial class CoreFunctions
 			// add a buff so survivors from this location have enhanced grit and are more knowledgeable about the battle they are entering
 			foreach (Tortevik.SurvivorManager.Survivor s in loc.Survivors)
 			{
-				var acu = (int)Math.Ceiling(s.Statistics.Grit.BaseValue * 1.5f);
-				s.Statistics.Grit.AddModifier("Battle preparedness", 10, acu);
+				var gritBuff = (int)Math.Ceiling(s.Statistics.Grit.BaseValue * 1.5f);
+				s.Statistics.Grit.AddModifier("Battle preparedness", 10, gritBuff);
 
-				var gri = (int)Math.Ceiling(s.Statistics.Acumen.BaseValue * 1.5f);
-				s.Statistics.Acumen.AddModifier("Battle preparedness", 10, gri);
+				var acumenBuff = (int)Math.Ceiling(s.Statistics.Acumen.BaseValue * 1.5f);
+				s.Statistics.Acumen.AddModifier("Battle preparedness", 10, acumenBuff);
 			}
 
 			// describe how survivor prepared
@@ -653,11 +653,11 @@ public partial class CoreFunctions
 			// add a buff so survivors from this location have enhanced grit and are more knowledgeable about the battle they are entering
 			foreach (Tortevik.SurvivorManager.Survivor s in loc.Survivors)
 			{
-				var acu = (int)Math.Ceiling(s.Statistics.Grit.BaseValue * 1.5f);
-				s.Statistics.Grit.AddModifier("Battle preparedness", 5, acu);
+				var gritBuff = (int)Math.Ceiling(s.Statistics.Grit.BaseValue * 1.5f);
+				s.Statistics.Grit.AddModifier("Battle preparedness", 5, gritBuff);
 
-				var gri = (int)Math.Ceiling(s.Statistics.Acumen.BaseValue * 1.5f);
-				s.Statistics.Acumen.AddModifier("Battle preparedness", 5, gri);
+				var acumenBuff = (int)Math.Ceiling(s.Statistics.Acumen.BaseValue * 1.5f);
+				s.Statistics.Acumen.AddModifier("Battle preparedness", 5, acumenBuff);
 			}
 		}
 		else if (preparedness == preparations.none)
