@@ -32,23 +32,23 @@ public class ZafehouseScript_CaravanEvents {
         if (Tortevik.GameManager.Random.NextDouble() > chanceToKillReject)
         {
             Tortevik.LocationManager.Location deathLoc = PoolHelper.tryAndKillRejectedSurvivor();
-            Tortevik.LocationManager.Location treehouse = Tortevik.GameState.Locations.AllLocations.ToList().GetPopulated(1).Random();
-            if (deathLoc != null && treehouse != null)
+            Tortevik.LocationManager.Location reporterLocation = Tortevik.GameState.Locations.AllLocations.ToList().GetPopulated(1).Random();
+            if (deathLoc != null && reporterLocation != null)
             {
                 StringBuilder builder = new StringBuilder();
                 var movingSurvivor = Tortevik.GameState.Locations.AllLocations.ToList().GetSurvivorsOnActiveTask("Spot").Random();
                 if (movingSurvivor != null)
                 {
-                    treehouse = movingSurvivor.Location;
+                    reporterLocation = movingSurvivor.Location;
                     builder.Append(movingSurvivor.Name + " says " + movingSurvivor.HeShe().ToLower() + " heard some gunshots in the distance. ");
                     builder.Append(movingSurvivor.HeShe() + " thinks " + movingSurvivor.HeShe().ToLower() + " saw movement near the " + deathLoc.GetNameAndAddress() + ". ");
                 }
                 else
                 {
-                    movingSurvivor = treehouse.Survivors.Random();
+                    movingSurvivor = reporterLocation.Survivors.Random();
                     builder.Append(movingSurvivor.Name + " says " + movingSurvivor.HeShe().ToLower() + " heard some gunshots in the distance. ");
                 }
-                Tortevik.DiaryManager.AddEntry(treehouse, builder.ToString());
+                Tortevik.DiaryManager.AddEntry(reporterLocation, builder.ToString());
             }
             if (deathLoc != null) ZafehouseScript_Dilemma_Caravan.forceHelpState(false);
         }
