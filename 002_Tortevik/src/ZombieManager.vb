@@ -1467,15 +1467,15 @@ Public Class ZombieManager
                 'Manifest all of the zombies in the entering party into a clone so the iteration doesn't blow up.
                 Dim zombies As New Dictionary(Of Zombie, LocationManager.Location.Room)
 
-                ' cachedRooms holds the zombies that move, shuffled so their order is random. The
+                ' movingZombies holds the zombies that move, shuffled so their order is random. The
                 ' zombies dictionary maps each of them to its starting room.
-                Dim cachedRooms As New ZombieCollection
+                Dim movingZombies As New ZombieCollection
 
                 For Each room As LocationManager.Location.Room In l.Rooms
                     For Each z As Zombie In room.Zombies
                         If GameManager.Functions.Roll(z.Speed) Then
                             zombies.Add(z, room)
-                            cachedRooms.Add(z)
+                            movingZombies.Add(z)
                         End If
                     Next
                 Next
@@ -1490,12 +1490,12 @@ Public Class ZombieManager
                 Next
 
                 Try
-                    GameManager.Functions.ShuffleList(cachedRooms)
+                    GameManager.Functions.ShuffleList(movingZombies)
                 Catch
                 End Try
 
                 'Now GO! Get zombies moving.
-                For Each z As Zombie In cachedRooms
+                For Each z As Zombie In movingZombies
                     ' Once every room is full, the remaining zombies stay where they are.
                     If rooms.Count = 0 Then Exit For 'No rooms available.
                     Dim oldroom As LocationManager.Location.Room = zombies(z)
