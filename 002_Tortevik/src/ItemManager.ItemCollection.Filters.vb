@@ -300,34 +300,34 @@ Partial Public Class ItemManager
             Dim itemNum As New Dictionary(Of String, Integer)
             Dim itemIndex As New Dictionary(Of String, Item)
 
-            Dim nonTool As New ItemCollection
-            Dim cra As New ItemCollection
+            Dim scrapItems As New ItemCollection
+            Dim sortableItems As New ItemCollection
             For Each itm As Item In _internalList
                 ' Without sortProperties, scrap is kept out of the name sort. With sortProperties,
                 ' all items are sorted together.
                 If itm.PrimaryItemType = ItemManager.Item.GameItemTypes.SCRAP And sortProperties.Count = 0 Then
-                    nonTool.Add(itm)
+                    scrapItems.Add(itm)
                 Else
-                    cra.Add(itm)
+                    sortableItems.Add(itm)
                 End If
             Next
             ' A non-empty sortProperties must hold a TOOL entry. Only that entry is used, and it
             ' is used for every item.
             If sortProperties.Count > 0 Then
-                If cra.Count = 1 Then
+                If sortableItems.Count = 1 Then
                     ' List.Sort never calls the comparer for a single element, so the score is
                     ' computed directly to set PositiveSortedItem.
                     Dim cc As New ItemCollection.ItemFilterSorterByPropertyName(sortProperties(ItemManager.Item.GameItemTypes.TOOL))
-                    cc.ComputeScore(cra(0))
+                    cc.ComputeScore(sortableItems(0))
                 Else
-                    cra.SortBy(ItemFilters.PropertyValue, sortProperties(ItemManager.Item.GameItemTypes.TOOL))
+                    sortableItems.SortBy(ItemFilters.PropertyValue, sortProperties(ItemManager.Item.GameItemTypes.TOOL))
                 End If
             Else
-                cra.SortBy(ItemFilters.Name)
+                sortableItems.SortBy(ItemFilters.Name)
             End If
-            nonTool.DumbAddRange(cra)
+            scrapItems.DumbAddRange(sortableItems)
 
-            For Each i As Item In nonTool
+            For Each i As Item In scrapItems
                 Dim amount As Integer = 1
                 ' Stacking items count their Quantity and others count 1. Items are grouped by
                 ' exact Name, and the first one seen represents its group.
