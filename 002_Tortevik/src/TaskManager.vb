@@ -1057,8 +1057,8 @@ Public Class TaskManager
     ''' <remarks></remarks>
     Public Shared Function CalculateSurvivorCapabilityForTask(ByVal t As Task, ByVal s As SurvivorManager.Survivor, Optional ByVal useBase As Boolean = False) As Single
         Dim total_statisticsrequired As Integer = 0
-        Dim total_statisticsize As Integer = 0
-        Dim fullybasemode As Boolean = True
+        Dim total_survivorstatistics As Integer = 0
+        Dim meetsAllRequirements As Boolean = True
         Dim iStat As Integer
         ' With useBase False the check and totals use each statistic's Full value; with True they
         ' use BaseValue. CalculateSurvivorEffectivenessForTask runs both to measure what a
@@ -1069,37 +1069,37 @@ Public Class TaskManager
                 ' check, adds nothing to the required total and is left out of the survivor total.
                 If t.StatisticsRequirements(iStat).BaseValue <> -1 Then
                     If s.Statistics(iStat).Full < t.StatisticsRequirements(iStat).BaseValue Then
-                        fullybasemode = False
+                        meetsAllRequirements = False
                         Exit For
                     End If
                 End If
             Next
-            For kta As Integer = 0 To t.StatisticsRequirements.Count - 1
-                total_statisticsrequired += Math.Max(0, t.StatisticsRequirements(kta).BaseValue)
-                If t.StatisticsRequirements(kta).BaseValue >= 0 Then
-                    If fullybasemode Then ' We can use their full stats if their base stats are sufficient
-                        total_statisticsize += s.Statistics(kta).Full
+            For statIndex As Integer = 0 To t.StatisticsRequirements.Count - 1
+                total_statisticsrequired += Math.Max(0, t.StatisticsRequirements(statIndex).BaseValue)
+                If t.StatisticsRequirements(statIndex).BaseValue >= 0 Then
+                    If meetsAllRequirements Then ' We can use their full stats if their base stats are sufficient
+                        total_survivorstatistics += s.Statistics(statIndex).Full
                     Else ' If their full stats are used, they can not be more effective than now. 
-                        total_statisticsize += Math.Min(s.Statistics(kta).Full, t.StatisticsRequirements(kta).BaseValue)
+                        total_survivorstatistics += Math.Min(s.Statistics(statIndex).Full, t.StatisticsRequirements(statIndex).BaseValue)
                     End If
                 End If
             Next
         ElseIf useBase = True Then
-            For krt As Integer = 0 To t.StatisticsRequirements.Count - 1
-                If t.StatisticsRequirements(krt).BaseValue <> -1 Then
-                    If s.Statistics(krt).BaseValue < t.StatisticsRequirements(krt).BaseValue Then
-                        fullybasemode = False
+            For statIndex As Integer = 0 To t.StatisticsRequirements.Count - 1
+                If t.StatisticsRequirements(statIndex).BaseValue <> -1 Then
+                    If s.Statistics(statIndex).BaseValue < t.StatisticsRequirements(statIndex).BaseValue Then
+                        meetsAllRequirements = False
                         Exit For
                     End If
                 End If
             Next
-            For ksyt As Integer = 0 To t.StatisticsRequirements.Count - 1
-                total_statisticsrequired += Math.Max(0, t.StatisticsRequirements(ksyt).BaseValue)
-                If t.StatisticsRequirements(ksyt).BaseValue >= 0 Then
-                    If fullybasemode Then 'We can use their full stats if their base stats are sufficient
-                        total_statisticsize += s.Statistics(ksyt).BaseValue
+            For statIndex As Integer = 0 To t.StatisticsRequirements.Count - 1
+                total_statisticsrequired += Math.Max(0, t.StatisticsRequirements(statIndex).BaseValue)
+                If t.StatisticsRequirements(statIndex).BaseValue >= 0 Then
+                    If meetsAllRequirements Then 'We can use their full stats if their base stats are sufficient
+                        total_survivorstatistics += s.Statistics(statIndex).BaseValue
                     Else 'If their full stats are used, they can not be more effective than now. 
-                        total_statisticsize += Math.Min(s.Statistics(ksyt).BaseValue, t.StatisticsRequirements(ksyt).BaseValue)
+                        total_survivorstatistics += Math.Min(s.Statistics(statIndex).BaseValue, t.StatisticsRequirements(statIndex).BaseValue)
                     End If
                 End If
             Next
@@ -1110,7 +1110,7 @@ Public Class TaskManager
         ' stat is capped at its requirement and the result is 19 / 20 = 0.95, so an unmet
         ' requirement keeps the value at or below 1. Both sides are floored at 1: requirements
         ' that are all -1 give 1, and requirements that are all 0 give the survivor's stat total.
-        Return Math.Max(1, total_statisticsize) / Math.Max(1, total_statisticsrequired)
+        Return Math.Max(1, total_survivorstatistics) / Math.Max(1, total_statisticsrequired)
     End Function
 
 
