@@ -141,12 +141,12 @@ Partial Public Class DX9Renderer
                     ' HTTP connections, savegame writing, content loading, etc) to take advantage of the second
                     ' (third/fourth?) core to make any improvements on the responsiveness of the game.
 
-                    Dim ctblock As Vendors = m_Direct3D.Adapters(0).Details.VendorId
+                    Dim vendor As Vendors = m_Direct3D.Adapters(0).Details.VendorId
                     ' Vendors.Intel gets software vertex processing and every other vendor gets
                     ' hardware. Every other vendor also takes the alternate present path through
                     ' system memory. Multithreaded is added for all vendors.
                     Dim controlflags As CreateFlags = CreateFlags.SoftwareVertexProcessing
-                    Select Case ctblock
+                    Select Case vendor
                         Case Vendors.Intel
                             UseAlternateRenderingPath = False
                         Case Else
@@ -300,11 +300,11 @@ Partial Public Class DX9Renderer
         ' Returns an empty string on success, otherwise the compiler message. A failed compile
         ' keeps the previous TestShader.
         Try
-            Dim esn As Direct3D9.Effect = SlimDX.Direct3D9.Effect.FromString(m_Device, data, Direct3D9.ShaderFlags.None)
+            Dim compiled As Direct3D9.Effect = SlimDX.Direct3D9.Effect.FromString(m_Device, data, Direct3D9.ShaderFlags.None)
 
-            If Not esn Is Nothing Then
+            If Not compiled Is Nothing Then
                 If Not TestShader Is Nothing Then TestShader.Dispose()
-                TestShader = esn
+                TestShader = compiled
             End If
 
         Catch ex As Exception
@@ -417,22 +417,22 @@ Partial Public Class DX9Renderer
         m_Device.SetRenderTarget(0, targetSurface)
 
         Dim sprite As New Sprite(m_Device)
-        Dim rainbow As SlimDX.Direct3D9.Effect = Nothing
-        Dim potency As Integer = 1
+        Dim effect As SlimDX.Direct3D9.Effect = Nothing
+        Dim passCount As Integer = 1
 
         If shader <> ShaderEffect.None Then
             If shader = ShaderEffect.Test Then
-                rainbow = TestShader
+                effect = TestShader
             Else
                 ' The shader must already be in ShaderCache, which InitialiseDrawingEngine fills;
                 ' a missing key throws KeyNotFoundException. Test uses TestShader instead, and a
                 ' Test request with no compiled test shader draws unshaded.
-                rainbow = ShaderCache(shader)
+                effect = ShaderCache(shader)
             End If
-            If Not rainbow Is Nothing Then
+            If Not effect Is Nothing Then
                 ' Begin returns the pass count. Only the pass given by pass is drawn, so it must
                 ' be below that count.
-                potency = rainbow.Begin(FX.None)
+                passCount = effect.Begin(FX.None)
             Else
                 shader = ShaderEffect.None
             End If
@@ -445,11 +445,11 @@ Partial Public Class DX9Renderer
         m_Device.Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.FromArgb(0, 0, 0, 0), 1, 0)
         m_Device.BeginScene()
 
-        If Not rainbow Is Nothing Then
+        If Not effect Is Nothing Then
             ' DoNotSaveState stops the sprite saving and restoring device state around Begin and
             ' End, so the state the effect set stays in force.
             sprite.Begin(SpriteFlags.AlphaBlend Or SpriteFlags.DoNotSaveState)
-            rainbow.BeginPass(pass)
+            effect.BeginPass(pass)
         Else
             sprite.Begin(SpriteFlags.AlphaBlend)
         End If
@@ -463,7 +463,7 @@ Partial Public Class DX9Renderer
 
         Dim added As Boolean = True
 
-        For hackathon As Integer = 1 To 1
+        For onlyPass As Integer = 1 To 1
             For i As Integer = 0 To cachedTextures.Count - 1
                 ' Branch order is texture, then rectangle, then text, and widget-only entries
                 ' match none of them and are skipped here. A Rectangle or String compared to
@@ -493,20 +493,20 @@ Partial Public Class DX9Renderer
                     ' at (30,10). Text rectangles below are used as given, without this offset.
                     sprite.Transform = Matrix.Transformation2D(Nothing, 0, New Vector2(cachedScaling(i), cachedScaling(i)), spriteCentre, cachedRotation(i), New Vector2(cacheddstPoint(i).X - basePoint.X, cacheddstPoint(i).Y - basePoint.Y))
 
-                    If Not rainbow Is Nothing Then
+                    If Not effect Is Nothing Then
                         ' opacity runs from 0 to 1: an alpha of 128 gives about 0.502. pixelSize
                         ' is one texel in texture coordinates, so a 256x128 image gives (0.0039,
                         ' 0.0078).
-                        rainbow.SetValue(ShaderParameters("opacity"), New Single() {cachedAlpha(i) / 255})
+                        effect.SetValue(ShaderParameters("opacity"), New Single() {cachedAlpha(i) / 255})
                         If shader = ShaderEffect.Blur Then
-                            rainbow.SetValue(ShaderParameters("pixelSize"), New Vector2() {New Vector2(1 / cachedTextures(i).Width, 1 / cachedTextures(i).Height)})
+                            effect.SetValue(ShaderParameters("pixelSize"), New Vector2() {New Vector2(1 / cachedTextures(i).Width, 1 / cachedTextures(i).Height)})
                         End If
 
                         If shader = ShaderEffect.Recolour Then
-                            rainbow.SetValue(ShaderParameters("colorValue"), New Vector3() {RecolourValue})
+                            effect.SetValue(ShaderParameters("colorValue"), New Vector3() {RecolourValue})
                         End If
 
-                        rainbow.CommitChanges()
+                        effect.CommitChanges()
                     End If
 
                     sprite.Draw(cachedTextures(i).Texture, cachedsrcRect(i), Nothing, Nothing, Color.FromArgb(cachedAlpha(i), 255, 255, 255))
@@ -519,9 +519,9 @@ Partial Public Class DX9Renderer
                     ' side is capped at 1024: a 1500x20 rectangle draws as 1024x20.
                     Dim RecRect As New Rectangle(0, 0, Math.Min(cachedRectangle(i).Width, rectTexture.Width), Math.Min(cachedRectangle(i).Height, rectTexture.Height))
 
-                    If Not rainbow Is Nothing Then
-                        rainbow.SetValue(ShaderParameters("opacity"), New Single() {cachedAlpha(i) / 255})
-                        rainbow.CommitChanges()
+                    If Not effect Is Nothing Then
+                        effect.SetValue(ShaderParameters("opacity"), New Single() {cachedAlpha(i) / 255})
+                        effect.CommitChanges()
                     End If
 
                     sprite.Draw(rectTexture.Texture, RecRect, RecPosition, RecVector, cachedColour(i))
@@ -551,9 +551,9 @@ Partial Public Class DX9Renderer
 
         If added Then sprite.End() : added = False
 
-        If Not rainbow Is Nothing Then
-            rainbow.EndPass()
-            rainbow.[End]()
+        If Not effect Is Nothing Then
+            effect.EndPass()
+            effect.[End]()
         End If
 
         m_Device.EndScene()
@@ -1390,20 +1390,20 @@ Partial Public Class DX9Renderer
             If Not IO.File.Exists(DataManager.GameUserDataPath & "\Screenshots\" & scfn) Then Exit Do
             shotindex += 1
         Loop
-        Dim gdii As System.Drawing.Image = shotimage.ToGDIPlusBitmap(ImageFileFormat.Png)
-        Dim lta As System.Drawing.Imaging.ImageCodecInfo
+        Dim snapshotImage As System.Drawing.Image = shotimage.ToGDIPlusBitmap(ImageFileFormat.Png)
+        Dim jpegCodec As System.Drawing.Imaging.ImageCodecInfo
         Dim partA As System.Drawing.Imaging.Encoder
         Dim partB As System.Drawing.Imaging.EncoderParameter
         Dim partC As System.Drawing.Imaging.EncoderParameters
 
-        lta = GetEncoder(Drawing.Imaging.ImageFormat.Jpeg)
+        jpegCodec = GetEncoder(Drawing.Imaging.ImageFormat.Jpeg)
         partA = System.Drawing.Imaging.Encoder.Quality
         partC = New System.Drawing.Imaging.EncoderParameters(1)
         ' JPEG quality 90 on the 0 to 100 scale.
         partB = New System.Drawing.Imaging.EncoderParameter(partA, 90L)
         partC.Param(0) = partB
-        gdii.Save(DataManager.GameUserDataPath & "\Screenshots\" & scfn, lta, partC)
-        gdii.Dispose()
+        snapshotImage.Save(DataManager.GameUserDataPath & "\Screenshots\" & scfn, jpegCodec, partC)
+        snapshotImage.Dispose()
 
         shotimage.Dispose()
         DebugManager.AddDebugRenderText("Screenshot """ & scfn & """ saved.")
