@@ -86,9 +86,9 @@ internal class ZafehouseScript_Task_Patrol
     {
         EnterPatrolReport(_t, true);
 
-        EntryBuilder narrative_ty = new EntryBuilder(_t.Location);
-        narrative_ty.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
-        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
+        EntryBuilder narrative = new EntryBuilder(_t.Location);
+        narrative.AddString(TaskRelationshipReporter.GetRelationshipChangesSinceLastTurn(_t));
+        narrative.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
     }
     public static bool Task_Patrol_OnSimulationTick(ref Tortevik.TaskManager.Task _t)
     {
@@ -104,7 +104,7 @@ internal class ZafehouseScript_Task_Patrol
         int new_spot_count = PatrolSpotCheck(_t, _t.AssignedSurvivors);
         SetPatrolSpotResult(_t, new_spot_count);
 
-        string strategy_ty = _t.GetDynamicVariableObject<string>("patrol_strategy");
+        string strategy = _t.GetDynamicVariableObject<string>("patrol_strategy");
         bool conscience_fight_override = false;
         bool will_engage = false;
 
@@ -117,11 +117,11 @@ internal class ZafehouseScript_Task_Patrol
 
             if (GameState.Time.IsDay)
             {
-                if (strategy_ty == "report")
+                if (strategy == "report")
                 {
                     calc.AddCustomModifier("Daytime penalty for reporter", 1.2f);
                 }
-                else if (strategy_ty == "engage")
+                else if (strategy == "engage")
                 {
                     calc.AddCustomModifier("Daytime bonus for attack patrol", 0.8f);
                 }
@@ -137,22 +137,22 @@ internal class ZafehouseScript_Task_Patrol
 
         if (conscience_fight_override)
         {
-            if (strategy_ty == "report")
+            if (strategy == "report")
             {
                 return false; //They realised they were being irrational when they got back, go back to normal activities
             }
-            else if (strategy_ty == "engage")
+            else if (strategy == "engage")
             {
                 will_engage = true;
             }
         }
         else
         { //RIP
-            if (strategy_ty == "report")
+            if (strategy == "report")
             {
                 will_engage = true; //Paralysis, lad
             }
-            else if (strategy_ty == "engage")
+            else if (strategy == "engage")
             {
                 return false; //Well that was cowardly - just revert to doing things properly
             }
@@ -206,8 +206,8 @@ internal class ZafehouseScript_Task_Patrol
     {
         string outputText = null;
 
-        string strategy_ty = _t.GetDynamicVariableObject<string>("patrol_strategy");
-        var battle_ty = new BattleManager.BattleNarrativeParser(br, _t.Location);
+        string strategy = _t.GetDynamicVariableObject<string>("patrol_strategy");
+        var bnr = new BattleManager.BattleNarrativeParser(br, _t.Location);
 
         var battle_survivors = new SurvivorManager.SurvivorCollection();
         battle_survivors.AddRange(br.SurvivorsAlive);
@@ -227,10 +227,10 @@ internal class ZafehouseScript_Task_Patrol
             return null;
         }
 
-        CombatHelpers.PlayBattleAudio(br, battle_ty, battle_survivors, _t.Location);
+        CombatHelpers.PlayBattleAudio(br, bnr, battle_survivors, _t.Location);
 
         //Frame for zombie casualties
-        int num_zombies = battle_ty.GetTotalZombiesInvolved();
+        int num_zombies = bnr.GetTotalZombiesInvolved();
         string num_zombies_string = "a zombie";
 
         if (num_zombies > 1)
@@ -238,7 +238,7 @@ internal class ZafehouseScript_Task_Patrol
             num_zombies_string = Utility.ToWord(num_zombies).ToLower() + " zombies";
         }
 
-        if (strategy_ty == "report")
+        if (strategy == "report")
         {
             outputText = battle_survivors.ToString() + " " + battle_survivors.WasWere().ToLower() + " attacked by " + num_zombies_string + " while on patrol. ";
             _t.AssignedSurvivors.ApplyNegativeExperience(0.2f, _t);
@@ -251,56 +251,56 @@ internal class ZafehouseScript_Task_Patrol
 
         if (br.SurvivorsWon == false)
         {
-            string their_ty = "them";
+            string them_word = "them";
 
             if (battle_survivors.Count == 1)
             {
-                their_ty = battle_survivors[0].HimHer();
+                them_word = battle_survivors[0].HimHer();
             }
 
-            outputText += "\n\nThat was the last we saw of " + their_ty.ToLower() + ". ";
+            outputText += "\n\nThat was the last we saw of " + them_word.ToLower() + ". ";
         }
         else
         {
-            var killed_ty = "They";
+            var subject = "They";
 
             if (battle_survivors.Count == 1)
             {
-                killed_ty = battle_survivors[0].HeShe();
+                subject = battle_survivors[0].HeShe();
             }
 
-            var others_ty = "them";
+            var victims_phrase = "them";
 
             if (num_zombies == 1)
             {
-                others_ty = "it";
+                victims_phrase = "it";
             }
-            else if (num_zombies - battle_ty.GetTotalZombiesKilled() > 0)
+            else if (num_zombies - bnr.GetTotalZombiesKilled() > 0)
             {
-                int last_one_alive = num_zombies - battle_ty.GetTotalZombiesKilled();
+                int last_one_alive = num_zombies - bnr.GetTotalZombiesKilled();
 
                 if (num_zombies == 2)
                 {
-                    others_ty = "one of them";
+                    victims_phrase = "one of them";
                 }
-                else if (num_zombies > 2 && battle_ty.GetTotalZombiesKilled() == 1)
+                else if (num_zombies > 2 && bnr.GetTotalZombiesKilled() == 1)
                 {
-                    others_ty = "one of them";
+                    victims_phrase = "one of them";
                 }
-                else if (num_zombies > 2 && battle_ty.GetTotalZombiesKilled() > 1 && last_one_alive == 1)
+                else if (num_zombies > 2 && bnr.GetTotalZombiesKilled() > 1 && last_one_alive == 1)
                 {
-                    others_ty = "some of them";
+                    victims_phrase = "some of them";
                 }
-                else if (num_zombies > 2 && battle_ty.GetTotalZombiesKilled() > 1 && last_one_alive > 1)
+                else if (num_zombies > 2 && bnr.GetTotalZombiesKilled() > 1 && last_one_alive > 1)
                 {
-                    others_ty = "some of them";
+                    victims_phrase = "some of them";
                 }
             }
 
-            outputText = outputText + killed_ty + " took care of " + others_ty + ". ";
+            outputText = outputText + subject + " took care of " + victims_phrase + ". ";
 
             //Frame with statements about the killing blows
-            outputText += GetKillingBlowsString(battle_ty, battle_survivors);
+            outputText += GetKillingBlowsString(bnr, battle_survivors);
             _t.Location.Survivors.ApplyPositiveExperience(0.1f, _t); //Location XP is for patrol success, even if the strategy wasn't to find and kill
 
             if (br.SurvivorsKilled.Count > 0)
@@ -322,23 +322,23 @@ internal class ZafehouseScript_Task_Patrol
             }
         }
 
-        string injuryText = GetLatestInjuriesString(br, battle_ty, br.SurvivorsAlive);
+        string injuryText = GetLatestInjuriesString(br, bnr, br.SurvivorsAlive);
 
         if (injuryText != null && injuryText != "")
         {
             outputText += injuryText;
         }
 
-        if (strategy_ty == "report" && alive_survivors.Count > 0)
+        if (strategy == "report" && alive_survivors.Count > 0)
         {
-            string their_ty = "their";
+            string possessive = "their";
 
             if (alive_survivors.Count == 1)
             {
-                their_ty = alive_survivors[0].HisHer();
+                possessive = alive_survivors[0].HisHer();
             }
 
-            outputText += "\n\n" + alive_survivors.ToString() + " stopped " + their_ty.ToLower() + " patrol because of the attack. ";
+            outputText += "\n\n" + alive_survivors.ToString() + " stopped " + possessive.ToLower() + " patrol because of the attack. ";
             _t.AssignedSurvivors.Clear();
         }
 
@@ -349,89 +349,89 @@ internal class ZafehouseScript_Task_Patrol
         if (bnr.GetTotalZombiesKilled() > 1)
         {
             int num_zombies_killed = bnr.GetTotalZombiesKilled();
-            var weapon_ty = new Tortevik.ItemManager.ItemCollection();
+            var weapons_used = new Tortevik.ItemManager.ItemCollection();
 
             foreach (Survivor s in s_s)
             {
-                var kp_stack = bnr.ListKillingZombieBlowsBySurvivor(s);
+                var kill_blows = bnr.ListKillingZombieBlowsBySurvivor(s);
                 
-                foreach (BattleManager.BattleNarrativeParser.KillingBlow kp in kp_stack)
+                foreach (BattleManager.BattleNarrativeParser.KillingBlow blow in kill_blows)
                 {
-                    if (weapon_ty.Contains(kp.WeaponUsed))
+                    if (weapons_used.Contains(blow.WeaponUsed))
                     {
                         break;
                     }
 
-                    weapon_ty.Add(kp.WeaponUsed);
+                    weapons_used.Add(blow.WeaponUsed);
                     break;
                 }
             }
 
-            string count_ty = Utility.ToWord(num_zombies_killed).ToLower();
+            string count_word = Utility.ToWord(num_zombies_killed).ToLower();
 
             if (num_zombies_killed == bnr.GetTotalZombiesInvolved())
             {
-                count_ty = "all";
+                count_word = "all";
             }
 
             string weapons_string = null;
-            string pronoun_ty = "their";
+            string possessive = "their";
             if (s_s.Count == 1)
             {
-                pronoun_ty = s_s[0].HisHer().ToLower();
+                possessive = s_s[0].HisHer().ToLower();
             }
 
-            if (weapon_ty.Count == 0 || (weapon_ty.Count == 1 && weapon_ty[0].IsFistWeapon))
+            if (weapons_used.Count == 0 || (weapons_used.Count == 1 && weapons_used[0].IsFistWeapon))
             {
-                weapons_string = "With " + pronoun_ty +" bare hands, ";
+                weapons_string = "With " + possessive +" bare hands, ";
             }
             else {
-                weapons_string = "Using " + weapon_ty.ToGroupedString().ToLower() + ", ";
+                weapons_string = "Using " + weapons_used.ToGroupedString().ToLower() + ", ";
             }
 
-            weapons_string += s_s.HeSheThey().ToLower() + " struck down " + count_ty + " of them. ";
+            weapons_string += s_s.HeSheThey().ToLower() + " struck down " + count_word + " of them. ";
             return weapons_string;
         }
 
-        var kp_s = new List<string>();
+        var kill_phrases = new List<string>();
         int num_zombies = bnr.GetTotalZombiesInvolved();
-        string otherref_ty = "a zombie";
+        string zombie_ref = "a zombie";
 
         if (num_zombies == 1)
         {
-            otherref_ty = "the zombie";
+            zombie_ref = "the zombie";
         }
 
         foreach (Survivor s in s_s)
         {
-            var bloody_s = new List<string>();
+            var limbs_hit = new List<string>();
             var kill_blows = bnr.ListKillingZombieBlowsBySurvivor(s);
 
             foreach (var blow in kill_blows)
             {
-                bloody_s.Add(blow.LimbHit.Name.ToLower());
+                limbs_hit.Add(blow.LimbHit.Name.ToLower());
             }
 
-            string pronoun_ty = s.Name;
+            string subject = s.Name;
 
             if (s_s.Count == 1)
             {
-                pronoun_ty = s.HeShe();
+                subject = s.HeShe();
             }
 
-            if (bloody_s.Count == 1)
+            if (limbs_hit.Count == 1)
             {
-                kp_s.Add(pronoun_ty + " struck " + otherref_ty + " in its " + HelperFunctions.GetStringSeq(bloody_s) + " with a " + bnr.GetSurvivorMostPopularWeapon(s).Name.ToLower());
+                kill_phrases.Add(subject + " struck " + zombie_ref + " in its " + HelperFunctions.GetStringSeq(limbs_hit) + " with a " + bnr.GetSurvivorMostPopularWeapon(s).Name.ToLower());
             }
         }
 
-        string outputText = HelperFunctions.GetStringSeq(kp_s);
+        string outputText = HelperFunctions.GetStringSeq(kill_phrases);
 
-        if (kp_s.Count == 1)
+        if (kill_phrases.Count == 1)
         {
             outputText += ", killing it instantly. ";
         }
-        else if (kp_s.Count > 1)
+        else if (kill_phrases.Count > 1)
         {
             outputText += ", killing them instantly. ";
         }
@@ -451,15 +451,15 @@ internal class ZafehouseScript_Task_Patrol
 
             if (br.SurvivorBattleResults.ContainsKey(s) && br.SurvivorBattleResults[s].AttacksFromZombiesResults.Count > 0)
             {
-                foreach (Survivor.DamageResult dr_x in br.SurvivorBattleResults[s].AttacksFromZombiesResults)
+                foreach (Survivor.DamageResult dr in br.SurvivorBattleResults[s].AttacksFromZombiesResults)
                 {
-                    if (dr_x.Injuries.Count > 0)
+                    if (dr.Injuries.Count > 0)
                     {
-                        foreach (SurvivorManager.Injury injxty in dr_x.Injuries)
+                        foreach (SurvivorManager.Injury injury in dr.Injuries)
                         {
-                            if (injxty.Description != null && injxty.Description != "" && injxty.Description != " " && !injuries_received.Contains(injxty.Description.TrimEnd('.').ToLower()))
+                            if (injury.Description != null && injury.Description != "" && injury.Description != " " && !injuries_received.Contains(injury.Description.TrimEnd('.').ToLower()))
                             {
-                                injuries_received.Add(injxty.Description.TrimEnd('.').ToLower());
+                                injuries_received.Add(injury.Description.TrimEnd('.').ToLower());
                             }
                         }
                     }
@@ -531,7 +531,7 @@ internal class ZafehouseScript_Task_Patrol
         }
 
         int total_spots = (int)_t.Location.CustomValues["!patrol_spot_result"];
-        string their_ty = "A zombie";
+        string spotted_phrase = "A zombie";
 
         if (total_spots == 0)
         {
@@ -539,22 +539,22 @@ internal class ZafehouseScript_Task_Patrol
         }
         else if (total_spots > 1)
         {
-            their_ty = Utility.ToWord(total_spots) + " zombies";
+            spotted_phrase = Utility.ToWord(total_spots) + " zombies";
         }
 
-        string outputText = _t.AssignedSurvivors.ToString() + " spotted " + their_ty.ToLower() + " ";
-        string woh_ty = "their";
+        string outputText = _t.AssignedSurvivors.ToString() + " spotted " + spotted_phrase.ToLower() + " ";
+        string whose = "their";
 
         if (_t.AssignedSurvivors.Count == 1)
         {
-            woh_ty = _t.AssignedSurvivors[0].HisHer().ToLower();
+            whose = _t.AssignedSurvivors[0].HisHer().ToLower();
         }
         else if (_t.AssignedSurvivors.Count == 0)
         {
-            woh_ty = "the last";
-            outputText = their_ty + " were spotted ";
+            whose = "the last";
+            outputText = spotted_phrase + " were spotted ";
         }
-        outputText += "during " + woh_ty + " patrol. ";
+        outputText += "during " + whose + " patrol. ";
 
         outputText += "Right now we can see " + Utility.ToWord(_t.Location.GetAdjacentZombies(Location.ZombieFilters.Spotted).Count).ToLower() + ". ";
 
@@ -583,11 +583,11 @@ internal class ZafehouseScript_Task_Patrol
 
         var all_battles = (List<BattleManager.BattleResult>)_t.Location.CustomValues["!battle_results"];
 
-        var b_fianl = BattleManager.CombineBattleResults(all_battles);
-        var outp_fianl = GetBattleNarrativeText(_t, b_fianl);
+        var combined_result = BattleManager.CombineBattleResults(all_battles);
+        var narrative_text = GetBattleNarrativeText(_t, combined_result);
 
         _t.Location.CustomValues.Remove("!battle_results"); //Remove key so we don't report the same battle twice
-        return outp_fianl;
+        return narrative_text;
     }
     static string TryAndRepairFence(TaskManager.Task _t)
     {
@@ -636,23 +636,23 @@ internal class ZafehouseScript_Task_Patrol
             }
         }
 
-        EntryBuilder narrative_ty = new EntryBuilder(_t.Location);
-        var fencerepair_ty = TryAndRepairFence(_t);
-        narrative_ty.AddString(fencerepair_ty);
+        EntryBuilder narrative = new EntryBuilder(_t.Location);
+        var fence_text = TryAndRepairFence(_t);
+        narrative.AddString(fence_text);
 
-        var battleresult_ty = GetBattleResult(_t);
-        var spotresult_ty = GetPatrolSpotResult(_t);
+        var battle_text = GetBattleResult(_t);
+        var spot_text = GetPatrolSpotResult(_t);
 
-        if (battleresult_ty == null)
+        if (battle_text == null)
         {
-            narrative_ty.AddString(spotresult_ty);
+            narrative.AddString(spot_text);
         }
         else
         {
-            narrative_ty.AddString(battleresult_ty);
+            narrative.AddString(battle_text);
         }
 
-        narrative_ty.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
+        narrative.WriteToDiary(DiaryEntry.DiaryEntryPriorities.High);
         return;
     }
 }
