@@ -710,8 +710,8 @@ public class ZafehouseScript_LocationEvents
 
     public static String DoFactoryEvent(Location loc)
     {
-        SurvivorCollection dupes = new SurvivorCollection();
-        SurvivorCollection scredup = new SurvivorCollection();
+        SurvivorCollection cutSurvivors = new SurvivorCollection();
+        SurvivorCollection clumsySurvivors = new SurvivorCollection();
 
         foreach (Survivor s in loc.Survivors.ToList())
         {
@@ -720,40 +720,40 @@ public class ZafehouseScript_LocationEvents
                 if (GameManager.Random.Next(0,1) == 0 && s.Injuries.Count == 0)
                 {
                     s.Inflict(SurvivorManager.InjuryDatabase["Lacerations"], false, "Event | Factory accident");
-                    dupes.Add(s);
+                    cutSurvivors.Add(s);
                 }
                 else
                 {
                     loc.MakeNoise(Loudness.VeryHigh,false);
-                    scredup.Add(s);
+                    clumsySurvivors.Add(s);
                 }
             }
         }
 
         {
             string entry = null;
-            if (dupes.Count > 0)
+            if (cutSurvivors.Count > 0)
             {
                 string self = "self";
 
-                if (dupes.Count > 1)
+                if (cutSurvivors.Count > 1)
                 {
                     self = "selves";
                 }
-                entry += dupes.ToString() + " cut " + dupes.HimHerThem().ToLower() + self + " on some broken factory equipment";
+                entry += cutSurvivors.ToString() + " cut " + cutSurvivors.HimHerThem().ToLower() + self + " on some broken factory equipment";
 
-                if (scredup.Count > 0)
+                if (clumsySurvivors.Count > 0)
                 {
-                    entry += " but " + dupes.HeSheThey().ToLower() + " weren't as clumsy as " + scredup.ToString() + ", who knocked over a row of shelves, causing a calamity. ";
+                    entry += " but " + cutSurvivors.HeSheThey().ToLower() + " weren't as clumsy as " + clumsySurvivors.ToString() + ", who knocked over a row of shelves, causing a calamity. ";
                 }
                 else
                 {
                     entry += ". ";
                 }
             }
-            else if (scredup.Count > 0)
+            else if (clumsySurvivors.Count > 0)
             {
-                entry += entry + scredup.ToString() + " clumsily knocked over a row of shelves, causing a calamity. ";
+                entry += entry + clumsySurvivors.ToString() + " clumsily knocked over a row of shelves, causing a calamity. ";
             }
             return entry;
         }
