@@ -278,9 +278,9 @@ public class TaskRelationshipReporter
 			{
 				Tortevik.DebugManager.Log.Write("EVERYONE HAPPY STRING", false);
 
-				foreach (Tortevik.SurvivorManager.SurvivorCollection jesus in happy_pairs)
+				foreach (Tortevik.SurvivorManager.SurvivorCollection pair in happy_pairs)
 				{
-					Tortevik.DebugManager.Log.Write("PAIR: " + jesus.ToString(), false);
+					Tortevik.DebugManager.Log.Write("PAIR: " + pair.ToString(), false);
 				}
 
 				ret += "Everyone is getting along better after " + _t.Gerund.ToLower() + " together. ";
