@@ -166,8 +166,8 @@ internal class ZafehouseScript_Task_CreateDistraction
 					_t.Location.MakeMassiveNoise(Loudness.VeryHigh);
 				}
 				PlayDistractionSound(_t, "amb_19_bonfire_distract");
-				foreach (Item keeled in furniture)
-					keeled.Destroy();
+				foreach (Item piece in furniture)
+					piece.Destroy();
 				
 				gasoline.Destroy();
 			}
