@@ -177,7 +177,7 @@ public class ZafehouseScript_Task_BarricadeEntrances
 
         string barricadings = GetBarricadeString(_t);
         string blockedEntrancesDesc = GetBlockedEntrancesString(_t);
-        string demolitionROTDCH = GetDemolitionReport(_t);
+        string demolitionReport = GetDemolitionReport(_t);
 
         if (barricadings != null || blockedEntrancesDesc != null)
         {
@@ -212,20 +212,20 @@ public class ZafehouseScript_Task_BarricadeEntrances
 
             msg_builder.AddString(finalOutput);
         }
-        else if (demolitionROTDCH != null)
+        else if (demolitionReport != null)
         {
             ResetStatusReportTimer(_t);
 
             if (_t.AssignedSurvivors.Count > 2)                
-                msg_builder.AddString("We " + demolitionROTDCH);
+                msg_builder.AddString("We " + demolitionReport);
             else if (_t.AssignedSurvivors.Count > 0)    
-                msg_builder.AddString(_t.AssignedSurvivors.ToString() + " " + demolitionROTDCH);
+                msg_builder.AddString(_t.AssignedSurvivors.ToString() + " " + demolitionReport);
             else if (_t.AssignedSurvivors.Count == 0)
-                msg_builder.AddString("We " + demolitionROTDCH);
+                msg_builder.AddString("We " + demolitionReport);
         }
 
 
-        if (barricadings == null && blockedEntrancesDesc == null && demolitionROTDCH == null)
+        if (barricadings == null && blockedEntrancesDesc == null && demolitionReport == null)
         {
             if (!loc.CustomValues.ContainsKey("!barricade_status_report_timer"))
                 ResetStatusReportTimer(_t);
