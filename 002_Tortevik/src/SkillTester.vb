@@ -10,16 +10,16 @@ Public Class SkillTester
             If items Is Nothing Then
                 items = New ItemManager.ItemCollection()
             End If
-            Dim embedderThing As New ItemManager.Equipper(items, ItemManager.Item.GameItemTypes.Tool, "SpotBonus", False)
-            Dim spotDutz As TaskManager.Task = TaskManager.TaskDatabase.Item("Spot").Clone()
-            spotDutz.AssignedSurvivors.AddRange(survivors)
+            Dim toolEquipper As New ItemManager.Equipper(items, ItemManager.Item.GameItemTypes.Tool, "SpotBonus", False)
+            Dim spotTask As TaskManager.Task = TaskManager.TaskDatabase.Item("Spot").Clone()
+            spotTask.AssignedSurvivors.AddRange(survivors)
             For Each s As SurvivorManager.Survivor In survivors
-                embedderThing.Equip(s)
+                toolEquipper.Equip(s)
                 ' A new calculator is built per survivor, so one survivor's bonuses never carry
                 ' over to the next.
-                Dim calc As New TaskManager.Calculator(spotDutz, Difficulty, 95.0F, 1.0F)
+                Dim calc As New TaskManager.Calculator(spotTask, Difficulty, 95.0F, 1.0F)
                 calc.AddSurvivorEffectivenessBonus(s, 0.0F)
-                calc.AddSurvivorToolBonus(s, embedderThing.GetEquippedItemForSurvivor(s), "SpotBonus", 1.0F)
+                calc.AddSurvivorToolBonus(s, toolEquipper.GetEquippedItemForSurvivor(s), "SpotBonus", 1.0F)
                 calc.AddRelationshipPenalty(0.5F)
                 If GameState.Time.IsDay = False Then calc.AddCustomModifier("Nighttime penalty", 1.5F)
                 Dim potentialVictims As ZombieManager.ZombieCollection = zombies.GetUnspottedZombies
@@ -29,7 +29,7 @@ Public Class SkillTester
                     If calc.Roll = True Then z.Spot()
                 Next
             Next
-            embedderThing.Finish()
+            toolEquipper.Finish()
         End If
         Exit Sub
     End Sub
