@@ -152,7 +152,7 @@ Partial Public Class BattleManager
 
         result.EnemySurvivorsAlive.AddRange(enemySet)
 
-        Dim survivorsMushup As New List(Of SurvivorInitiativeElement)
+        Dim turnOrder As New List(Of SurvivorInitiativeElement)
         Dim survivorsInitiative As New ScoreCollection(Of Survivor)
         Dim enemiesInitiative As New ScoreCollection(Of Survivor)
 
@@ -204,7 +204,7 @@ Partial Public Class BattleManager
                 Dim survElem As New SurvivorInitiativeElement
                 survElem.Survivor = survivorsInitiative.GetItemAtIndex(cnt)
                 survivorsLeftOut.Remove(survElem.Survivor)
-                survivorsMushup.Add(survElem)
+                turnOrder.Add(survElem)
                 If cnt >= survivorsInitiative.Count - 1 Then
                     cnt = 0
                 Else
@@ -213,14 +213,14 @@ Partial Public Class BattleManager
             End If
             Dim elem As New SurvivorInitiativeElement
             elem.Survivor = survivor
-            survivorsMushup.Add(elem)
+            turnOrder.Add(elem)
         Next
 
         ' Survivors never paired with an enemy act after all interleaved pairs, once per minute.
         For Each survivor In survivorsLeftOut
             Dim survElem As New SurvivorInitiativeElement
             survElem.Survivor = survivor
-            survivorsMushup.Add(survElem)
+            turnOrder.Add(survElem)
         Next
 
         itemsPool = New ItemCollection
@@ -249,7 +249,7 @@ Partial Public Class BattleManager
 
         Do
             result.BattleDurationInMinutes += 1
-            For Each survivorElem As SurvivorInitiativeElement In survivorsMushup
+            For Each survivorElem As SurvivorInitiativeElement In turnOrder
                 If survivorElem.Dead = False Then
                     'Survivor attacks
                     Dim survivor As Survivor = survivorElem.Survivor
@@ -307,7 +307,7 @@ Partial Public Class BattleManager
 
                 ' Deaths are swept after every single turn, not once per minute, so later
                 ' attackers in the same minute never target or count someone already dead.
-                For Each survivorElem2 As SurvivorInitiativeElement In survivorsMushup
+                For Each survivorElem2 As SurvivorInitiativeElement In turnOrder
                     If survivorElem2.Dead = False Then
                         Dim survivor As Survivor = survivorElem2.Survivor
                         If survivor.Dead = True Then
