@@ -179,7 +179,7 @@ public class ZafehouseScript_Dilemma_Believers
 
 		for (int i = 0; i <= 15; i += 1)
 		{
-			var rrr = BattleManager.DoImpromptuBattleSimulation(attackers, zombies_total, 50, BattleManager.EnemyWeaponQualities.Average, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close, items);
+			var simulatedBattle = BattleManager.DoImpromptuBattleSimulation(attackers, zombies_total, 50, BattleManager.EnemyWeaponQualities.Average, false, null, 1000, 0.8f, false, BattleManager.SurvivorBattleResult.CombatDistances.Close, items);
 		}
 
 		BattleManager.ImpromptuBattleSimulationMode = false;
@@ -504,7 +504,7 @@ public class ZafehouseScript_Dilemma_Believers
 
 				foreach (string n in weapon_names.GetRange(0, count))
 				{
-					string esn = HelperFunctions.GetWeaponSound(n);
+					string weaponSound = HelperFunctions.GetWeaponSound(n);
 
 					var volume = VolumeLevels.High;
 					if(GameState.Locations.SelectedLocation != _d.Location)
@@ -512,7 +512,7 @@ public class ZafehouseScript_Dilemma_Believers
 						volume = VolumeLevels.Low;
 					}
 
-					AudioManager.QueuePlay(esn, Random.Next(100, 500), volume);          
+					AudioManager.QueuePlay(weaponSound, Random.Next(100, 500), volume);          
 				}
 			}
 
@@ -715,21 +715,21 @@ public class ZafehouseScript_Dilemma_Believers
         //Want to chuck everything useful in a list first
         ItemCollection useful_items = new ItemCollection((from c in (from loc in GameState.Locations.AllLocations from item in loc.GetAllItems() select new { loc, item }) where c.item.PrimaryItemType != Item.GameItemTypes.Ammunition where c.item.PrimaryItemType != Item.GameItemTypes.Weapon where !c.item.IsSpecial select c.item).ToList());
 
-		ItemCollection shq = new ItemCollection();
+		ItemCollection candidateItems = new ItemCollection();
 
-		shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Weapon, true).Take(Random.Next(1, 5)));
+		candidateItems.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Weapon, true).Take(Random.Next(1, 5)));
 
-        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Tool, true).Take(Random.Next(3, 8)));
+        candidateItems.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Tool, true).Take(Random.Next(3, 8)));
 
-        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Medicine, true).Take(Random.Next(10, 15)));
+        candidateItems.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Medicine, true).Take(Random.Next(10, 15)));
 
-        shq.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Food, true).Where(i=>i.GetProperty<Item.FoodProperties>().FoodType != Item.FoodProperties.FoodTypes.Meal).Take(Random.Next(5, 10)));
+        candidateItems.AddRange(useful_items.GetItemsOfType(Item.GameItemTypes.Food, true).Where(i=>i.GetProperty<Item.FoodProperties>().FoodType != Item.FoodProperties.FoodTypes.Meal).Take(Random.Next(5, 10)));
 
-		GameManager.Functions.ShuffleList(ref shq);
+		GameManager.Functions.ShuffleList(ref candidateItems);
 
 		int total = 10;
 
-		var trunk = ConvertItemsToShoppingList(new ItemCollection(shq.Take(total)));
+		var trunk = ConvertItemsToShoppingList(new ItemCollection(candidateItems.Take(total)));
 
 		GameState.Globals["Believers_ItemsNeeded"] = trunk;
 	}
