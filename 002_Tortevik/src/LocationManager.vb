@@ -978,14 +978,14 @@ Public Class LocationManager
 
         If newLocation.Name.Length = 0 Then newLocation.Name = "<unknown>"
 
-        Dim rdw As String = ""
+        Dim regionName As String = ""
         Select Case locationRegion
             Case ZafehouseRegion.City
-                rdw = "city"
+                regionName = "city"
             Case ZafehouseRegion.Suburban
-                rdw = "suburbs"
+                regionName = "suburbs"
             Case ZafehouseRegion.Rural
-                rdw = "rural"
+                regionName = "rural"
         End Select
         Locations.Add(newLocation)
 
@@ -2352,9 +2352,9 @@ Public Class LocationManager
         ''' </summary>
         Public Sub MakeMassiveNoise(ByVal loudness As MapManager.Loudness)
             'Location Noise
-            Dim lcm As MapManager.Building = Building
-            Dim center As New Point With {.X = CInt(lcm.BoundingBox.X + lcm.BoundingBox.Width / 2),
-                                          .Y = CInt(lcm.BoundingBox.Y + lcm.BoundingBox.Height / 2)}
+            Dim ownBuilding As MapManager.Building = Building
+            Dim center As New Point With {.X = CInt(ownBuilding.BoundingBox.X + ownBuilding.BoundingBox.Width / 2),
+                                          .Y = CInt(ownBuilding.BoundingBox.Y + ownBuilding.BoundingBox.Height / 2)}
             Dim rSize As Point = New Point(4, 4)
             Dim origin As Point = (center - rSize)
             origin.X = CInt(origin.X / MapManager.GameMap.GridSize)
@@ -2369,8 +2369,8 @@ Public Class LocationManager
                 Case MapManager.Loudness.VeryHigh : rangeMultiplierOutpost = 2 ^ 7
             End Select
 
-            Dim rx As Integer = lcm.BoundingBox.Width * rangeMultiplierOutpost
-            Dim ry As Integer = lcm.BoundingBox.Height * rangeMultiplierOutpost
+            Dim rx As Integer = ownBuilding.BoundingBox.Width * rangeMultiplierOutpost
+            Dim ry As Integer = ownBuilding.BoundingBox.Height * rangeMultiplierOutpost
 
             If origin.X >= 0 And origin.X <= MapManager.GameMap.GridInformation.GetUpperBound(0) And _
                origin.Y >= 0 And origin.Y <= MapManager.GameMap.GridInformation.GetUpperBound(1) Then
@@ -2406,17 +2406,17 @@ Public Class LocationManager
             result.SortMode = GameManager.Collections.SortModes.Ascending
             result.AutoSortOnAdd = False
 
-            Dim lcm As MapManager.Building = Building
-            Dim center As New Point With {.X = CInt(lcm.BoundingBox.X + lcm.BoundingBox.Width / 2),
-                                          .Y = CInt(lcm.BoundingBox.Y + lcm.BoundingBox.Height / 2)}
+            Dim ownBuilding As MapManager.Building = Building
+            Dim center As New Point With {.X = CInt(ownBuilding.BoundingBox.X + ownBuilding.BoundingBox.Width / 2),
+                                          .Y = CInt(ownBuilding.BoundingBox.Y + ownBuilding.BoundingBox.Height / 2)}
 
             Dim rsize As Point = New Point(4, 4)
             Dim origin As Point = (center - rsize)
             origin.X = CInt(origin.X / MapManager.GameMap.GridSize)
             origin.Y = CInt(origin.Y / MapManager.GameMap.GridSize)
             Dim zombieAreaMultiplier = zombieRadius
-            Dim rx As Integer = lcm.BoundingBox.Width * zombieAreaMultiplier
-            Dim ry As Integer = lcm.BoundingBox.Height * zombieAreaMultiplier
+            Dim rx As Integer = ownBuilding.BoundingBox.Width * zombieAreaMultiplier
+            Dim ry As Integer = ownBuilding.BoundingBox.Height * zombieAreaMultiplier
             ' Half-widths of the box in cells. For example, a building 64 wide with radius 1.5 and
             ' GridSize 16 gives rx = 96 and margX = 6.
             Dim margX As Integer = CInt(rx / MapManager.GameMap.GridSize)
