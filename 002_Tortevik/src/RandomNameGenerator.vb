@@ -59,15 +59,15 @@ Public Class RandomNameGenerator
             Try
                 ' An entry like "Anna,F" yields "Anna" and forces female. The tag is not trimmed,
                 ' so "Anna, f" keeps the sex the caller passed.
-                Dim str2n3 As String() = CustomNames(t).Split(","c)
-                If str2n3.Length > 1 Then
-                    If str2n3(1).ToLower = "m" Then
+                Dim nameAndSex As String() = CustomNames(t).Split(","c)
+                If nameAndSex.Length > 1 Then
+                    If nameAndSex(1).ToLower = "m" Then
                         isMale = True
-                    ElseIf str2n3(1).ToLower = "f" Then
+                    ElseIf nameAndSex(1).ToLower = "f" Then
                         isMale = False
                     End If
                 End If
-                g = str2n3(0)
+                g = nameAndSex(0)
                 CustomNames.RemoveAt(t)
             Catch
                 g = GenerateRandomFirstName(isMale)
