@@ -9,28 +9,28 @@ Partial Public Class BattleManager
         If accessLevel = LocationManager.Location.Room.RoomAccessibilities.VeryHard Then Return newList
 
         'load all the rooms into a dictionary where key -> list ; key is accessibility; list is room of that accessibility
-        Dim tempDictInst As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
+        Dim roomsByAccessibility As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
 
         For Each r As LocationManager.Location.Room In l.Rooms
             ' A room whose accessibility is not one of the five keys throws here.
-            tempDictInst(r.Accessibility).Add(r)
+            roomsByAccessibility(r.Accessibility).Add(r)
         Next
 
         'find one above and get its key (accessibility)
-        Dim access As LocationManager.Location.Room.RoomAccessibilities = CType(Math.Min(CInt(accessLevel) + 1, tempDictInst.Count - 1), LocationManager.Location.Room.RoomAccessibilities)
+        Dim access As LocationManager.Location.Room.RoomAccessibilities = CType(Math.Min(CInt(accessLevel) + 1, roomsByAccessibility.Count - 1), LocationManager.Location.Room.RoomAccessibilities)
         ' This steps upward one accessibility level at a time until it finds a level that has
         ' rooms or reaches the last level. Example: starting at Easy with Moderate and Hard empty,
         ' it lands on VeryHard. If VeryHard is empty too, the result is empty.
-        While access <> tempDictInst.Count - 1 AndAlso tempDictInst(access).Count = 0
-            access = CType(Math.Min(CInt(access) + 1, tempDictInst.Count - 1), LocationManager.Location.Room.RoomAccessibilities)
+        While access <> roomsByAccessibility.Count - 1 AndAlso roomsByAccessibility(access).Count = 0
+            access = CType(Math.Min(CInt(access) + 1, roomsByAccessibility.Count - 1), LocationManager.Location.Room.RoomAccessibilities)
         End While
 
-        If tempDictInst(access).Count > 0 Then newList.AddRange(tempDictInst(access))
+        If roomsByAccessibility(access).Count > 0 Then newList.AddRange(roomsByAccessibility(access))
 
         Return newList
     End Function
@@ -40,26 +40,26 @@ Partial Public Class BattleManager
         If accessLevel = LocationManager.Location.Room.RoomAccessibilities.VeryEasy Then Return newList
 
         'load all the rooms into a dictionary where key -> list ; key is accessibility; list is room of that accessibility
-        Dim tempDictInst As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
+        Dim roomsByAccessibility As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
 
         For Each r As LocationManager.Location.Room In l.Rooms
-            tempDictInst(r.Accessibility).Add(r)
+            roomsByAccessibility(r.Accessibility).Add(r)
         Next
 
         'find one below and get its key (accessibility)
         Dim access As LocationManager.Location.Room.RoomAccessibilities = CType(Math.Max(CInt(accessLevel) - 1, 0), LocationManager.Location.Room.RoomAccessibilities)
         ' This mirrors the harder search. It stops at the first lower level that has rooms, or at
         ' VeryEasy, and returns empty if that level has no rooms either.
-        While access <> LocationManager.Location.Room.RoomAccessibilities.VeryEasy AndAlso tempDictInst(access).Count = 0
+        While access <> LocationManager.Location.Room.RoomAccessibilities.VeryEasy AndAlso roomsByAccessibility(access).Count = 0
             access = CType(Math.Max(CInt(access) - 1, 0), LocationManager.Location.Room.RoomAccessibilities)
         End While
 
-        If tempDictInst(access).Count > 0 Then newList.AddRange(tempDictInst(access))
+        If roomsByAccessibility(access).Count > 0 Then newList.AddRange(roomsByAccessibility(access))
 
         Return newList
     End Function
@@ -67,24 +67,24 @@ Partial Public Class BattleManager
         Dim newList As New List(Of LocationManager.Location.Room)
 
         'load all the rooms into a dictionary where key -> list ; key is accessibility; list is room of that accessibility
-        Dim tempDictInst As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
-        tempDictInst.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
+        Dim roomsByAccessibility As New Dictionary(Of LocationManager.Location.Room.RoomAccessibilities, List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryEasy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Easy, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Moderate, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.Hard, New List(Of LocationManager.Location.Room))
+        roomsByAccessibility.Add(LocationManager.Location.Room.RoomAccessibilities.VeryHard, New List(Of LocationManager.Location.Room))
 
         For Each r As LocationManager.Location.Room In l.Rooms
-            tempDictInst(r.Accessibility).Add(r)
+            roomsByAccessibility(r.Accessibility).Add(r)
         Next
 
         'start with the rooms and find the first accessibility key where there actually exists rooms with that accessibility
         'and add all of them to the list. (get that accessibility way first)
-        For a As Integer = CInt(accessLevel) To tempDictInst.Count - 1
+        For a As Integer = CInt(accessLevel) To roomsByAccessibility.Count - 1
             If a = CInt(accessLevel) Then
-                newList.AddRange(tempDictInst(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
-            ElseIf tempDictInst(CType(a, LocationManager.Location.Room.RoomAccessibilities)).Count > 0 Then
-                newList.AddRange(tempDictInst(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
+                newList.AddRange(roomsByAccessibility(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
+            ElseIf roomsByAccessibility(CType(a, LocationManager.Location.Room.RoomAccessibilities)).Count > 0 Then
+                newList.AddRange(roomsByAccessibility(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
                 Exit For
             End If
         Next
@@ -92,8 +92,8 @@ Partial Public Class BattleManager
         'now, do the reverse to get the easier ones
         For a As Integer = CInt(accessLevel) To 0 Step -1
             If a <> CInt(accessLevel) Then
-                If tempDictInst(CType(a, LocationManager.Location.Room.RoomAccessibilities)).Count > 0 Then
-                    newList.AddRange(tempDictInst(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
+                If roomsByAccessibility(CType(a, LocationManager.Location.Room.RoomAccessibilities)).Count > 0 Then
+                    newList.AddRange(roomsByAccessibility(CType(a, LocationManager.Location.Room.RoomAccessibilities)))
                     Exit For
                 End If
             End If
