@@ -225,13 +225,13 @@ public class ZafehouseScript_Rumour_Crime
 					possible_matches.Add(kvp.Key);
 				}
 			}
-			foreach(EducationLevels m_possib in possible_matches)
+			foreach(EducationLevels match in possible_matches)
 			{
-			    if(check_prejudices && s.IsPrejudiceAgainst(m_possib))
+			    if(check_prejudices && s.IsPrejudiceAgainst(match))
 			    {
 			        return true;
 			    }
-			    else if(!check_prejudices && s.Education == m_possib)
+			    else if(!check_prejudices && s.Education == match)
 			    {
 			        return true;
 			    }
@@ -249,13 +249,13 @@ public class ZafehouseScript_Rumour_Crime
 					possible_matches.Add(kvp.Key);
 				}
 			}
-			foreach(SexualOrientations m_possib in possible_matches)
+			foreach(SexualOrientations match in possible_matches)
 			{
-			    if(check_prejudices && s.IsPrejudiceAgainst(m_possib))
+			    if(check_prejudices && s.IsPrejudiceAgainst(match))
 			    {
 			        return true;
 			    }
-			    else if(!check_prejudices && s.SexualOrientation == m_possib)
+			    else if(!check_prejudices && s.SexualOrientation == match)
 			    {
 			        return true;
 			    }
@@ -273,13 +273,13 @@ public class ZafehouseScript_Rumour_Crime
 					possible_matches.Add(kvp.Key);
 				}
 			}
-			foreach(Gender m_possib in possible_matches)
+			foreach(Gender match in possible_matches)
 			{
-			    if(check_prejudices && s.IsPrejudiceAgainst(m_possib))
+			    if(check_prejudices && s.IsPrejudiceAgainst(match))
 			    {
 			        return true;
 			    }
-			    else if(!check_prejudices && s.Gender == m_possib)
+			    else if(!check_prejudices && s.Gender == match)
 			    {
 			        return true;
 			    }
@@ -298,13 +298,13 @@ public class ZafehouseScript_Rumour_Crime
 					possible_matches.Add(kvp.Key);
 				}
 			}
-			foreach(WealthLevels m_possib in possible_matches)
+			foreach(WealthLevels match in possible_matches)
 			{
-			    if(check_prejudices && s.IsPrejudiceAgainst(m_possib))
+			    if(check_prejudices && s.IsPrejudiceAgainst(match))
 			    {
 			        return true;
 			    }
-			    else if(!check_prejudices && s.Wealth == m_possib)
+			    else if(!check_prejudices && s.Wealth == match)
 			    {
 			        return true;
 			    }
