@@ -3,18 +3,18 @@ public class ZafehouseScript_Item_Handaxe
     public static void AddItemsToGame(ref Tortevik.ItemManager.ItemCollection items)
     {
         // === Weapons
-        Tortevik.ItemManager.Item i13 = new Tortevik.ItemManager.Item("Hand axe", "Hand axes");
-        i13.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Low;
-        i13.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
-        i13.Durability = 100;
-        i13.MaxDurability = 100;
-        i13.NoiseOnUse = Tortevik.MapManager.Loudness.Low;
-        Tortevik.ItemManager.Item.ToolProperties t6 = i13.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
-        t6.SearchBonus = new Tortevik.ItemManager.VariableInteger(5, 10); // When used as a search tool.
-        t6.BuildingBonus = new Tortevik.ItemManager.VariableInteger(5, 10);
-        t6.DemolitionBonus = new Tortevik.ItemManager.VariableInteger(15, 25);
-        t6.BarricadingBonus = new Tortevik.ItemManager.VariableInteger(10, 20);
-        Tortevik.ItemManager.Item.WeaponProperties w3 = i13.CreateProperty<Tortevik.ItemManager.Item.WeaponProperties>();
+        Tortevik.ItemManager.Item handAxe = new Tortevik.ItemManager.Item("Hand axe", "Hand axes");
+        handAxe.ItemValue = Tortevik.ItemManager.Item.GameItemValues.Low;
+        handAxe.Weight = Tortevik.ItemManager.Item.GameItemWeights.Moderate;
+        handAxe.Durability = 100;
+        handAxe.MaxDurability = 100;
+        handAxe.NoiseOnUse = Tortevik.MapManager.Loudness.Low;
+        Tortevik.ItemManager.Item.ToolProperties toolProps = handAxe.CreateProperty<Tortevik.ItemManager.Item.ToolProperties>();
+        toolProps.SearchBonus = new Tortevik.ItemManager.VariableInteger(5, 10); // When used as a search tool.
+        toolProps.BuildingBonus = new Tortevik.ItemManager.VariableInteger(5, 10);
+        toolProps.DemolitionBonus = new Tortevik.ItemManager.VariableInteger(15, 25);
+        toolProps.BarricadingBonus = new Tortevik.ItemManager.VariableInteger(10, 20);
+        Tortevik.ItemManager.Item.WeaponProperties w3 = handAxe.CreateProperty<Tortevik.ItemManager.Item.WeaponProperties>();
         w3.AccuracyFar = 0;
         w3.AccuracyNear = 50;
         w3.AccuracyClose = 75;
@@ -27,13 +27,13 @@ public class ZafehouseScript_Item_Handaxe
         // Distribution
 
         // Hand axe
-        i13.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
+        handAxe.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Residential, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Uncommon, 1, 1,
                                     Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never);
-        i13.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
+        handAxe.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Storage, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
                                     Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never);
-        i13.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
+        handAxe.AddNewDistributionRule(Tortevik.LocationManager.Location.ZoningTypes.Commercial, Tortevik.LocationManager.Location.Room.Purposes.Shopfloor, Tortevik.ItemManager.Item.ItemDistributionRule.Rarity.Rare, 1, 1,
                                     Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.High, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never, Tortevik.ItemManager.Item.ItemDistributionRule.GameItemVisibilityWeight.Never);
 
-        items.Add(i13);
+        items.Add(handAxe);
     }
 }
