@@ -240,7 +240,6 @@ internal class ZafehouseScript_Task_LeaveTown {
 					str10 += ". " + s_asm[1].Name + " wasn't thinking about the group and was too slow to help. The zombie bit into " + s_asm[0].Name + " and " + s_asm[1].Name + " had no choice but to push " + s_asm[0].Name + " out of the " + VehicleVictoryHelpers.GetVehicleName().ToLower() + ". ";
 					Survivor bitten = s_asm[0];
 					bitten.Kill("Task | Bitten during Road Kill end-game");
-					_t.AssignedSurvivors.Remove(bitten);
 					s_asm.Remove(bitten);
 				}
 			}

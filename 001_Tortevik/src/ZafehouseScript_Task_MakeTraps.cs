@@ -179,11 +179,8 @@ internal class ZafehouseScript_Task_MakeTraps
         else if ((trap_type == "regular traps" || trap_type == "experimental traps") && RoomSlotsAvailable(_t) == null)
         {
             //If a room cannot be found, the last room has been trapped in this turn
-            if (RoomSlotsAvailable(_t) == null)
-            {
-                entBuilder.AddString("The interior is now fully trapped.");
-                _t.AssignedSurvivors.Clear();
-            }
+            entBuilder.AddString("The interior is now fully trapped.");
+            _t.AssignedSurvivors.Clear();
         }
         else if (trap_type == "outdoor traps" && !OutdoorSlotsAvailable(_t.Location))
         {

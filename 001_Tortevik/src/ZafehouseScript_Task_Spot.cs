@@ -190,8 +190,6 @@ class ZafehouseScript_Task_Spot
             ScoreCollection<Zombie> zombies_in_range = _t.Location.GetZombiesInRadiusAroundLocation(spot_radius);
 
             zombies_in_range.SortMode = SortModes.Ascending;
-            List<Zombie> spotted_zombies = new List<Zombie>();
-
             foreach (Zombie zombie in zombies_in_range)
             {
                 SetReporter(_t, survivor);
@@ -221,11 +219,6 @@ class ZafehouseScript_Task_Spot
                 {
                     zombies_not_spotted++;
                 }
-            }
-
-            foreach (Zombie zombie in spotted_zombies)
-            {
-                zombie.Spot();
             }
 
             if (GetSimTick(_t) != 0 && (_t.TickInterval * GetSimTick(_t)) % 60 == 0)
