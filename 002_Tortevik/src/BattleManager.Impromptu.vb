@@ -139,6 +139,7 @@ Partial Public Class BattleManager
             ' With no qualifying ranged weapon, the ranged quota is fought in melee instead. This
             ' also shifts the majority test used for defense weighting below.
             meleeEnemiesCount += rangedEnemiesCount
+            rangedEnemiesCount = 0
         End If
 
         For i As Integer = 1 To meleeEnemiesCount
