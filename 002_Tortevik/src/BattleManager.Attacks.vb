@@ -69,9 +69,9 @@ Partial Public Class BattleManager
         Dim targetsToHit As Integer = maxTargets
 
         If weaponProperty.IsMelee = False Then
-            ' Ranged attacks are also capped by the rounds that GrabAmmunition counted. The bound
-            ' stays inclusive, so even a cap of 0 still runs one pass.
-            targetsToHit = Math.Min(targetsToHit, totalAmmo)
+            ' Ranged attacks are also capped by the rounds that GrabAmmunition counted, less one
+            ' because the bound is inclusive. The cap never drops below 0, so one pass still runs.
+            targetsToHit = Math.Min(targetsToHit, Math.Max(0, totalAmmo - 1))
         End If
 
         Dim shotgunHasFired As Boolean = False
