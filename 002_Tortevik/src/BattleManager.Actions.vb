@@ -512,11 +512,11 @@ Partial Public Class BattleManager
         ' and quality, not a boost modifier's.
         If barricadePercent <= 0.8F And e.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Fortified Then
             e.BarricadeQuality = Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.Reinforced
-        ElseIf barricadePercent <= 0.6F And CInt(e.BarricadeQuality) >= LocationManager.Location.Entry.EntryBarricadeQualities.Heavy Then
+        ElseIf barricadePercent <= 0.6F And CInt(e.BarricadeQuality) > LocationManager.Location.Entry.EntryBarricadeQualities.Heavy Then
             e.BarricadeQuality = Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.Heavy
-        ElseIf barricadePercent <= 0.4F And CInt(e.BarricadeQuality) >= LocationManager.Location.Entry.EntryBarricadeQualities.Moderate Then
+        ElseIf barricadePercent <= 0.4F And CInt(e.BarricadeQuality) > LocationManager.Location.Entry.EntryBarricadeQualities.Moderate Then
             e.BarricadeQuality = Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.Moderate
-        ElseIf barricadePercent <= 0.2F And CInt(e.BarricadeQuality) >= LocationManager.Location.Entry.EntryBarricadeQualities.Light Then
+        ElseIf barricadePercent <= 0.2F And CInt(e.BarricadeQuality) > LocationManager.Location.Entry.EntryBarricadeQualities.Light Then
             e.BarricadeQuality = Tortevik.LocationManager.Location.Entry.EntryBarricadeQualities.Light
         End If
 
@@ -554,7 +554,7 @@ Partial Public Class BattleManager
 
         ' With Count - 1 as the upper bound, the inclusive loop never indexes past the collection.
         ' An empty input gives -1, so the loop does not run and the result is empty.
-        Dim entryAttackerCount As Integer = Math.Min(maxZombieCount, attackingZombies.Count - 1)
+        Dim entryAttackerCount As Integer = Math.Min(maxZombieCount - 1, attackingZombies.Count - 1)
         Dim actualAttackingZombies As New ZombieManager.ZombieCollection
 
         For i As Integer = 0 To entryAttackerCount
