@@ -134,10 +134,10 @@ Partial Public Class BattleManager
     End Sub
 
     ''' <summary>
-    ''' ammoCount is how many rounds earlier calls have already claimed from this pool. A stack
-    ''' counts as usable only while its Quantity exceeds that count: a stack of 3 with ammoCount 3
-    ''' is treated as empty. Finding usable ammo raises ammoCount by one, so callers can pass the
-    ''' same variable for each survivor in turn.
+    ''' ammoCount is how many rounds earlier calls have already claimed from this pool. Matching
+    ''' stacks count as usable only while their combined Quantity exceeds that count: a stack of 3
+    ''' with ammoCount 3 is treated as empty. Finding usable ammo raises ammoCount by one, so
+    ''' callers can pass the same variable for each survivor in turn.
     ''' </summary>
     Public Shared Sub SwitchSurvivorFromRangedToMeleeIfRequired(ByVal s As SurvivorManager.Survivor, ByVal itemPool As ItemManager.ItemCollection, ByRef ammoCount As Integer)
         Dim survivorAmmoItems As New ItemManager.ItemCollection
@@ -146,11 +146,13 @@ Partial Public Class BattleManager
         If (s.BattleProperties.AssignedWeapon IsNot Nothing AndAlso s.BattleProperties.AssignedWeapon.GetWeaponType = ItemManager.Item.WeaponType.Ranged) Then
             Dim weaponProps As ItemManager.Item.WeaponProperties = s.BattleProperties.AssignedWeapon.GetProperty(ItemManager.Item.GameItemTypes.Weapon)
             Dim weaponHasNoAmmo As Boolean = True
+            Dim matchingAmmoQuantity As Integer = 0
             For Each i As ItemManager.Item In survivorAmmoItems
                 Dim ammoProps As ItemManager.Item.AmmunitionProperties = i.GetProperty(ItemManager.Item.GameItemTypes.Ammunition)
-                ' Each stack is tested against the running count on its own, so the count is never
-                ' spread across several matching stacks.
-                If (ammoProps.WeaponType = weaponProps.AmmunitionType AndAlso i.Quantity - ammoCount > 0) Then
+                ' Matching stacks are added together and tested against the running count, so the
+                ' count is spread across several matching stacks.
+                If (ammoProps.WeaponType = weaponProps.AmmunitionType) Then matchingAmmoQuantity += i.Quantity
+                If (matchingAmmoQuantity - ammoCount > 0) Then
                     weaponHasNoAmmo = False
                     ammoCount += 1
                     Exit For
