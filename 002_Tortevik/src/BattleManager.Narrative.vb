@@ -457,6 +457,9 @@ Partial Public Class BattleManager
                     'if stat is 5 and weight 2 then +10
                     'if stat is 3 and weight 5 then +15
                     value += (statsFull(stat) * weight)
+                Case Modifiers.Subtract
+                    'survivor stat times weight, taken away from the value
+                    value -= (statsFull(stat) * weight)
                 Case Modifiers.Multiply
                     ' The stat is applied as a fraction of 10. Stat 5 with weight 2 multiplies the
                     ' value by 1.0.
