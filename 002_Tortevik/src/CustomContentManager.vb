@@ -159,6 +159,7 @@ Public Class CustomContentManager
             Return newElement
 
         Catch ex As Exception
+            If newElement IsNot Nothing AndAlso newElement.Texture IsNot Nothing Then newElement.Texture.Dispose()
             MessageBox.Show("An error occurred while trying to load this image. Please make sure it is a valid PNG or JPEG and try again.", "Zafehouse: Diaries", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
@@ -441,7 +442,7 @@ Public Class CustomContentManager
         ' to it.
         Dim assetToRemove As CustomContentElement = CustomAssets(key)
         CustomAssets.Remove(key)
-        assetToRemove.Texture.Dispose()
+        If assetToRemove.Texture IsNot InterfaceManager.TextureAssets("random_portrait.jpg") Then assetToRemove.Texture.Dispose()
     End Sub
     ''' <summary>
     ''' Ordered by strength: None, then Random, then MustUse.
@@ -668,6 +669,7 @@ Public Class CustomContentManager
                         CustomSurvivor.Gender = GameManager.Functions.GetRandomFromEnum(GetType(SurvivorManager.Gender))
                         CustomSurvivor.Age = SurvivorManager.GetNormalisedAge()
                         CustomSurvivor.Ancestry = GameManager.Functions.GetRandomFromEnum(GetType(SurvivorManager.Ancestries))
+                        CustomSurvivor.LoadingSurvivorPortraitTexture = InterfaceManager.GetValidSurvivorPortrait(CustomSurvivor)
                         portraitbool = True
                     Next
                 End If
