@@ -31,6 +31,7 @@ Public Class D2DRenderer
 
             m_D2DRenderTarget = New Direct2D.DeviceContextRenderTarget(m_D2DFactory, rt)
             Dim params As RenderingParameters = m_DWFactory.CreateRenderingParameters()
+            params.Dispose()
             ' Gamma 1.6, no enhanced contrast, full ClearType level, RGB stripe order and
             ' natural symmetric rendering.
             m_D2DRenderTarget.TextRenderingParameters = m_DWFactory.CreateCustomRenderingParameters(1.6F, 0.0F, 1.0F, _
@@ -64,12 +65,15 @@ Public Class D2DRenderer
             ' Text wraps within the rectangle's width; the height bounds the layout box.
             Dim formattedText As New TextLayout(m_DWFactory, text, font, layoutRect.Width, layoutRect.Height)
 
-            m_D2DRenderTarget.BeginDraw()
-            m_D2DRenderTarget.DrawTextLayout(layoutRect.Location, formattedText, brush, DrawTextOptions.None)
-            m_D2DRenderTarget.EndDraw()
-            formattedText.Dispose()
-            font.Dispose()
-            brush.Dispose()
+            Try
+                m_D2DRenderTarget.BeginDraw()
+                m_D2DRenderTarget.DrawTextLayout(New PointF(0, 0), formattedText, brush, DrawTextOptions.None)
+                m_D2DRenderTarget.EndDraw()
+            Finally
+                formattedText.Dispose()
+                font.Dispose()
+                brush.Dispose()
+            End Try
         End With
     End Sub
 
@@ -83,9 +87,9 @@ Public Class D2DRenderer
             If disposing Then
                 ' These fields are Shared, so disposing any instance releases them for every
                 ' caller.
-                m_D2DRenderTarget.Dispose()
-                m_DWFactory.Dispose()
-                m_D2DFactory.Dispose()
+                If m_D2DRenderTarget IsNot Nothing Then m_D2DRenderTarget.Dispose()
+                If m_DWFactory IsNot Nothing Then m_DWFactory.Dispose()
+                If m_D2DFactory IsNot Nothing Then m_D2DFactory.Dispose()
             End If
         End If
         Me.disposedValue = True
