@@ -514,6 +514,7 @@ Partial Public Class DX9Renderer
                 ElseIf cachedRectangle(i) <> Nothing Then
                     Dim RecPosition As New Vector3(0, 0, 0)
                     Dim RecVector As New Vector3(cachedRectangle(i).X - basePoint.X, cachedRectangle(i).Y - basePoint.Y, 0)
+                    sprite.Transform = Matrix.Identity
 
                     ' Solid rectangles are the white rectTexture tinted by cachedColour, so each
                     ' side is capped at 1024: a 1500x20 rectangle draws as 1024x20.
@@ -530,6 +531,8 @@ Partial Public Class DX9Renderer
                 ElseIf cachedText(i) <> Nothing Then
                     If added = False Then sprite.Begin(SpriteFlags.AlphaBlend) : added = True
                     Dim writefont As New Direct3D9.Font(m_Device, cachedFontSize(i), 0, FontWeight.Normal, 0, False, CharacterSet.Default, Precision.Default, FontQuality.Default, PitchAndFamily.DontCare, cachedFont(i).Name)
+
+                    sprite.Transform = Matrix.Identity
 
                     ' A font is created for each text entry, and all are disposed together after
                     ' the loop. A failed DrawString is swallowed, and that text is simply missing.
@@ -758,6 +761,8 @@ Partial Public Class DX9Renderer
                         If added = False Then winDraw.Begin(SpriteFlags.AlphaBlend) : added = True
                         Dim writefont As New Direct3D9.Font(m_Device, cachedFontSize(i), 0, FontWeight.Normal, 0, False, CharacterSet.Default, Precision.Default, FontQuality.Default, PitchAndFamily.DontCare, cachedFont(i).Name)
 
+                        winDraw.Transform = spriteMover
+
                         Try
                             writefont.DrawString(winDraw, cachedText(i), cachedTextRectangle(i), DrawTextFormat.Top Or DrawTextFormat.WordBreak, cachedColour(i))
                         Catch ex As Exception
@@ -788,7 +793,7 @@ Partial Public Class DX9Renderer
                     ' Only on this path does renderSurface, where widgets were drawn, reach the
                     ' back buffer. It is copied to system memory and then over the dstRect area of
                     ' the back buffer after the scene has ended.
-                    m_Device.StretchRectangle(renderSurface, systemRenderSurface, TextureFilter.None)
+                    m_Device.GetRenderTargetData(renderSurface, systemRenderSurface)
                     m_Device.UpdateSurface(systemRenderSurface, dstRect, BackBufferSurface, dstRect)
                 End If
 
@@ -1197,7 +1202,9 @@ Partial Public Class DX9Renderer
 
         Public Function ToGDIPlusBitmap(Optional imageFormat As SlimDX.Direct3D9.ImageFileFormat = ImageFileFormat.Png) As Bitmap
             Using root As DataStream = Texture.ToStream(_textureData, imageFormat)
-                Return Image.FromStream(root)
+                Using img As Image = Image.FromStream(root)
+                    Return New Bitmap(img)
+                End Using
             End Using
         End Function
 

@@ -128,12 +128,6 @@ Namespace SlimDX.Direct3D9
         Linear = 3
     End Enum
 
-    Public Enum TextureFilter
-        None = 0
-        Point = 1
-        Linear = 2
-    End Enum
-
     Public Enum ImageFileFormat
         Bmp = 0
         Jpg = 1
@@ -323,10 +317,10 @@ Namespace SlimDX.Direct3D9
             Return New RasterStatus With {.InVBlank = True}
         End Function
 
-        ''' <summary>Copies the whole source onto the whole destination, scaling to fit.</summary>
-        Public Sub StretchRectangle(source As Surface, destination As Surface, filter As TextureFilter)
-            If source Is Nothing OrElse destination Is Nothing OrElse Not source.IsLive OrElse Not destination.IsLive Then Return
-            Gdi.Copy(source.Bitmap, source.Bounds, destination.Bitmap, destination.Bounds)
+        ''' <summary>Copies the render target onto the system-memory surface of the same size.</summary>
+        Public Sub GetRenderTargetData(renderTarget As Surface, destinationSurface As Surface)
+            If renderTarget Is Nothing OrElse destinationSurface Is Nothing OrElse Not renderTarget.IsLive OrElse Not destinationSurface.IsLive Then Return
+            Gdi.Copy(renderTarget.Bitmap, renderTarget.Bounds, destinationSurface.Bitmap, renderTarget.Bounds)
         End Sub
 
         ''' <summary>
