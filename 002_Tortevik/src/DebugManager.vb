@@ -195,7 +195,11 @@ Public Class DebugManager
                     queuedErrors.Clear()
                 End SyncLock
                 For Each i In L1
-                    DebugManager._commitError(i)
+                    Try
+                        DebugManager._commitError(i)
+                    Catch
+
+                    End Try
                 Next
             Catch
 
