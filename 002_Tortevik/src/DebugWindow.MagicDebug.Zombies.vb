@@ -17,6 +17,9 @@ Partial Public Class DebugWindow
         Shared Sub PlaceZombiesNearLocations()
             For Each b As MapManager.Building In MapManager.GameMap.Buildings
                 For Each T As MapManager.TownBit In b.AdjacentTownBits
+                    For Each z As ZombieManager.Zombie In T.Zombies
+                        ZombieManager.Zombies.Remove(z)
+                    Next
                     T.Zombies.Clear()
                     ' Rolls of 90 and up get six zombies, roughly one area in ten.
                     Select Case Core.RND.Next(1, 100)
