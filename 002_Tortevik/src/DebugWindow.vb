@@ -65,8 +65,8 @@ Partial Public Class DebugWindow
             Next
 
             ' The value shown is the sum of all list entries, one per working task plus one for
-            ' movement. It is not divided by the entry count.
-            MessageBox.Show(avg)
+            ' movement, divided by the entry count.
+            MessageBox.Show(avg / starList.Count)
         End Sub
 
         Public Shared Sub AddFilthFirstSurvivor()
@@ -388,8 +388,8 @@ Partial Public Class DebugWindow
             dead.Name = GameState.Survivors.AllSurvivors(0).Name
             dead.ReanimationDelay = 30
             dead.AtLocation = GameState.Survivors.AllSurvivors(0).Location
-            GameState.Survivors.AllSurvivors.Remove(GameState.Survivors.AllSurvivors(0))
             GameState.Survivors.AllSurvivors(0).Location.Survivors.Remove(GameState.Survivors.AllSurvivors(0))
+            GameState.Survivors.AllSurvivors.Remove(GameState.Survivors.AllSurvivors(0))
             GameState.Survivors.DeadSurvivors.Add(dead)
         End Sub
 
@@ -459,6 +459,7 @@ Partial Public Class DebugWindow
             ' of the portrait, then a blur of that smudge, then the portrait with the blur drawn
             ' over it.
             DX9Renderer.StartDrawing()
+            DX9Renderer.DrawToGraphics(tex, tex.GetBounds)
             Dim layerImg As DX9Renderer.TexturePlus = DX9Renderer.EndDrawing(tex.GetBounds, DX9Renderer.ShaderEffect.Smudge)
 
             SlimDX.Direct3D9.BaseTexture.ToFile(layerImg.Texture, "c:\temp\test.png", SlimDX.Direct3D9.ImageFileFormat.Png)
