@@ -15,7 +15,7 @@ Public Class DoubleBufferedFlowLayoutPanel
         Else
             Dim RelativeLocation As Point = Location 'Position Relative to Game window
             Dim TempParent As Control = Parent
-            Do
+            Do While TempParent IsNot Nothing AndAlso TempParent IsNot InterfaceManager.GameWindow.pn_Game
                 RelativeLocation.X += TempParent.Location.X
                 RelativeLocation.Y += TempParent.Location.Y
                 If TempParent.Parent Is InterfaceManager.GameWindow.pn_Game Then
