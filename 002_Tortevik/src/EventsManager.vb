@@ -2596,7 +2596,6 @@ Public Class EventsManager
             SimulationFinishedTimer.Stop()
             _simulationRunning = False
             BufferSimulationMode = False
-            StopSimulationCalled = False
 
             ' Play the end of turn effects
             If StopSimulationCalled = False And InternalMinuteTicks >= 60 Then
@@ -2616,6 +2615,7 @@ Public Class EventsManager
 
                 InternalMinuteTicks = 0
             End If
+            StopSimulationCalled = False
 
             If _isSimulationDisabled Then
                 RaiseEvent OnSimulationDisengagedTurnTick()
@@ -5156,7 +5156,7 @@ SimulationComplete:
 
                 ' Only generate the link if we can
                 If DoNotLink = True Then
-                    uniqueTokenSig = item.Length
+                    uniqueTokenSig = item
                 Else
                     ' Every link starts at the token's position, because the token is replaced
                     ' only after the loop.
