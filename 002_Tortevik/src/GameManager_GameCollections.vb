@@ -601,9 +601,8 @@ Partial Public Class GameManager
             End Function
 
             Public Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-                ' The untyped enumerator yields ScoreElement objects, while the typed one yields
-                ' T.
-                Return _internalList.GetEnumerator
+                ' The untyped enumerator yields T, the same as the typed one.
+                Return Me.GetEnumerator()
             End Function
         End Class
 
