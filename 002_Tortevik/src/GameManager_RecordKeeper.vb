@@ -163,7 +163,7 @@ Partial Public Class GameManager
             SetToken(token)
             Dim tm As System.Text.RegularExpressions.Match = Matcher.Match(query)
 
-            If tm IsNot Nothing And tm.Groups.Count > 0 Then
+            If tm IsNot Nothing AndAlso tm.Success Then
 
                 Dim gTokenValue As T = Convert.ChangeType(tm.Groups(2).Value, GetType(T))
                 Return gTokenValue
