@@ -123,10 +123,10 @@ Public Class GameState
         End Sub
         Public Shared Property Relationships As SurvivorManager.RelationshipCollection
             Get
-                Return SurvivorManager.Relationships
+                Return _relationships
             End Get
             Set(value As SurvivorManager.RelationshipCollection)
-                SurvivorManager.Relationships = value
+                _relationships = value
             End Set
         End Property
 
