@@ -602,13 +602,14 @@ Partial Public Class ItemManager
         End Sub
 
         ''' <summary>
-        ''' Like Finish, but each equipped item is passed back through originalPool.Add, which
+        ''' Like Finish, but each equipped item that originalPool no longer holds is passed back
+        ''' through originalPool.Add, which
         ''' merges stacking items by name into an existing stack. ammoPool is left as it is.
         ''' </summary>
         Public Sub FinishAndReturn()
             For Each Survivor As SurvivorManager.Survivor In equipList.Keys
                 Survivor.Items.Remove(equipList(Survivor))
-                originalPool.Add(equipList(Survivor))
+                If Not originalPool.Contains(equipList(Survivor)) Then originalPool.Add(equipList(Survivor))
             Next
             pool.Clear()
             equipList.Clear()
