@@ -319,9 +319,9 @@ Partial Public Class ItemEditorView
                 Dim MaxMeleeValue As Integer = 0
                 Dim MinMeleeValue As Integer = 0
 
-                Me.GetMinMaxForVariableInteger(ToolProps, "RangedProtectionBonus", MaxRangedValue, MinRangedValue)
+                Me.GetMinMaxForVariableInteger(ToolProps, "RangedProtectionBonus", MinRangedValue, MaxRangedValue)
 
-                Me.GetMinMaxForVariableInteger(ToolProps, "MeleeProtectionBonus", MaxMeleeValue, MinMeleeValue)
+                Me.GetMinMaxForVariableInteger(ToolProps, "MeleeProtectionBonus", MinMeleeValue, MaxMeleeValue)
 
                 If MaxRangedValue > 0 Or MaxMeleeValue > 0 Then ' if we are protection gear then our ranges will never be zero!
                     Return True
