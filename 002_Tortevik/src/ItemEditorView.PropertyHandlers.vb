@@ -508,7 +508,12 @@ Partial Public Class ItemEditorView
     Private Sub btn_Accept_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btn_Accept.Click
         Dim DuplicateItems As String = ""
 
-        ' Only rows currently in lv_Items are checked against built-in names.
+        ' The filters are reset first so that every custom item is listed in lv_Items, because
+        ' only rows present there are checked against built-in names and read by
+        ' RefreshCustomItems.
+        cb_SourceFilter.SelectedIndex = 0
+        cb_TypeFilter.SelectedIndex = 0
+
         For Each ListViewItem As ListViewItem In lv_Items.Items
             Dim CheckItem As ItemManager.Item = ListViewItem.Tag
             ' Names are compared in lower case in all four directions. A singular that matches a
@@ -522,11 +527,6 @@ Partial Public Class ItemEditorView
             MessageBox.Show("The following custom items share a name or plural name with a built-in item:" & vbNewLine & vbNewLine & DuplicateItems & vbNewLine & "These items must be renamed before you can save changes.", "Zafehouse: Diaries", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
             If AreNamesValid(False) Then
-                ' The filters are reset before RefreshCustomItems, which reads only the rows
-                ' present in lv_Items.
-                cb_SourceFilter.SelectedIndex = 0
-                cb_TypeFilter.SelectedIndex = 0
-
                 RefreshCustomItems()
                 ExportItems(Nothing, "")
 
