@@ -598,7 +598,7 @@ Partial Public Class ItemManager
                 'Show medication effectiveness/potency
                 Dim starEffectiveness As Integer = 0
                 Dim strEffectiveness As String = "Effectiveness: "
-                If injuryArray.Count > 0 Then
+                If injuryArray.Count > 0 AndAlso ip.SuppressZombieInfectionDuration <= 0 Then
                     If item.IsBuiltIn Then
                         ' Built-in medicine loses one star per 0.2 of ReducesInjuryDuration. For
                         ' example, 0.4 gives 5 - 2 = 3 stars.
@@ -620,7 +620,7 @@ Partial Public Class ItemManager
                                 starEffectiveness = 1
                         End Select
                     End If
-                ElseIf ip.SuppressPainDuration > 0 Then
+                ElseIf ip.SuppressPainDuration > 0 AndAlso ip.SuppressZombieInfectionDuration <= 0 Then
                     ' This is reached only when nothing is treated. A pain magnitude of 0.2 gives
                     ' 5 - 1 = 4 stars.
                     starEffectiveness = CInt(HelperFunctions.Clamp((5 - (ip.SuppressPainMagnitude * 5)), 5, 1))
