@@ -712,8 +712,8 @@ Partial Public Class ItemManager
                 ' This flag makes ToGlobal refuse the copy.
                 .Cloned = True
 
-                If .PrimaryItemType <> GameItemTypes.None Then
-                    .AddProperty(.PrimaryItemType, .GetProperty(.PrimaryItemType).Clone(False))
+                If Me._properties.ContainsKey(Me.PrimaryItemType) Then
+                    .AddProperty(Me.PrimaryItemType, Me.GetProperty(Me.PrimaryItemType).Clone(SetVariableIntegers))
                 End If
 
                 For Each kvp As KeyValuePair(Of GameItemTypes, ItemProperty) In Me._properties
