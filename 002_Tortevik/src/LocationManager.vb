@@ -1109,7 +1109,7 @@ Public Class LocationManager
                         If processRoom IsNot Nothing Then
                             Dim okayAdd As Boolean = True
                             If optionalRoom = True Then
-                                If RND.Next <= 75 Then okayAdd = False
+                                If RND.Next(1, 100) <= 75 Then okayAdd = False
                             End If
                             If okayAdd = True Then
                                 newLocation.Rooms.Add(processRoom)
@@ -1346,7 +1346,7 @@ Public Class LocationManager
             ' room.
             Dim okayAdd As Boolean = True
             If optionalRoom = True Then
-                If RND.Next <= 75 Then okayAdd = False
+                If RND.Next(1, 100) <= 75 Then okayAdd = False
             End If
             If okayAdd = True Then
                 newLocation.Rooms.Add(processRoom)
@@ -1644,21 +1644,23 @@ Public Class LocationManager
                     ' So 7 gives 3.5, which becomes 4, and 5 gives 2.5, which becomes 2.
                     Dim numZombies As Integer = RND.Next(_minZombies, _maxZombies)
 
+                    Dim scaledMinZombies As Integer = _minZombies
+                    Dim scaledMaxZombies As Integer = _maxZombies
                     Select Case GameManager.GameOptions.ZombiesInLocation
                         Case "low"
-                            ' These fields are Integer, so multiplying by a Single rounds back to
+                            ' These values are Integer, so multiplying by a Single rounds back to
                             ' a whole number. For example, 5 × 0.5 = 2.5 becomes 2, and 3 × 1.5 =
                             ' 4.5 becomes 4.
-                            _minZombies *= 0.5F
-                            _maxZombies *= 0.5F
+                            scaledMinZombies *= 0.5F
+                            scaledMaxZombies *= 0.5F
                         Case "medium", "default"
-                            _minZombies *= 1.0F
-                            _maxZombies *= 1.0F
+                            scaledMinZombies *= 1.0F
+                            scaledMaxZombies *= 1.0F
                         Case "high"
-                            _minZombies *= 1.5F
-                            _maxZombies *= 1.5F
+                            scaledMinZombies *= 1.5F
+                            scaledMaxZombies *= 1.5F
                     End Select
-                    Dim numbersZomsToSeed As Integer = RND.Next(_minZombies, _maxZombies)
+                    Dim numbersZomsToSeed As Integer = RND.Next(scaledMinZombies, scaledMaxZombies)
                     If GameManager.CurrentGameMode = GameManager.GameModes.Survive Then
                         If ZombieManager.Tweakables.ZombieSeedModifierForSurviveGameModeByLocationType IsNot Nothing AndAlso ZombieManager.Tweakables.ZombieSeedModifierForSurviveGameModeByLocationType.ContainsKey(locationType) Then
                             ' The multiplied count is rounded back to an Integer.
@@ -3018,7 +3020,7 @@ Public Class LocationManager
                         If l.Rooms.Contains(Me) Then Me.Location = l : Exit For
                     Next
                 End If
-                If Me.Location Is Nothing Then Return Capacity
+                If Me.Location Is Nothing Then Return Math.Max(0, Capacity - roomCorpses)
                 Return Me.Location.GetRemainingCorpseSlots
             End Function
             Public Property Corpses As Integer
@@ -3026,9 +3028,9 @@ Public Class LocationManager
                     Return roomCorpses
                 End Get
                 Set(value As Integer)
-                    ' The cap is the location's remaining slots, and that count already includes
-                    ' this room's current corpses.
-                    roomCorpses = Math.Min(value, GetRemainingCorpseSlots)
+                    ' The cap is this room's current corpses plus the location's remaining slots,
+                    ' because the remaining count already excludes this room's current corpses.
+                    roomCorpses = Math.Min(value, roomCorpses + GetRemainingCorpseSlots)
                 End Set
             End Property
 
