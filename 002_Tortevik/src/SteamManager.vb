@@ -28,7 +28,7 @@ Public Class SteamManager
             ' A one-shot timer cannot fire again while the worker is busy, which would make
             ' RunWorkerAsync throw.
             timer.AutoReset = False
-            timer.Start()
+            If state IsNot Nothing Then timer.Start()
         End Sub
 
         Enum AchievementRequests As Integer
@@ -46,7 +46,7 @@ Public Class SteamManager
         End Property
 
         Private Sub timer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles timer.Elapsed
-            steamworker.RunWorkerAsync()
+            If Not disposedValue Then steamworker.RunWorkerAsync()
         End Sub
 
         Private Sub steamworker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles steamworker.DoWork
@@ -64,7 +64,7 @@ Public Class SteamManager
                     If numRequests > 0 Then
                         ' Stats must be received before achievements are read or changed.
                         _state.RequestCurrentStats(_id)
-                        WaitForCallback()
+                        If Not WaitForCallback() Then Exit Sub
                         Dim a As Boolean = False
                         SyncLock AchievementsToClear
                             For Each request As String In AchievementsToClear
@@ -96,7 +96,7 @@ Public Class SteamManager
 
         Private Sub steamworker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles steamworker.RunWorkerCompleted
             ' Restarting regardless of outcome keeps the polling loop alive.
-            timer.Start()
+            If Not disposedValue Then timer.Start()
         End Sub
 
         Private Sub QueueAchievementRequest(ByVal name As String, ByVal request As AchievementRequests)
@@ -121,7 +121,7 @@ Public Class SteamManager
             Dim CurrentCallback As New CallbackMsg_t()
             Dim success As Boolean = False
             While success = False
-                While Steamworks.GetCallback(_pipe, CurrentCallback) And success = False
+                While success = False AndAlso Steamworks.GetCallback(_pipe, CurrentCallback)
                     If CurrentCallback.m_iCallback = 1101 Then
                         Dim msg As New UserStatsReceived_t()
                         msg = CType(Marshal.PtrToStructure(CurrentCallback.m_pubParam, GetType(UserStatsReceived_t)), UserStatsReceived_t)
@@ -129,6 +129,7 @@ Public Class SteamManager
                             If (msg.m_eResult = EResult.k_EResultOK) Then
                                 success = True
                             Else
+                                Steamworks.FreeLastCallback(_pipe)
                                 Return False
                             End If
                         End If
@@ -165,6 +166,9 @@ Public Class SteamManager
         Protected Overridable Sub Dispose(ByVal disposing As Boolean)
             ' Release order is user, then pipe, then shutdown once no pipes remain.
             If Not Me.disposedValue Then
+                timer.Stop()
+                timer.Dispose()
+                steamworker.Dispose()
                 If Not _client Is Nothing Then
                     _client.ReleaseUser(_pipe, _user)
                     _client.BReleaseSteamPipe(_pipe)
