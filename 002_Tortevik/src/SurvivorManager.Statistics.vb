@@ -240,13 +240,13 @@ Partial Public Class SurvivorManager
                     Get
                         Select Case position
                             Case 0
-                                Return _stats.Vigour.Full
+                                Return _stats.Vigour
                             Case 1
-                                Return _stats.Acumen.Full
+                                Return _stats.Acumen
                             Case 2
-                                Return _stats.Wits.Full
+                                Return _stats.Wits
                             Case 3
-                                Return _stats.Grit.Full
+                                Return _stats.Grit
                             Case Else
                                 Throw New InvalidOperationException
                         End Select
@@ -663,7 +663,11 @@ Partial Public Class SurvivorManager
                 Dim rsIndex As Integer
                 oldRS = Me.GetRelationship(survivor1, survivor2)
                 rsIndex = Me._internalList.IndexOf(oldRS)
-                Me._internalList(rsIndex) = value
+                If rsIndex < 0 Then
+                    Me._internalList.Add(value)
+                Else
+                    Me._internalList(rsIndex) = value
+                End If
             End Set
         End Property
 
@@ -697,7 +701,12 @@ Partial Public Class SurvivorManager
         End Function
 
         Public Function ToList() As List(Of Survivor)
-            Return New List(Of Survivor)(_internalList)
+            Dim l As New List(Of Survivor)
+            For Each rs In _internalList
+                If Not l.Contains(rs.FirstSurvivor) Then l.Add(rs.FirstSurvivor)
+                If Not l.Contains(rs.SecondSurvivor) Then l.Add(rs.SecondSurvivor)
+            Next
+            Return l
         End Function
 
     End Class
