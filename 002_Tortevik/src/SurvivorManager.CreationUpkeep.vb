@@ -120,7 +120,7 @@ Partial Public Class SurvivorManager
                         validOccuIndexList.Remove(existingSurvivor.Occupation.Name)
                     Next
 
-                    ' Same filtering as GetValidOccupationNames, but without its fallback.
+                    ' Same filtering and fallback as GetValidOccupationNames.
                     For Each occupationName In validOccuIndexList.ToArray()
                         Dim oc As Occupation = SurvivorManager.OccupationsDatabase(occupationName)
                         If nSurvivor.Age < oc.MinimumAge Or nSurvivor.Age > oc.MaximumAge Then
@@ -128,8 +128,12 @@ Partial Public Class SurvivorManager
                         End If
                     Next
 
+                    ' With none left, GetValidOccupationNames filters the same way and returns its
+                    ' fallback.
+                    If validOccuIndexList.Count = 0 Then validOccuIndexList = SurvivorManager.GetValidOccupationNames(nSurvivor)
+
                     ' Picks uniformly from the occupations left after the exclusion, uniqueness
-                    ' and age filters.
+                    ' and age filters, or from the fallback list when none are left.
                     oKey = validOccuIndexList(Core.RND.Next(validOccuIndexList.Count - 1))
                     nSurvivor.Occupation = SurvivorManager.OccupationsDatabase(oKey)
 
