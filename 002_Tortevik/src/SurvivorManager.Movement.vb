@@ -36,11 +36,12 @@ Partial Public Class SurvivorManager
                 Dim emptiestRooms As New GameManager.Collections.ScoreCollection(Of LocationManager.Location.Room)
 
                 For Each r In sG.EndLocation.Rooms
-                    emptiestRooms.Add(r, r.Survivors.Count)
+                    emptiestRooms.Add(r, -r.Survivors.Count)
                 Next
 
-                ' Each room is scored by its current survivor count, and only the first room the
-                ' ScoreCollection yields receives the survivor.
+                ' Each room is scored by the negative of its current survivor count, so the
+                ' emptiest ranks first, and only the first room the ScoreCollection yields receives
+                ' the survivor.
                 For Each r In emptiestRooms
                     r.Survivors.Add(s)
                     Exit For
@@ -248,7 +249,7 @@ Partial Public Class SurvivorManager
                 f.EndLocation = sG.EndLocation
                 f.CurrentTownBit = sG.CurrentTownBit
                 f.Departed = sG.Departed
-                f.PathIndex = sG.PathIndex
+                f.PathIndex = sG.PathIndex - 1
                 f.RaidAction = sG.RaidAction
                 f.IsReturning = sG.IsReturning
                 f.OriginalRaidAction = sG.OriginalRaidAction
@@ -586,6 +587,11 @@ Partial Public Class SurvivorManager
                             'Do arguments, move tokens, do spot checks
                             DoSurvivorArgumentsAndFinalMove(sG, failedMovers)
 
+                            ' A group that did not move this turn keeps its place on the path.
+                            If failedMovers.Count > 0 Then
+                                sG.PathIndex -= 1
+                            End If
+
                         End If
 
                     End If
@@ -648,17 +654,22 @@ Partial Public Class SurvivorManager
                         Dim argB As Survivor = GetSurvivorByUniqueKey(argPair(1))
                         If argA IsNot Nothing And argB IsNot Nothing Then
                             Dim pairScoreCollection As New GameManager.Collections.ScoreCollection(Of Survivor)
+                            Dim partner As Survivor = argB
                             If argumentPairings.ContainsKey(argA) Then
                                 pairScoreCollection = argumentPairings(argA)
                             ElseIf argumentPairings.ContainsKey(argB) Then
                                 pairScoreCollection = argumentPairings(argB)
+                                partner = argA
                             Else
                                 ' A new pairing starts its partner at 0; the increment below
                                 ' brings it to 1.
                                 argumentPairings.Add(argA, pairScoreCollection)
                                 pairScoreCollection.Add(argB, 0)
                             End If
-                            pairScoreCollection(argB) += 1
+                            If Not pairScoreCollection.Contains(partner) Then
+                                pairScoreCollection.Add(partner, 0)
+                            End If
+                            pairScoreCollection(partner) += 1
                         End If
                     End If
                 Next
