@@ -295,7 +295,7 @@ Partial Public Class SurvivorManager
                         If l.Survivors.Count > 0 Then
                             Dim attacker As Survivor = l.Survivors.GetRandomSurvivor
 
-                            If l.Survivors.Count = 1 Then
+                            If l.Survivors.Count = 1 AndAlso attacker IsNot Nothing Then
                                 sb.Append("Distracted by the taste of flesh, ")
                                 sb.Append(attacker.Name)
                                 sb.Append(" took the opportunity to retaliate. ")
@@ -519,15 +519,12 @@ Partial Public Class SurvivorManager
             GameState.Globals("UsedRumours", Nothing) = ""
         End If
 
-        Dim tempS As String = CStr(GameState.Globals("UsedRumours", Nothing))
-
         Dim r As Boolean
 
         For Each key As String In EventsManager.RumourDatabase.Keys
-            ' This is a substring match, unlike the exact match in IsValidRumour. A key "Fire"
-            ' counts as used once "Wildfire" is listed. The result is False when RumourDatabase is
-            ' empty.
-            If Not tempS.Contains(key) Then
+            ' This uses the same exact match as IsValidRumour. The result is False when
+            ' RumourDatabase is empty.
+            If IsValidRumour(key) Then
                 r = True
                 Exit For
             End If
@@ -650,7 +647,7 @@ Partial Public Class SurvivorManager
         ' on.
         If s.PortraitAssetName IsNot Nothing Then
             portrait = InterfaceManager.TextureAssets(s.PortraitAssetName)
-        ElseIf s.UserCustomTextureFileName IsNot Nothing And CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) Then
+        ElseIf s.UserCustomTextureFileName IsNot Nothing AndAlso CustomContentManager.CustomAssets.ContainsKey(s.UserCustomTextureFileName) Then
             portrait = CustomContentManager.CustomAssets(s.UserCustomTextureFileName).Texture
         End If
 
