@@ -651,7 +651,7 @@ Partial Public Class SurvivorManager
                         End If
                         DebugManager.Log.Write(Me.Name & " was infected.", False)
                     End If
-                    Infect()
+                    If Infect() Then killed = True
                 End If
 
                 ' NPC deaths are reported here too.
