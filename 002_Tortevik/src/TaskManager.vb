@@ -1198,6 +1198,9 @@ Public Class TaskManager
     Public Shared Function GetTimeRequiredForTaskList(ByVal taskList As EventsManager.GameEvent) As Integer
         Dim totalwork As Single = GetTotalWorkUnitsForTaskList(taskList)
         Dim workrate As Single = GetTotalWorkRateForTaskList(taskList)
+        If workrate = 0 Then
+            Return 0
+        End If
         Return CType(totalwork / workrate, Integer)
     End Function
 
@@ -1328,7 +1331,7 @@ Public Class TaskManager
                 End If
                 Dim basePatrol As Task
                 If Not TaskDatabase.ContainsKey("Patrol") Then
-                    basePatrol = CustomContentManager.TaskList("Snipe")
+                    basePatrol = CustomContentManager.TaskList("Patrol")
                 Else
                     basePatrol = TaskDatabase("Patrol").Clone()
                 End If
