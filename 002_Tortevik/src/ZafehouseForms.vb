@@ -57,13 +57,13 @@ Public Class ZafehouseContextMenuRenderer
                     ' White items get no dot, so text starts 4px in instead of 24px and the
                     ' buffer is drawn 2px further left.
                     textBounds.X = e.TextRectangle.X + 4
-                    bufferGraphics.DrawString(e.Text, e.TextFont, New SolidBrush(Color.White), textBounds, textFormat)
+                    bufferGraphics.DrawString(e.Text, e.TextFont, Brushes.White, textBounds, textFormat)
                     e.Graphics.DrawImageUnscaled(iconBuffer, New Point(e.TextRectangle.X - 10, e.TextRectangle.Y))
                 Else
                     Dim iconBrush As New SolidBrush(tag.colorData)
                     bufferGraphics.FillEllipse(iconBrush, iconBounds)
                     bufferGraphics.DrawEllipse(Pens.White, iconBounds)
-                    bufferGraphics.DrawString(e.Text, e.TextFont, New SolidBrush(Color.White), textBounds, textFormat)
+                    bufferGraphics.DrawString(e.Text, e.TextFont, Brushes.White, textBounds, textFormat)
                     iconBrush.Dispose()
                     e.Graphics.DrawImageUnscaled(iconBuffer, New Point(e.TextRectangle.X - 8, e.TextRectangle.Y))
                 End If
