@@ -178,9 +178,7 @@ Public Class ZombieManager
                 ' Health fraction in 0..1. A destroyed limb gives 0, so it adds nothing to the
                 ' stat but still counts toward the maximum.
                 limbList.Add(New LimbSet(c, limb.Health / limb.MaxHealth))
-                For Each sublimb As Limb In limb.SubLimbs.Values
-                    GetLimbValues(sublimb.SubLimbs, limbvalue, limbList)
-                Next
+                GetLimbValues(limb.SubLimbs, limbvalue, limbList)
             Next
         End Sub
 
@@ -1517,7 +1515,7 @@ Public Class ZombieManager
                         'Check to see if the room is at capacity - if it is remove it!
                         If newroom.AtMaximumCapacity(0) Then rooms.Remove(newroom)
                         'Check old room to see if it's still in order - if it is, add it back.
-                        If oldroom.AtMaximumCapacity(0) = False Then rooms.Add(oldroom)
+                        If oldroom.AtMaximumCapacity(0) = False AndAlso rooms.Contains(oldroom) = False Then rooms.Add(oldroom)
                     End If
                 Next
             End If
@@ -1570,7 +1568,7 @@ Public Class ZombieManager
                     'Zombies should notice the NOISE!
                     If z.CurrentTownBit.IsLouder = True Then
                         'The louder the bit is, the more aggressive the zombie gets.
-                        z.Aggression += Math.Min(100, (z.Aggression + Math.Floor(z.CurrentTownBit.Noise * 0.2)))
+                        z.Aggression = Math.Min(100, (z.Aggression + Math.Floor(z.CurrentTownBit.Noise * 0.2)))
                     End If
 
                     'Aggression is determined by survivor presence.
@@ -1866,7 +1864,6 @@ Public Class ZombieManager
                         'Reanimate the survivor, mark him as dead for now.
                         SurvivorManager.DoSurvivorReanimationEvent(ds)
                     End If
-                    Exit For
                 End If
             End If
         Next
