@@ -113,6 +113,56 @@ Public Class BattleManagerTests
     End Sub
 
     <Fact>
+    Public Sub NoMoreZombiesThanTheEntranceAdmitsAttackItAndAWeakBarricadeLosesQualityStepByStep()
+        Dim house = LocationManager.LoadLocationDefinition(DataManager.GetString("locations/House.txt"))
+        Dim way = house.Entrances.First(Function(e) e.LeadsToRoom IsNot Nothing)
+        way.Size = LocationManager.Location.Entry.EntrySizes.Small
+        way.MaxBarricadeStrength = 100
+        way.BarricadeStrength = 100
+        way.BarricadeQuality = LocationManager.Location.Entry.EntryBarricadeQualities.Heavy
+        Dim outside As New MapManager.TownBit
+        For i = 1 To 10
+            Dim z = FastZombie()
+            z.CurrentTownBit = outside
+            outside.Zombies.Add(z)
+        Next
+        Dim was = GameState.Time.Now
+        ' On an odd minute the zombies only try to break through a barricade below 45%.
+        GameState.Time.Now = was.AddMinutes(1 - was.Minute Mod 2)
+        BattleManager.Reset()
+        Try
+            BattleManager.AttackEntrance(outside.Zombies, way)
+            Assert.Equal(3, outside.Zombies.ToArray.Count(Function(z) z.HasAttackedEntrance))
+            Assert.Equal(100, way.BarricadeStrength)
+
+            ' Those three have had their go, so this attack only wears the barricade down.
+            way.BarricadeStrength = 40
+            BattleManager.AttackEntrance(outside.Zombies, way)
+            Assert.Equal(LocationManager.Location.Entry.EntryBarricadeQualities.Moderate, way.BarricadeQuality)
+        Finally
+            GameState.Time.Now = was
+            BattleManager.Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AZombieKilledInAFullRoomAddsItsCorpseToThoseAlreadyThere()
+        Dim l As New LocationManager.Location
+        Dim r As New LocationManager.Location.Room With {.RoomSize = LocationManager.Location.Room.RoomSizes.Small}
+        l.Rooms.Add(r)
+        LocationManager.Locations.Add(l)
+        Try
+            r.Corpses = 7
+            Dim z As New ZombieManager.Zombie(True)
+            r.Zombies.Add(z)
+            z.Kill()
+            Assert.Equal(8, r.Corpses)
+        Finally
+            LocationManager.Locations.Remove(l)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TargetsAreTheHolderFirstAndTheNearestSurvivor()
         Dim far = NewSurvivor(3), near = NewSurvivor(1)
         Dim both As New SurvivorManager.SurvivorCollection({far, near})

@@ -21,6 +21,23 @@ Public Class MapManagerTests
         Throw New Exception("no map generated")
     End Function
 
+    <Fact>
+    Public Sub EveryPlaceBuiltFromOneBuilderWithFewZombiesChosenGetsTheSameShare()
+        Dim b As New LocationManager.Builder
+        b.SetRoom("Hall", LocationManager.Location.Room.RoomSizes.Large, LocationManager.Location.Room.RoomAccessibilities.Easy, 100, 1, 1, 0, 0, 1,
+                  LocationManager.Location.Room.PrivacyLevels.PublicRoom, LocationManager.Location.Room.Purposes.Social)
+        b.SetZombies(4, 4)
+        Dim chosen = GameManager.GameOptions.ZombiesInLocation
+        GameManager.GameOptions.ZombiesInLocation = "low"
+        Try
+            Dim seeded = (From i In Enumerable.Range(1, 3) Select b.Build().Rooms.Sum(Function(r) r.Zombies.Count)).ToArray
+            Assert.True(seeded(0) > 0)
+            Assert.Equal({seeded(0), seeded(0), seeded(0)}, seeded)
+        Finally
+            GameManager.GameOptions.ZombiesInLocation = chosen
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A 21 by 21 grid of open cells, with the middle row of column 15 blocked.
     ''' </summary>
