@@ -17,6 +17,7 @@ Partial Public Class GameWindow
     ''' <summary>The strip along the bottom of the town map with the selected location and the view's buttons.</summary>
     Private Shared ReadOnly Strip As New Rectangle(0, 698, 1024, 70)
     Private Shared ReadOnly Paper As Color = Color.FromArgb(226, 214, 184), Ink As Color = Color.FromArgb(40, 36, 70)
+    Private Shared ReadOnly InkBrush As New SolidBrush(Ink), StripBrush As New SolidBrush(Color.FromArgb(230, Paper))
 
     ''' <summary>Makes the diary's ways to the town map and the victory items, and follows the view's changes.</summary>
     Private Sub InitialiseViews()
@@ -143,11 +144,11 @@ Partial Public Class GameWindow
                 Next
             End If
         End Using
-        g.FillRectangle(New SolidBrush(Color.FromArgb(230, Paper)), Strip)
+        g.FillRectangle(StripBrush, Strip)
         Dim selected As LocationManager.Location = GameState.Locations.SelectedLocation
         If selected Is Nothing Then Exit Sub
         ' Right of the watch, which stays over the strip.
-        g.DrawString(selected.Name & ":", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 140, Strip.Top + 6)
+        g.DrawString(selected.Name & ":", InterfaceManager.HandwritingFontBold, InkBrush, 140, Strip.Top + 6)
         Dim left As Integer = 148 + CInt(g.MeasureString(selected.Name & ":", InterfaceManager.HandwritingFontBold).Width)
         For Each s In selected.Survivors.ToList
             Dim survivor As SurvivorManager.Survivor = s
@@ -222,7 +223,7 @@ Partial Public Class GameWindow
         Dim d As EventsManager.Dilemma = EventsManager.CurrentDilemma
         If d Is Nothing Then Exit Sub
         DrawPhoto(g, d.PhotoTexture, New Point(560, 60))
-        g.DrawString(d.LongDescription, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 480, 420))
+        g.DrawString(d.LongDescription, InterfaceManager.HandwritingFont, InkBrush, New RectangleF(60, 60, 480, 420))
         Dim y As Integer = 500
         For Each c In d.ChildDilemmas.ToList
             Dim choice As EventsManager.Dilemma = c
@@ -255,7 +256,7 @@ Partial Public Class GameWindow
         Dim s As SurvivorManager.Survivor = NewSurvivorView.Survivor
         If s Is Nothing Then Exit Sub
         DrawPhoto(g, s.RenderedSurvivorPortrait, New Point(560, 60))
-        g.DrawString(s.Name & vbLf & vbLf & SurvivorManager.GetNewSurvivorBiography(s), InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(60, 60, 480, 420))
+        g.DrawString(s.Name & vbLf & vbLf & SurvivorManager.GetNewSurvivorBiography(s), InterfaceManager.HandwritingFont, InkBrush, New RectangleF(60, 60, 480, 420))
         AddViewButton("Accept", New Point(60, 520), Sub() NewSurvivorView.Decide(True))
         AddViewButton("Reject", New Point(260, 520), Sub() NewSurvivorView.Decide(False))
     End Sub
@@ -360,7 +361,7 @@ Partial Public Class GameWindow
     Private Sub DrawSupplies(g As Graphics)
         Dim l As LocationManager.Location = GameState.Locations.SelectedLocation
         If l Is Nothing Then Exit Sub
-        g.DrawString(l.Name & ": supplies (click to junk, + for the raid)", InterfaceManager.HandwritingFontBold, New SolidBrush(Ink), 40, 30)
+        g.DrawString(l.Name & ": supplies (click to junk, + for the raid)", InterfaceManager.HandwritingFontBold, InkBrush, 40, 30)
         Dim y As Integer = 70
         For Each i As ItemManager.Item In l.GetAllItems.ToList.Take(27)
             Dim item As ItemManager.Item = i
@@ -415,7 +416,7 @@ Partial Public Class GameWindow
         Dim x As Integer = 40
         For Each r In RescueItemManager.DiscoveredRescueItems
             DrawPhoto(g, r.Texture, New Point(x, 60))
-            g.DrawString(r.Name & vbLf & r.Text, InterfaceManager.HandwritingFont, New SolidBrush(Ink), New RectangleF(x, 420, 300, 280))
+            g.DrawString(r.Name & vbLf & r.Text, InterfaceManager.HandwritingFont, InkBrush, New RectangleF(x, 420, 300, 280))
             x += 320
         Next
     End Sub
