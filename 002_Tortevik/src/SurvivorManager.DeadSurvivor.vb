@@ -178,7 +178,7 @@ Partial Public Class SurvivorManager
                         DebugManager.Log.Write(String.Concat(targetSurvivor.Name, " was infected."), False)
                         insert = True
 
-                        targetSurvivor.Infect()
+                        If targetSurvivor.Infect() Then death = True
                     End If
 
                     ' A True result marks the target as killed for the narration.
