@@ -78,7 +78,7 @@ public class ZafehouseScript_ResourceEvents
 	        {
 		        var reportEmpty = true;
 
-		        if (GameManager.Random.Next() < miscReportChance)
+		        if (GameManager.Random.NextDouble() < miscReportChance)
 		        {
 			        foreach (var t in loc.ActiveTasks)
 			        {
