@@ -103,34 +103,8 @@ Partial Public Class SurvivorManager
                     RandomNameGenerator.GeneratedNames.Add(nSurvivor.Name)
 
                     'Occupation
-                    Dim validOccuIndexList As New List(Of String)
+                    Dim validOccuIndexList As List(Of String) = SurvivorManager.GetValidOccupationNames(nSurvivor)
                     Dim oKey As String
-
-                    'first get all the occupation names
-                    For Each key In SurvivorManager.OccupationsDatabase.Keys
-                        'get occupation object for the name
-                        Dim oc As Occupation = SurvivorManager.OccupationsDatabase(key)
-                        If Not oc.ExcludeFromGame Then
-                            validOccuIndexList.Add(key)
-                        End If
-                    Next
-
-                    'remove the occupations the survivors already have
-                    For Each existingSurvivor In SurvivorManager.Survivors
-                        validOccuIndexList.Remove(existingSurvivor.Occupation.Name)
-                    Next
-
-                    ' Same filtering and fallback as GetValidOccupationNames.
-                    For Each occupationName In validOccuIndexList.ToArray()
-                        Dim oc As Occupation = SurvivorManager.OccupationsDatabase(occupationName)
-                        If nSurvivor.Age < oc.MinimumAge Or nSurvivor.Age > oc.MaximumAge Then
-                            validOccuIndexList.Remove(occupationName)
-                        End If
-                    Next
-
-                    ' With none left, GetValidOccupationNames filters the same way and returns its
-                    ' fallback.
-                    If validOccuIndexList.Count = 0 Then validOccuIndexList = SurvivorManager.GetValidOccupationNames(nSurvivor)
 
                     ' Picks uniformly from the occupations left after the exclusion, uniqueness
                     ' and age filters, or from the fallback list when none are left.
