@@ -178,7 +178,11 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             }
 
 
-            if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
+            if (hero.BattleProperties.AssignedWeapon == null)
+            {
+                results.Append("Faced with the horde, " + hero.Name + " did not hesitate. " + hero.HeShe() + " charged into the fray with " + hero.HisHer().ToLower() + " bare hands. ");
+            }
+            else if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
             {
                 results.Append("Faced with the horde, " + hero.Name + " did not hesitate. " +hero.HeShe() + " charged into the fray, wildly swinging " + hero.HisHer().ToLower() + " " + hero.BattleProperties.AssignedWeapon.Name.ToLower() + ". ");
             } else
@@ -204,7 +208,7 @@ public class ZafehouseScript_Dilemma_Overwhelmed
             if (leaderDied)
             {
                 results.Append("In the end, it was too much for " + hero.Name + " to face alone. ");
-                if (hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
+                if (hero.BattleProperties.AssignedWeapon == null || hero.BattleProperties.AssignedWeapon.GetWeaponType() == Item.WeaponType.Melee)
                 {
                     results.Append("We watched as " + hero.HeShe().ToLower() + " was gored to death in close-quarters combat. ");
                 } else

@@ -65,6 +65,19 @@ Public Class ScriptsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnUnarmedHeroTheGroupSidesWithChargesIntoTheFray()
+        Dim hero As New SurvivorManager.Survivor With {.Name = "Ann"}
+        Dim house As New LocationManager.Location With {.Name = "House"}
+        Dim chain As New EventsManager.DilemmaChain With {.Selected = True, .Variables = New Dictionary(Of String, Object) From {
+            {"survivors", New SurvivorManager.SurvivorCollection From {hero}}, {"zombies", New ZombieManager.ZombieCollection}, {"location", house},
+            {"hero", hero}, {"coward", hero}, {"safehouse", house}, {"scatter", False}}}
+        Dim overwhelmed = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("ZafehouseScript_Dilemma_Overwhelmed")
+        Assert.True(overwhelmed.GetMethod("SideWithHero").Invoke(Nothing, {chain}))
+        Dim told = CType(EditorTests.Member(GetType(DiaryManager), "PendingEntries"), List(Of DiaryManager.DiaryEntry)).OfType(Of DiaryManager.StaticDiaryEntry)
+        Assert.Contains(told, Function(e) e.StaticText.Contains("bare hands"))
+    End Sub
+
     ''' <summary>
     ''' The loaders as the start (CustomContentManager.Initialise) and EventsManager.Initialise run them, on the
     ''' Scripts.dll built beside the tests, in a domain of their own: what the scripts register and hook stays
