@@ -141,11 +141,11 @@ public class ZafehouseScript_Eat
             text += starving_upset + " " + starving_upset.IsAre().ToLower() + " very hungry. ";
         }
 
-        if (starving_annoyed.Count > 0 && biggest_eater != null)
+        if (starving_annoyed.Count > 0)
 	    {
             {
                 text += starving_annoyed + " " + starving_annoyed.IsAre().ToLower() + " starving. ";
-                if (!FoodAvailable(loc) && GameManager.Random.Next(0,1) == 0)
+                if (biggest_eater != null && !FoodAvailable(loc) && GameManager.Random.Next(0,1) == 0)
                 {
                     if (starving_annoyed.Contains(biggest_eater)) starving_annoyed.Remove(biggest_eater);
 

@@ -78,6 +78,15 @@ Public Class ScriptsTests
         Assert.Contains(told, Function(e) e.StaticText.Contains("bare hands"))
     End Sub
 
+    <Fact>
+    Public Sub StarvingSurvivorsWhereThereIsNoFoodAreSaidToBeStarving()
+        Dim house As New LocationManager.Location With {.Name = "House"}
+        house.Rooms.Add(New LocationManager.Location.Room)
+        house.Survivors.Add(New SurvivorManager.Survivor With {.Name = "Ann", .Hunger = 2})
+        Dim eat = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("ZafehouseScript_Eat")
+        Assert.Contains("starving", CStr(EditorTests.Run(eat, "Eat", house)))
+    End Sub
+
     ''' <summary>
     ''' The loaders as the start (CustomContentManager.Initialise) and EventsManager.Initialise run them, on the
     ''' Scripts.dll built beside the tests, in a domain of their own: what the scripts register and hook stays
