@@ -526,7 +526,7 @@ Module Core
         Else
             ' A Scripts.dll that does not match this fixed hash string stops startup the same way
             ' a missing file does.
-            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "4B663E2C1E16FCE8A3FC1B440FD6EE6BCDF90CE5") = False Then
+            If File.Exists(exePath & "\Scripts.dll") = True And DataManager.CheckFileHash(exePath & "\Scripts.dll", "C37C2D20A5423C796E877BB82C5765C777FD6B95") = False Then
                 MsgBox("The integrity of ""Scripts.dll"" could not be determined. Please reinstall the game.", MsgBoxStyle.Critical, "Zafehouse: Diares")
                 Application.Exit()
                 CanContinue = False
