@@ -505,7 +505,7 @@ Module Core
 
     ''' <summary>
     ''' Returns False when the game must not continue. Sound failures that are not fatal only
-    ''' disable audio and still return True.
+    ''' disable audio and leave the result as it was.
     ''' </summary>
     Public Function CheckRequirements() As Boolean
 
@@ -556,7 +556,6 @@ Module Core
                 MsgBox("The audio subsystem could not be initialised. Please make sure you have the latest DirectX 9.0c runtimes installed. Sound and music have been disabled." & Environment.NewLine & Environment.NewLine & "Error: " & ex.Message, MsgBoxStyle.Critical, "Zafehouse: Diaries")
                 AudioManager.Enabled = False
                 AudioManager.CleanUp()
-                CanContinue = True
             End If
         End Try
 
