@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Shared name pools, filled once by the shared constructor. GeneratedNames holds every first name
-''' handed out in the game played, so GenerateName never returns the same one twice in a game.
+''' handed out in the game played, so GenerateName returns the same one twice in a game only once
+''' every first name of that sex has been handed out.
 ''' </summary>
 Public Class RandomNameGenerator
     Public Shared RandomFirstNamesF As New List(Of String)
@@ -75,9 +76,9 @@ Public Class RandomNameGenerator
         Else
             g = GenerateRandomFirstName(isMale)
         End If
-        ' A repeat retries with the sex just resolved. Only first names are tracked, so this ends
-        ' only while an unused first name remains, and each retry adds a stack frame.
-        If GeneratedNames.Contains(g) Then Return GenerateName(isMale)
+        ' A repeat retries with the sex just resolved, while a first name of that sex is unused;
+        ' once all have been handed out, the repeat is returned. Each retry adds a stack frame.
+        If GeneratedNames.Contains(g) AndAlso Not If(isMale, RandomFirstNamesM, RandomFirstNamesF).TrueForAll(AddressOf GeneratedNames.Contains) Then Return GenerateName(isMale)
         GeneratedNames.Add(g)
         Return g
     End Function

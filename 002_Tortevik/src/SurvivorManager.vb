@@ -515,8 +515,8 @@ Partial Public Class SurvivorManager
 
     Public Shared Sub GenerateNameForSurvivor(ByRef s As Survivor, Optional ByVal useGender As Boolean = False, Optional ByVal dontAdd As Boolean = False)
         With s
-            ' The loop repeats until it gets a first name not already in GeneratedNames. It cannot
-            ' finish if every available first name has been used.
+            ' The loop repeats until it gets a first name not already in GeneratedNames, or one of a
+            ' sex whose first names have all been used.
             Do
                 Dim gen As Integer = RND.Next(0, 1)
                 ' With useGender set, male survivors pass -1 to the first name generator and
@@ -530,7 +530,7 @@ Partial Public Class SurvivorManager
                 End If
                 .FirstName = RandomNameGenerator.GenerateRandomFirstName(gen)
                 .LastName = RandomNameGenerator.GenerateRandomLastName()
-                If Not RandomNameGenerator.GeneratedNames.Contains(.FirstName) Then
+                If Not RandomNameGenerator.GeneratedNames.Contains(.FirstName) OrElse If(gen = 0, RandomNameGenerator.RandomFirstNamesF, RandomNameGenerator.RandomFirstNamesM).TrueForAll(AddressOf RandomNameGenerator.GeneratedNames.Contains) Then
                     ' With dontAdd set, the name is not recorded, so a later survivor can receive
                     ' the same first name.
                     If Not dontAdd Then RandomNameGenerator.GeneratedNames.Add(.FirstName)

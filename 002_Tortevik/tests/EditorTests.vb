@@ -56,6 +56,31 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ARandomFirstNameRepeatsOnceEveryOneOfThatSexIsTaken()
+        ' Without the game's data the name lists announce their failure in a message box.
+        Dim dismiss = DebugTests.DismissMessageBoxes()
+        RandomNameGenerator.CustomNames.Clear()
+        dismiss.Dispose()
+        Dim pools = {RandomNameGenerator.RandomFirstNamesF, RandomNameGenerator.RandomLastNames, RandomNameGenerator.GeneratedNames}
+        Dim saved = pools.Select(Function(p) p.ToList).ToArray
+        Try
+            For Each p In pools
+                p.Clear()
+                p.Add(If(p Is RandomNameGenerator.RandomLastNames, "Lee", "Ann"))
+            Next
+            Assert.Equal("Ann", RandomNameGenerator.GenerateName(False))
+            Dim custom As New SurvivorManager.Survivor With {.Gender = SurvivorManager.Gender.Female}
+            SurvivorManager.GenerateNameForSurvivor(custom, True, False)
+            Assert.Equal("Ann", custom.FirstName)
+        Finally
+            For i = 0 To pools.Length - 1
+                pools(i).Clear()
+                pools(i).AddRange(saved(i))
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CustomJobSavedToCustomJobsBecomesAnOccupation()
         Dim view = NewContentManager()
         view.Show()
