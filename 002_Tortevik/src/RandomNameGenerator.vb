@@ -78,9 +78,14 @@ Public Class RandomNameGenerator
         End If
         ' A repeat retries with the sex just resolved, while a first name of that sex is unused;
         ' once all have been handed out, the repeat is returned. Each retry adds a stack frame.
-        If GeneratedNames.Contains(g) AndAlso Not If(isMale, RandomFirstNamesM, RandomFirstNamesF).TrueForAll(AddressOf GeneratedNames.Contains) Then Return GenerateName(isMale)
+        If GeneratedNames.Contains(g) AndAlso Not AllFirstNamesUsed(isMale) Then Return GenerateName(isMale)
         GeneratedNames.Add(g)
         Return g
+    End Function
+
+    ''' <summary>True once every first name of the sex has been handed out.</summary>
+    Public Shared Function AllFirstNamesUsed(ByVal isMale As Boolean) As Boolean
+        Return If(isMale, RandomFirstNamesM, RandomFirstNamesF).TrueForAll(AddressOf GeneratedNames.Contains)
     End Function
 
     Private Enum NameSections

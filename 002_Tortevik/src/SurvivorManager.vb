@@ -530,7 +530,7 @@ Partial Public Class SurvivorManager
                 End If
                 .FirstName = RandomNameGenerator.GenerateRandomFirstName(gen)
                 .LastName = RandomNameGenerator.GenerateRandomLastName()
-                If Not RandomNameGenerator.GeneratedNames.Contains(.FirstName) OrElse If(gen = 0, RandomNameGenerator.RandomFirstNamesF, RandomNameGenerator.RandomFirstNamesM).TrueForAll(AddressOf RandomNameGenerator.GeneratedNames.Contains) Then
+                If Not RandomNameGenerator.GeneratedNames.Contains(.FirstName) OrElse RandomNameGenerator.AllFirstNamesUsed(gen <> 0) Then
                     ' With dontAdd set, the name is not recorded, so a later survivor can receive
                     ' the same first name.
                     If Not dontAdd Then RandomNameGenerator.GeneratedNames.Add(.FirstName)
