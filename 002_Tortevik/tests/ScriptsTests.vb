@@ -57,7 +57,7 @@ Public Class ScriptsTests
         Dim saved = LocationManager.Locations
         LocationManager.Locations = New List(Of LocationManager.Location) From {station}
         Try
-            Dim customiser = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("LocationCustomiser")
+            Dim customiser = ScriptType("LocationCustomiser")
             customiser.GetMethod("CustomiseLocations").Invoke(Nothing, {New List(Of LocationManager.LocationTypes) From {LocationManager.LocationTypes.PoliceStation}})
             Assert.Contains(spear, station.GetAllItems)
         Finally
@@ -72,7 +72,7 @@ Public Class ScriptsTests
         Dim chain As New EventsManager.DilemmaChain With {.Selected = True, .Variables = New Dictionary(Of String, Object) From {
             {"survivors", New SurvivorManager.SurvivorCollection From {hero}}, {"zombies", New ZombieManager.ZombieCollection}, {"location", house},
             {"hero", hero}, {"coward", hero}, {"safehouse", house}, {"scatter", False}}}
-        Dim overwhelmed = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("ZafehouseScript_Dilemma_Overwhelmed")
+        Dim overwhelmed = ScriptType("ZafehouseScript_Dilemma_Overwhelmed")
         Assert.True(overwhelmed.GetMethod("SideWithHero").Invoke(Nothing, {chain}))
         Dim told = CType(EditorTests.Member(GetType(DiaryManager), "PendingEntries"), List(Of DiaryManager.DiaryEntry)).OfType(Of DiaryManager.StaticDiaryEntry)
         Assert.Contains(told, Function(e) e.StaticText.Contains("bare hands"))
@@ -83,7 +83,7 @@ Public Class ScriptsTests
         Dim house As New LocationManager.Location With {.Name = "House"}
         house.Rooms.Add(New LocationManager.Location.Room)
         house.Survivors.Add(New SurvivorManager.Survivor With {.Name = "Ann", .Hunger = 2})
-        Dim eat = Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType("ZafehouseScript_Eat")
+        Dim eat = ScriptType("ZafehouseScript_Eat")
         Assert.Contains("starving", CStr(EditorTests.Run(eat, "Eat", house)))
     End Sub
 
@@ -102,6 +102,11 @@ Public Class ScriptsTests
             AppDomain.Unload(domain)
         End Try
     End Sub
+
+    ''' <summary>A class of the Scripts.dll built beside the tests.</summary>
+    Private Shared Function ScriptType(ByVal name As String) As Type
+        Return Reflection.Assembly.LoadFrom(IO.Path.Combine(Windows.Forms.Application.StartupPath, "Scripts.dll")).GetType(name)
+    End Function
 
     Private Shared Sub LoadScripts()
         Dim dismiss = DebugTests.DismissMessageBoxes()
